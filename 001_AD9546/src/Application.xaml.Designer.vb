@@ -1,0 +1,9 @@
+Partial Public Class Application
+
+    <Global.System.Diagnostics.DebuggerHiddenAttribute()> _
+    Friend ReadOnly Property Info() As Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        Get
+            Return New Global.Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(Global.System.Reflection.Assembly.GetExecutingAssembly)
+        End Get
+    End Property
+End Class

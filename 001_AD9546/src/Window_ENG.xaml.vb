@@ -1,0 +1,14 @@
+Public Class ENGWindow
+    Sub New()
+        ' This call is required by the designer.
+        InitializeComponent()
+
+        ' The window binds to the clock view model that DevCommWrapper returns, nothing else.
+        Dim Viewmodel = DevCommWrapper.GetClockViewModel
+
+        Me.DataContext = Viewmodel
+
+    End Sub
+
+
+End Class

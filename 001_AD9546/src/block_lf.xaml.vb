@@ -1,0 +1,13 @@
+Imports System.Windows.Controls.Primitives
+Imports System.Windows.Controls
+Imports System.Windows
+
+Public Class block_lf
+    Inherits baseLf
+
+    Sub New()
+        InitializeComponent()
+        ' InitializeComponent must run first so MainCanvas exists.
+        RenderView(MainCanvas)
+    End Sub
+End Class

@@ -1,0 +1,123 @@
+Imports System.Windows.Controls
+Imports System.Windows.Data
+
+Public Class level_apll
+
+    Inherits baseLevel
+
+    Private Manager As ApllManager
+
+    Public Property Channel As UShort = 0
+
+    Public Sub New()
+        ' This call is required by the designer.
+        InitializeComponent()
+        RenderView()
+        pfd._linkedcontrolnets = New List(Of tcs.control.net_control) From {net_pfd, net_lf}
+        pfd._linkedcnets = New List(Of tcs.control.net_connector) From {control.net_io(0)}
+        pfd._linkeddisplays = New tcs.control.net_display() {pfd_freq0, pfd_freq1}
+        lf._linkedcnets = New List(Of tcs.control.net_connector) From {osc.net_io(0)}
+        osc._linkedgnets = New List(Of tcs.control.net_generic) From {net_osc0, net_osc1, net_osc2}
+        osc._linkedcnets = New List(Of tcs.control.net_connector) From {m.net_io(0), p.net_io(0)}
+        osc._linkeddisplays = New tcs.control.net_display() {osc_freq}
+        ' Add any initialization after the InitializeComponent() call.
+        _linkedcnets = New List(Of Object) From {pfd.net_io(0), m.net_io(0), lf.net_io(0), osc.net_io(0), control.net_io(0), p.net_io(0)}
+    End Sub
+    ''' <summary>
+    ''' Handlers are only added here, so call this once per manager or each event reaches its
+    ''' handler more than once.
+    ''' </summary>
+    Public Overrides Sub SetManager(ByRef mgmt As BaseManager)
+        MyBase.SetManager(mgmt)
+        ' mgmt must be an ApllManager, or this conversion fails.
+        Manager = mgmt
+        ''Link MDivide
+        With m
+            .UpdateUserDivide = Sub(x As String) Manager.MDivide = x
+            .divEntry.SetBinding(TextBox.TextProperty, New Binding("MDivide") With {.Source = Manager})
+            AddHandler Manager.FeedbackDivideUpdated, AddressOf m.DivideChanged
+            AddHandler Manager.EnableChanged, AddressOf m.EnableChanged
+        End With
+        AddHandler Manager.FeedbackDivideUpdated, AddressOf lf.DivideChanged
+        AddHandler Manager.EnableChanged, AddressOf lf.EnableChanged
+        AddHandler Manager.LockedUpdated, AddressOf ld.EnableChanged
+        ''Link PLL block
+        AddHandler Manager.EnableChanged, AddressOf p.EnableChanged
+        AddHandler Manager.EnableChanged, AddressOf pfd.EnableChanged
+        AddHandler Manager.EnableChanged, AddressOf control.EnableChanged
+        ''Link SetCalibrate
+        osc.UpdateUserClick = Sub(x As String) Manager.Calibrate = CUShort(x)
+        AddHandler Manager.LockedUpdated, AddressOf osc.LockedChanged
+        AddHandler Manager.CalibrateUpdated, AddressOf osc.CalibrationUpdated
+        AddHandler Manager.EnableChanged, AddressOf osc.EnableChanged
+    End Sub
+    Public Overrides Sub SetFrequencyLimits(ByVal limits As FreqLim)
+        MyBase.SetFrequencyLimits(limits)
+        ' Channel must be set before this call because it selects which VCO limits apply.
+        Dim f As Double = limits.min.apll.vco(Channel)
+        Dim ff As Double = limits.max.apll.vco(Channel)
+        Dim b As List(Of tcs.control.baseBlock) = New List(Of tcs.control.baseBlock) From {osc}
+        For Each bb As tcs.control.baseBlock In b
+            For Each hh As tcs.control.net_generic In bb._linkedgnets
+                hh._fminimum = f
+                hh._fmaximum = ff
+            Next
+        Next
+        ' p and m are added after the osc loop, so only osc's nets get the VCO range, while p and
+        ' m get it as block limits.
+        b.Add(p)
+        b.Add(m)
+        For Each bb As tcs.control.baseBlock In b
+            bb._fminimum = f
+            bb._fmaximum = ff
+        Next
+        osc_freq._fminimum = f
+        osc_freq._fmaximum = ff
+
+        f = limits.min.dist.fin
+        ff = limits.max.dist.fin
+        b = New List(Of tcs.control.baseBlock) From {p}
+        For Each bb As tcs.control.baseBlock In b
+            For Each hh As tcs.control.net_generic In bb._linkedgnets
+                hh._fminimum = f
+                hh._fmaximum = ff
+            Next
+        Next
+
+        f = limits.min.apll.pfd
+        ff = limits.max.apll.pfd
+        b = New List(Of tcs.control.baseBlock) From {pfd, lf}
+        For Each c As tcs.control.baseBlock In b
+            c._fminimum = f
+            c._fmaximum = ff
+        Next
+        ' m joins only now, so the m block keeps the VCO limits set above while its linked nets
+        ' and hops take the PFD range of its divided-down output.
+        b.Add(m)
+        For Each bb As tcs.control.baseBlock In b
+            For Each hh As tcs.control.net_generic In bb._linkedgnets
+                hh._fminimum = f
+                hh._fmaximum = ff
+            Next
+            For Each hh As tcs.control.net_hop In bb._linked_hops
+                hh._fminimum = f
+                hh._fmaximum = ff
+            Next
+        Next
+        For Each nd As tcs.control.net_display In {pfd_freq0, pfd_freq1}
+            nd._fminimum = f
+            nd._fmaximum = ff
+        Next
+        f = limits.min.control
+        ff = limits.max.control
+        ' b still holds pfd, lf and m, so their control nets take the control range.
+        For Each bb As tcs.control.baseBlock In b
+            For Each hh As tcs.control.net_control In bb._linkedcontrolnets
+                hh._fminimum = f
+                hh._fmaximum = ff
+            Next
+        Next
+        control._fminimum = f
+        control._fmaximum = ff
+    End Sub
+End Class

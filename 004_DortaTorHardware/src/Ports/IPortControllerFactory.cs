@@ -1,0 +1,10 @@
+namespace DortaTor.Hardware.Ports
+{
+	/// <summary>
+	/// Creates port controllers.
+	/// </summary>
+	public interface IPortControllerFactory
+	{
+		IPortController CreatePortController();
+	}
+}

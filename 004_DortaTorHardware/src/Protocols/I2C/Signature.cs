@@ -1,0 +1,16 @@
+namespace DortaTor.Hardware.Protocols.I2C
+{
+	/// <summary>
+	/// Speed selection for the I2C bus.
+	/// </summary>
+	public enum I2CSpeed
+	{
+		LOW_SPEED = 0,
+		HIGH_SPEED = 1,
+	}
+	
+	public enum ERRORS
+	{
+		ERROR_NO_HANDLE = -55,
+	}
+}
