@@ -5,7 +5,6 @@ using System.Xml;
 using System.Xml.Linq;
 using DortaTor.Hardware;
 using DortaTor.Hardware.Peripheral;
-using DortaTor.Hardware.Peripheral.I2C;
 using DortaTor.Hardware.Peripheral.Usb;
 using DortaTor.Clock.Hardware.Imports;
 

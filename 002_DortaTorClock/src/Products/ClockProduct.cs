@@ -1,6 +1,5 @@
 using DortaTor.Common.Net;
 using DortaTor.Hardware.Products;
-using DortaTor.Hardware.Messaging;
 using DortaTor.Hardware.Ports;
 using DortaTor.Hardware.Protocols;
 using DortaTor.Hardware.Protocols.Gpio;

@@ -25,7 +25,7 @@ namespace DortaTor.Common.DataFields
     /// of the <see cref="IDataField{TData}.DefaultData"/> member expects the GetDefaultData method to be provided, which is abstract.
     /// </para>
     /// </remarks>
-    public abstract class CompositeDataField<TData> : IDataField<TData>
+    public abstract class CompositeDataField<TData> : IDataField<TData>, IEnumerable<IDataField<TData>>
     {
         /// <summary>
         /// Returns an enumerator for the sub data fields.

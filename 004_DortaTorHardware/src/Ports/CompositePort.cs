@@ -28,6 +28,14 @@ namespace DortaTor.Hardware.Ports
             _changingDirection = false;
         }
 
+        /// <summary>
+        /// Port whose pins start with zero data, all inputs.
+        /// </summary>
+        public CompositePort(string name, string description, int length, int address)
+            : this(name, description, length, address, new BitVector(length), new BitVector(length))
+        {
+        }
+
         #region CompositePort Members
 
         /// <summary>

@@ -10,6 +10,8 @@ namespace DortaTor.Hardware.Ports
 	{
 		Input = 0,
 		Output = 1,
+		In = Input,
+		Out = Output,
 	}
 
 	/// <summary>

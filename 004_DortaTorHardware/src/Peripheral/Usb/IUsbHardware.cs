@@ -6,6 +6,7 @@ namespace DortaTor.Hardware.Peripheral.Usb
 	{
 		Original = 0,
 		HiSpeed = 1,
+		High = HiSpeed,
 	}
 
 	/// <summary>

@@ -10,7 +10,7 @@ namespace DortaTor.Hardware.Protocols.Gpio
     /// GPIO protocol; without a handler, reads and direction queries fall back to the port's own
     /// values and writes are dropped.
     /// </summary>
-    public class GpioProtocol : IPortProtocol
+    public class GpioProtocol : IPortProtocol, IPortController
     {
         private IHardwareInfo _hardwareInfo;
         private IEnumerable<PinGroup> _pinGroups;

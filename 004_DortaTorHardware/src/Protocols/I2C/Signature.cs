@@ -7,6 +7,10 @@ namespace DortaTor.Hardware.Protocols.I2C
 	{
 		LOW_SPEED = 0,
 		HIGH_SPEED = 1,
+		STANDARD_SPEED = LOW_SPEED,
+		Standard_100kbps = LOW_SPEED,
+		Normal = LOW_SPEED,
+		FastMode400kHz = HIGH_SPEED,
 	}
 	
 	public enum ERRORS

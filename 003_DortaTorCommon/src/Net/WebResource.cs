@@ -1,0 +1,9 @@
+namespace DortaTor.Common.Net
+{
+    /// <summary>
+    /// Represents a resource found on the web.
+    /// </summary>
+    public class WebResource : IExternalResource
+    {
+    }
+}
