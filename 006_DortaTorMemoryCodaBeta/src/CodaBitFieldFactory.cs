@@ -4,7 +4,6 @@ namespace DortaTor.Memory.Coda.Beta
     using System.Xml.Linq;
     using DortaTor.Common;
     using DortaTor.Memory.BitFields;
-    using DortaTor.Memory.Extensions;
     using DortaTor.Memory.Factories;
 
     /// <summary>

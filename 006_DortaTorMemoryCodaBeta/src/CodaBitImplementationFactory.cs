@@ -39,7 +39,8 @@ namespace DortaTor.Memory.Coda.Beta
 
         /// <summary>
         /// Reads one "field" element into its default value, access mode, visibility and hardware
-        /// flag. A missing "bitfieldType" attribute casts to null, so the Equals call below throws.
+        /// flag, set only for type "HW", the fields the chip really has (the ones the map keeps). A
+        /// missing "bitfieldType" attribute casts to null, so the Equals call below throws.
         /// </summary>
         public BitImplementation GenerateObject(XElement objectElement)
         {
@@ -47,7 +48,7 @@ namespace DortaTor.Memory.Coda.Beta
             // Only the exact, case-sensitive text "Public" makes the field visible. A missing
             // attribute gives false.
             bool isVisible = (string)objectElement.Attribute(_ATTRIBUTE_VISIBILITY) == _PUBLIC_VISIBILITY;
-            bool isHardwareOnly = !fieldType.Equals(_TYPE_HW);
+            bool isHardwareOnly = fieldType.Equals(_TYPE_HW);
 
             BitVector defaultData = _GetDefaultData(objectElement);
 
