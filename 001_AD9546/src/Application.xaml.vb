@@ -1,5 +1,5 @@
 Partial Public Class Application
-    Property SplashScreen As Windows.SplashScreen
+    Property SplashScreen As System.Windows.SplashScreen
     ''' <summary>
     ''' Starting with an empty array lets Contains work when no arguments are given.
     ''' </summary>
@@ -12,7 +12,7 @@ Partial Public Class Application
         End If
 
         If Not cmdArgs.Contains("-nosplash") Then
-            SplashScreen = New Windows.SplashScreen("images\splashscreen.png")
+            SplashScreen = New System.Windows.SplashScreen("images\splashscreen.png")
             If System.Diagnostics.Debugger.IsAttached Then
                 ' Under a debugger the splash screen is not kept topmost, so it cannot cover the
                 ' debugger. Both calls close it automatically once the application has loaded.

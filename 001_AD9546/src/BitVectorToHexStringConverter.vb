@@ -19,7 +19,7 @@ Public Class BitVectorToHexStringConverter
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
         ' Takes hex text without a prefix, so "1F" becomes 31. More than eight hex digits
         ' overflows Integer.Parse.
-        Return New BitVector(_bitvector.Length, Integer.Parse(value, NumberStyles.HexNumber))
+        Return New BitVector(_bitvector.Length, Integer.Parse(CStr(value), NumberStyles.HexNumber))
     End Function
 
 End Class

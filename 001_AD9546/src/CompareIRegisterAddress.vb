@@ -8,8 +8,8 @@ Public Class CompareRegAddrs
     ''' </summary>
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
         ' Compare the two addresses as integer values (even though they are strings)
-        Dim A As Register = DirectCast(x, Register)
-        Dim B As Register = DirectCast(y, Register)
+        Dim A As StpRegister = DirectCast(x, StpRegister)
+        Dim B As StpRegister = DirectCast(y, StpRegister)
 
         Dim AAddr = System.Convert.ToInt32(A.RegisterNumberHex, 16)
         Dim BAddr = System.Convert.ToInt32(B.RegisterNumberHex, 16)

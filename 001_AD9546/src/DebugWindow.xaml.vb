@@ -97,6 +97,6 @@ Public Class IntegerToStringConverter
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack
         Dim sValue As String = CType(value, String)
-        Return _integers(sValue)
+        Return _integers(CInt(sValue))
     End Function
 End Class

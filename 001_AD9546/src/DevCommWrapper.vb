@@ -40,13 +40,13 @@ Public Class DevCommWrapper
         With ThisComponentManager.ClockViewModel
             ' Create the ClockDevice for which serial communication is to be established.
             DUT_SPIInfo = New DORMELIA.Evaluation.Device.HscSpiDeviceInfo()
-            For Each str In LSBFirstStrings
+            For Each str As String In LSBFirstStrings
                 DUT_SPIInfo.LSBFirstBF = .MemoryMap.BitFieldMap.MapItems.FirstOrDefault(Function(bf) bf.Name = str)
                 If DUT_SPIInfo.LSBFirstBF IsNot Nothing Then
                     Exit For
                 End If
             Next
-            For Each str In FourWireStrings
+            For Each str As String In FourWireStrings
                 DUT_SPIInfo.SDOActiveBF = .MemoryMap.BitFieldMap.MapItems.FirstOrDefault(Function(bf) bf.Name = str)
                 If DUT_SPIInfo.SDOActiveBF IsNot Nothing Then
                     Exit For
@@ -111,7 +111,7 @@ Public Class DevCommWrapper
         Next
     End Sub
 
-    Public Shared Function LoadDeviceWithSelectedBitfields(ByVal ThisBitfieldSet() As Bitfield) As Boolean
+    Public Shared Function LoadDeviceWithSelectedBitfields(ByVal ThisBitfieldSet() As StpBitfield) As Boolean
         'Loads a set of bitfields to the clock device.
         'Change log:
         'Version 1.x
@@ -214,7 +214,7 @@ Public Class DevCommWrapper
             ReDim ThisRegisterMap.Registers(viewModel.RegisterMap.AllRegisters.Count - 1)
             Dim r As DortaTor.Common.IRegister
             For i As Long = 0 To viewModel.RegisterMap.AllRegisters.Count - 1
-                r = viewModel.RegisterMap.AllRegisters.ElementAt(i)
+                r = viewModel.RegisterMap.AllRegisters.ElementAt(CInt(i))
                 With ThisRegisterMap.Registers(i)
                     ' The address is written as lowercase hex without padding: 12288 gives "3000"
                     ' and 255 gives "ff".
@@ -261,7 +261,7 @@ Public Class DevCommWrapper
             Dim j = 0
 
             For i As Long = 0 To viewModel.RegisterMap.AllRegisters.Count - 1
-                r = viewModel.RegisterMap.AllRegisters.ElementAt(i)
+                r = viewModel.RegisterMap.AllRegisters.ElementAt(CInt(i))
                 'grab the default value from the register
                 dv = DORMELIA.Evaluation.Common.RegisterExtensions.GetDefaultData(ClockViewModel.GetRegister(r.Address))
                 ' The key register is kept even when it holds its default, so every saved map
@@ -446,10 +446,10 @@ Public Class DevCommWrapper
     Public Shared Sub WriteAllRegistersToDUT()
         Dim viewModel As Clock.Components.ViewModels.ClockViewModel = GetComponentManager().ClockViewModel
 
-        ' This holds True when the key register reads 249 on the device. In that case only
-        ' registers at or below KeyRegisterAddress are written, one at a time. Otherwise the whole
-        ' map is written in one call.
-        Dim _locked As Boolean = IsKeyUnlocked()
+        ' This holds True unless the key register reads 249 on the device. In that case only
+        ' registers at or below KeyRegisterAddress are written, one at a time. Otherwise (unlocked)
+        ' the whole map is written in one call.
+        Dim _locked As Boolean = Not IsKeyUnlocked()
 
         ' Engineering registers are read from the device into the cache first, so any later write
         ' of them sends back their device values, not earlier cache edits. GetEngRegisters leaves

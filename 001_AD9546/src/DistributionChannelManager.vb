@@ -442,7 +442,7 @@ Public Class DistributionChannelManager
         If temp Mod 2 <> 0 Then
             half_divide = 1
         End If
-        temp = CULng(temp / 2.0)
+        temp = temp \ 2
         UpdateDivideValue(temp, divRef.divide)
         divRef.half_divide.SetBitFieldValue(Hex(half_divide))
     End Sub

@@ -67,6 +67,7 @@ Public Class DpllManager : Inherits BaseManager
         EventConnections.Add(channelRef.status.dpll_htw_status, AddressOf StateBitfields)
         EventConnections.Add(channelRef.status.dpll_htw, AddressOf TuningWordHistoryBitfield)
         EventConnections.Add(apiRef.dpll0_active_profile, AddressOf ActiveProfileBitfield)
+        EventConnections.Add(channelRef.distribution.fbdiv_sync_edge, AddressOf SyncEdgeBitfield)
     End Sub
 
 #Region " Helper Functions "

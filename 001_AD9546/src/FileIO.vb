@@ -21,7 +21,7 @@ Public Class FileIO
             ' The array starts with one spare slot. Each register row grows it by one and fills
             ' the slot just before the new last one, so an empty entry always trails the data
             ' until it is trimmed after the loop.
-            ThisSTPStructure.RegisterMap.Registers = New AD9546.Register() {Nothing}
+            ThisSTPStructure.RegisterMap.Registers = New AD9546.StpRegister() {Nothing}
 
             Dim filecontents() As String 'String array to contain each of the lines in the file
 
@@ -528,10 +528,10 @@ Public Class FileIO
                 Dim z As Long
                 Dim str As String
                 For z = LBound(.RegisterMap.Registers) To UBound(.RegisterMap.Registers)
-                    ' Writing stops at the first register numbered FFF unless its value is F9;
+                    ' Writing stops at the key register 3FFF unless its value is F9;
                     ' that row and all later rows are left out. The compare ignores case. A
                     ' register with no number string throws here, and the save returns False.
-                    If .RegisterMap.Registers(z).RegisterNumberHex.ToUpper = "FFF".ToUpper And .RegisterMap.Registers(z).ValueHex.ToUpper <> "F9".ToUpper Then
+                    If .RegisterMap.Registers(z).RegisterNumberHex.ToUpper = "3FFF".ToUpper And .RegisterMap.Registers(z).ValueHex.ToUpper <> "F9".ToUpper Then
                         Exit For
                     End If
                     ' Row format is "0x<reg>,<tab><tab>0x<value>,<tab><tab><dec>". The parser

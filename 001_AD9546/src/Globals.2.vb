@@ -1,4 +1,4 @@
-Public Class Globals
+Partial Public Class Globals
 #Region "Firmware specific globals"
     '########Firmware-to-firmware #########'
     Public Shared PRODUCT_NAME As String = "AD9546"

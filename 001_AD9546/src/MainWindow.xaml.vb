@@ -268,13 +268,13 @@ Public Class MainWindow
         Call tlockENGFormat()
 
         If (ffileD Or ffileC) Then
-            EngMode.Visibility = Windows.Visibility.Visible
-            tlockENG.Visibility = Windows.Visibility.Visible
-            btn_engineering_mode.Visibility = Windows.Visibility.Visible
+            EngMode.Visibility = System.Windows.Visibility.Visible
+            tlockENG.Visibility = System.Windows.Visibility.Visible
+            btn_engineering_mode.Visibility = System.Windows.Visibility.Visible
         Else
-            EngMode.Visibility = Windows.Visibility.Hidden
-            tlockENG.Visibility = Windows.Visibility.Hidden
-            btn_engineering_mode.Visibility = Windows.Visibility.Collapsed
+            EngMode.Visibility = System.Windows.Visibility.Hidden
+            tlockENG.Visibility = System.Windows.Visibility.Hidden
+            btn_engineering_mode.Visibility = System.Windows.Visibility.Collapsed
         End If
 
         'DIVIDER MIN AND MAX
@@ -700,7 +700,7 @@ Public Class MainWindow
         ' back at this saved position and shows it on the first activation.
         OldCurPos = System.Windows.Forms.Cursor.Position
         System.Windows.Forms.Cursor.Hide()
-        System.Windows.Forms.Cursor.Position = New System.Drawing.Point(rect.Top, rect.Left)
+        System.Windows.Forms.Cursor.Position = New System.Drawing.Point(rect.Left, rect.Top)
     End Sub
 
     Private Sub MainWindow_Activated(sender As Object, e As EventArgs) Handles Me.Activated
@@ -1191,25 +1191,27 @@ Public Class MainWindow
 
             ' Refs 0/1 map to wizard RefA/RefAA and refs 2/3 to RefB/RefBB. In differential mode
             ' only the even ref is copied; in single-ended mode the odd partner's enable and
-            ' format are copied too.
+            ' format are copied too. Only an open wizard takes them.
+            If Not IsNothing(_wiz) Then
             If (chipMgmt.InputSources.Refs(0).DifferentialEnable) Then
-                _wiz.wizTop.Sources.Refs.RefA.ReceiverMode = frmWizard.AD9546.LVPECL
+                _wiz.wizTop.Sources.Refs.RefA.ReceiverMode = RefPrimaryManager.ReceiverMode.Diff
                 _wiz.wizTop.Sources.Refs.RefA.DiffFormat.SelectedIndex = chipMgmt.InputSources.Refs(0).DifferentialModeBitfieldValue
             Else
-                _wiz.wizTop.Sources.Refs.RefA.ReceiverMode = frmWizard.AD9546.SINGLE_ENDED
+                _wiz.wizTop.Sources.Refs.RefA.ReceiverMode = RefPrimaryManager.ReceiverMode.SE
                 _wiz.wizTop.Sources.Refs.RefA.SeFormat.SelectedIndex = chipMgmt.InputSources.Refs(0).SingleEndedModeBitfieldValue
                 _wiz.wizTop.Sources.Refs.RefAA.Enable = chipMgmt.InputSources.Refs(1).Enabled
                 _wiz.wizTop.Sources.Refs.RefAA.SeFormat.SelectedIndex = chipMgmt.InputSources.Refs(1).SingleEndedModeBitfieldValue
             End If
 
             If (chipMgmt.InputSources.Refs(2).DifferentialEnable) Then
-                _wiz.wizTop.Sources.Refs.RefB.ReceiverMode = frmWizard.AD9546.LVPECL
+                _wiz.wizTop.Sources.Refs.RefB.ReceiverMode = RefPrimaryManager.ReceiverMode.Diff
                 _wiz.wizTop.Sources.Refs.RefB.DiffFormat.SelectedIndex = chipMgmt.InputSources.Refs(2).DifferentialModeBitfieldValue
             Else
-                _wiz.wizTop.Sources.Refs.RefB.ReceiverMode = frmWizard.AD9546.SINGLE_ENDED
+                _wiz.wizTop.Sources.Refs.RefB.ReceiverMode = RefPrimaryManager.ReceiverMode.SE
                 _wiz.wizTop.Sources.Refs.RefB.SeFormat.SelectedIndex = chipMgmt.InputSources.Refs(2).SingleEndedModeBitfieldValue
                 _wiz.wizTop.Sources.Refs.RefBB.Enable = chipMgmt.InputSources.Refs(3).Enabled
                 _wiz.wizTop.Sources.Refs.RefBB.SeFormat.SelectedIndex = chipMgmt.InputSources.Refs(3).SingleEndedModeBitfieldValue
+            End If
             End If
 
             ' Each bitfield is written 0, 1, 0 with an IO update after every write, so the device
@@ -1331,7 +1333,11 @@ Public Class MainWindow
                 ClkViewModel.Controller.PerformIOUpdate()
 
                 ' Issue all soft syncs
+                Call DevCommWrapper.SetBitfield(apiBase.all_sync_reg.UniqueName, Hex(0))
+                ClkViewModel.Controller.PerformIOUpdate()
                 Call DevCommWrapper.SetBitfield(apiBase.all_sync_reg.UniqueName, Hex(1))
+                ClkViewModel.Controller.PerformIOUpdate()
+                Call DevCommWrapper.SetBitfield(apiBase.all_sync_reg.UniqueName, Hex(0))
                 ClkViewModel.Controller.PerformIOUpdate()
             End If
             Activate()
@@ -1451,9 +1457,14 @@ Public Class MainWindow
         End
     End Sub
 
+    Private Sub mnuMemoryMapViewer_Click(sender As Object, e As RoutedEventArgs) Handles mnuMemoryMapViewer.Click
+        Dim mmvWindow As New MemoryMapViewer
+        mmvWindow.Show()
+    End Sub
+
     Private Sub mnuDebugWindow_Click(sender As Object, e As RoutedEventArgs) Handles mnuDebugWindow.Click
         ' launches the Debug Window, where additional bitfields may be available to modify a single specific only
-        Dim dbgWindow As frmDebug = New frmDebug
+        Dim dbgWindow As DebugWindow = New DebugWindow
         dbgWindow.Show()
         dbgWindow.Activate()
     End Sub
@@ -1567,7 +1578,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub btn_reg_map_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles btn_reg_map.Click
-        Dim _regmapwin = New frmRegMap
+        Dim _regmapwin = New RegisterMapWindow
         _regmapwin.Owner = Me
         _regmapwin.WindowStartupLocation = WindowStartupLocation.CenterOwner
         _openWin("Register Map", _regmapwin)

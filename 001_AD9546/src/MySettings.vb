@@ -962,3 +962,17 @@ Partial Public NotInheritable Class MySettings
 
 
 End Class
+
+Namespace My
+    ''' <summary>
+    ''' My.Settings gives the one shared MySettings instance.
+    ''' </summary>
+    <Global.Microsoft.VisualBasic.HideModuleName()> _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.AD9546.MySettings
+            Get
+                Return Global.AD9546.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace

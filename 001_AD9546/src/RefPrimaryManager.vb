@@ -215,7 +215,7 @@ Public Class RefPrimaryManager
 
     Protected Overrides Sub SetEnable(ByVal state As Boolean)
         ' Writes the inverse of state to the power-down field, so enabling clears power-down.
-        apiRef.receiver.ref_tdc_a_pd.SetBitFieldValue(Hex(Not state))
+        apiRef.receiver.ref_tdc_a_pd.SetBitFieldValue(Hex(Convert.ToUInt16(Not state)))
 
     End Sub
 

@@ -8,7 +8,7 @@ Imports System.Windows.Threading
 ''' Holds the device's register array; SortRegisters reorders it in place by CompareRegAddrs.
 ''' </summary>
 Public Structure RegisterMap
-    Public Registers As Register()
+    Public Registers As StpRegister()
 
     Public Sub SortRegisters()
         Try

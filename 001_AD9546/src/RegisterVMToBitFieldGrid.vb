@@ -21,7 +21,7 @@ Public Class RegisterVMToBitFieldGrid
         Implements Generic.IComparer(Of BitSlice)
 
         Public Function Compare(ByVal x As BitSlice, ByVal y As BitSlice) As Integer Implements Generic.IComparer(Of BitSlice).Compare
-            Return x.Length < y.Length
+            Return x.Length.CompareTo(y.Length)
         End Function
 
     End Class
@@ -305,8 +305,8 @@ Public Class RegisterVMToBitFieldGrid
         Return False
     End Function
     ''' <summary>
-    ''' True when either end of an existing slice falls inside this slice's range. With this slice
-    ''' at [5:2], an existing [3:0] counts as used.
+    ''' True when an existing slice overlaps this slice's range. With this slice at [5:2], an
+    ''' existing [3:0] or [7:0] counts as used.
     ''' </summary>
     Private Function _SliceLocationUsed(ByVal slice As BitSlice, ByVal slices As IEnumerable(Of BitSlice)) As Boolean
         Dim highBit As Integer = slice.TargetBinding.Section.High
@@ -317,7 +317,7 @@ Public Class RegisterVMToBitFieldGrid
             Dim bsHigh As Integer = tBitSlice.TargetBinding.Section.High
             Dim bsLow As Integer = tBitSlice.TargetBinding.Section.Low
             'Test if the high OR low of either slices are the same
-            If (bsHigh <= highBit And bsHigh >= lowBit) Or (bsLow <= highBit And bsLow >= lowBit) Then
+            If (bsHigh <= highBit And bsHigh >= lowBit) Or (bsLow <= highBit And bsLow >= lowBit) Or (highBit <= bsHigh And highBit >= bsLow) Then
                 Return True
             End If
         Next

@@ -32,8 +32,8 @@ Public Class RegistersWindowViewModel : Inherits ViewModelBase
             Return _Registers
         End Get
         Private Set(value As System.ComponentModel.ICollectionView)
+            If Object.Equals(_Registers, value) Then Return
             _Registers = value
-            If _Registers.Equals(value) Then Return
             onPropertyChanged("Registers")
         End Set
     End Property
@@ -44,8 +44,8 @@ Public Class RegistersWindowViewModel : Inherits ViewModelBase
             Return _UpdatedRegisters
         End Get
         Private Set(value As System.ComponentModel.ICollectionView)
+            If Object.Equals(_UpdatedRegisters, value) Then Return
             _UpdatedRegisters = value
-            If _UpdatedRegisters.Equals(value) Then Return
             onPropertyChanged("UpdatedRegisters")
         End Set
     End Property
@@ -56,8 +56,8 @@ Public Class RegistersWindowViewModel : Inherits ViewModelBase
             Return _NonDefaultRegisters
         End Get
         Private Set(value As System.ComponentModel.ICollectionView)
+            If Object.Equals(_NonDefaultRegisters, value) Then Return
             _NonDefaultRegisters = value
-            If _NonDefaultRegisters.Equals(value) Then Return
             onPropertyChanged("NonDefaultRegisters")
         End Set
     End Property

@@ -218,7 +218,7 @@ Friend Class SerialCommViewModel : Implements INotifyPropertyChanged, IDataError
             If propertyName = "SelectedData" Then
                 ' Only SelectedData reports errors, using the validation view model's message for
                 ' its Data property. Every other property reports none.
-                Return _regDataValidationViewModel("Data")
+                Return _regDataValidationViewModel.Item("Data")
             Else
                 Return Nothing
             End If

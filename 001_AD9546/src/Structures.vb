@@ -1,13 +1,13 @@
 ''' <summary>
 ''' Holds the register number and value as strings, with the value in both hex and decimal form.
 ''' </summary>
-Public Structure Register
+Public Structure StpRegister
     Public RegisterNumberHex As String
     Public ValueHex As String
     Public ValueDec As String
 End Structure
 
-Public Structure Bitfield
+Public Structure StpBitfield
     Public BitfieldName As String
     Public ValueHex As String
 End Structure
@@ -44,7 +44,7 @@ Public Structure WizardInputStructure
 End Structure
 
 Public Structure WizardOutputStructure
-    Public Bitfields As Bitfield()
+    Public Bitfields As StpBitfield()
     Public Frequencies As String()
 End Structure
 

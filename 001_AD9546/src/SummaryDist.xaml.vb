@@ -33,9 +33,8 @@ Public Class SummaryDist
         Me.AllDisabled.SetBinding(Label.VisibilityProperty, binding)
     End Sub
     Private Sub InitializeOutputs()
-        For Each item As Object In Me.Container.Children
-            Me.Container.Children.Remove(item)
-        Next
+        Me.Container.Children.Clear()
+        _outputs.Clear()
         Me.Container.Children.Add(AllDisabled)
         Dim i As Integer = 0
         Dim CharList As New List(Of String)

@@ -266,7 +266,7 @@ Public Class SystemClockManager
     Public Sub SetFreqLimits()
 
         Dim limits = MainWindow.FreqLimits
-        Me.FreqMin = limits.min.dpll.dpd
+        Me.FreqMin = limits.min.sysclk.fin
         Me.FreqMax = limits.max.sysclk.fin
         Me.FinXtal = New Double() {limits.min.sysclk.xtal, limits.max.sysclk.xtal}
         Me.FinDirect = New Double() {limits.min.sysclk.fin, limits.max.sysclk.fin}

@@ -84,7 +84,7 @@ Public Class VirtualScratchpad
         entries.Add(entry)
     End Sub
 
-    Public Sub EntryInsert(index As UInteger, entry As Array)
+    Public Sub EntryInsert(index As UInteger, ParamArray entry() As Integer)
         ' An index equal to Length appends. A larger index throws ArgumentOutOfRangeException.
         entries.Insert(index, entry)
     End Sub

@@ -162,7 +162,7 @@ Public Class baseDividerFractional
         ' "12.5000" and is shown as "12.50". A value like "12.3450" has only one trailing zero and
         ' is left as is.
         If tempstr(tempstr.Length - 1) = "0" And tempstr(tempstr.Length - 2) = "0" Then
-            tempstr = tempstr.Trim("0") + "0"
+            tempstr = tempstr.TrimEnd("0"c) + "0"
         End If
 
         divEntry.Text = _symbol + tempstr

@@ -87,14 +87,15 @@ Public Class baseDividerPreUpDownBypass
     End Sub
 
     ''' <summary>
-    ''' The limit comes from _fmax(0), and assignments through this property are ignored.
+    ''' The limit is kept in _fmax(0) and used for the range check.
     ''' </summary>
     Public Overrides Property _fmaximum() As Double
         Get
             Return _fmax(0)
         End Get
         Set(ByVal val As Double)
-            'do nothing
+            _fmax(0) = val
+            MyBase._fmaximum = val
         End Set
     End Property
 

@@ -76,6 +76,7 @@ Public Class baseFec
         Else
             _markerfill = Brushes.Gray
         End If
+        _div.Stroke = _markerfill
 
     End Sub
 

@@ -5,7 +5,7 @@ Imports System.Windows.Controls, System.Windows.Media, System.Windows, System.Wi
 ''' it, and it adds to the shared error count on the main window.
 ''' </summary>
 Public Class basePara
-    Inherits System.Windows.Documents.Paragraph
+    Inherits System.Windows.Documents.Span
 
 #Region "Parameters"
     Protected _mw As MainWindow = MainWindow.mw
@@ -102,6 +102,16 @@ Public Class basePara
     End Sub
 
 #Region "Properties"
+
+    ''' <summary>
+    ''' Which limit this cell shows, as the table sets it: the stage (ParaType, e.g. "ref"), the
+    ''' quantity (ValueType), the end of the range (Status, "min" or "max") and the scaling of the
+    ''' shown value (MetricShift, e.g. "x2").
+    ''' </summary>
+    Public Property ParaType As String
+    Public Property ValueType As String
+    Public Property Status As String
+    Public Property MetricShift As String
 
     Public Property content As String
         Get

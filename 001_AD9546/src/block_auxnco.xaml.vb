@@ -133,6 +133,10 @@ Public Class block_auxnco
         MyBase.Frequency(_fin, index)
     End Sub
 
+    ''' <summary>
+    ''' The kind of NCO this block stands for, e.g. "Aux".
+    ''' </summary>
+    Public Property NCOType As String
     Public Property Expanded As Boolean
         Get
             Return _expanded

@@ -25,7 +25,7 @@ Public Class block_buffer_out
     End Sub
     ''' <summary>
     ''' Index 0 combines power bit fields 0 and 1; -1 reads bit field 0 alone; any other index reads
-    ''' that bit field alone. With _pdActiveLogic set, a set bit means powered down.
+    ''' that bit field alone. With _pdActiveLogic (_pdActiveLogic1 for index 1) set, a set bit means powered down.
     ''' </summary>
     Protected Overrides Function bitfield_to_power(Optional ByVal _i As Integer = 0) As Object
         If _i = 0 Then
@@ -46,7 +46,7 @@ Public Class block_buffer_out
                 b = CBool(GetBitfieldValueBuffer(_powerbf(_i)))
             End If
 
-            If _pdActiveLogic Then
+            If If(_i > 0, _pdActiveLogic1, _pdActiveLogic) Then
                 Return Not b
             Else
                 Return b

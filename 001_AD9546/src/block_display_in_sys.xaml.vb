@@ -23,7 +23,7 @@ Partial Public Class block_display_in_sys
             "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
     End Sub
 
-    Public Overrides Sub Frequency(_fin As Double, Optional index As UInt16 = 0)
+    Public Overrides Sub Frequency(_fin As Double, index As UInt16)
         ' The base update runs first, then the register bitfield is written.
         MyBase.Frequency(_fin, index)
         freq_to_bitfield(_fin, index)

@@ -66,6 +66,10 @@ Public Class block_display_managed
     End Property
 #End Region
     ''' <summary>
+    ''' The name of the input this display stands for, e.g. "IUTS".
+    ''' </summary>
+    Public Property DesignationLabel As String
+    ''' <summary>
     ''' Only Enter commits the typed text to the manager.
     ''' </summary>
     Protected Overrides Sub divVal_KeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles block.KeyDown

@@ -34,8 +34,6 @@ Public Class block_div_two
     ''' </summary>
     Protected Overridable Sub _toggledivide()
         Dim divval As Integer
-        Dim divdivider As Integer = 2
-        Dim divremainder As Integer
 
         If bitfield_to_divide() = 1 Then
             divval = 2
@@ -43,10 +41,8 @@ Public Class block_div_two
             divval = 1
         End If
 
-        ' The remainder of divval by 2 is written: 2 gives 0 and 1 gives 1. So the register gets 0
-        ' when the current divide is 1, otherwise 1.
-        Math.DivRem(divval, divdivider, divremainder)
-        divide_to_bitfield(divremainder)
+        ' The new divide is written; divide_to_bitfield applies any divide offset.
+        divide_to_bitfield(divval)
     End Sub
 
     Private Sub _click(sender As Object, e As RoutedEventArgs) Handles Me.MouseLeftButtonDown

@@ -31,6 +31,11 @@ Partial Public Class eeprom_reg_entry
     Protected _fillend As Point = New Point(0.5, 1)
 #End Region
 
+    ''' <summary>
+    ''' Label text of this entry ("Reg. Start" / "Reg. Stop"), set in frmEEPROM.xaml.
+    ''' </summary>
+    Public Property _caption As String
+
     Public Sub New()
         InitializeComponent()
         Me.HorizontalContentAlignment = System.Windows.HorizontalAlignment.Center

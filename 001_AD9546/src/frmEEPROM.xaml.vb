@@ -116,13 +116,13 @@ Public Class frmEEPROM
                     edtb._val = reg_val
                     scratchpad.Items.Add(edtb)
                     edtb._update_text()
-                    Return
+                    Continue For
                 ElseIf reg_val = &HFF Then
                     edtb._opcode = "End Programming Sequence"
                     edtb._val = reg_val
                     scratchpad.Items.Add(edtb)
                     edtb._update_text()
-                    Return
+                    Continue For
                 End If
             Else
                 edtb._length = reg_val
@@ -164,8 +164,8 @@ Public Class frmEEPROM
         ElseIf (rb_cond.IsChecked) Then
             edtb._type = 1
 
-            ' Example: combo index 14 gives &HBE.
-            edtb._val = CInt(&HB0 + condition.SelectedIndex)
+            ' Item "Set Condition 1" (index 0) gives &HB1, index 14 gives &HBF.
+            edtb._val = CInt(&HB1 + condition.SelectedIndex)
             edtb._update_opcode(edtb._val)
         End If
 
@@ -509,6 +509,7 @@ Public Class frmEEPROM
 
         Dim ventry As Array
         Dim entry_length As UInt32
+        Dim paused As Boolean = False
         ' Write enable is set once, then entries go into numbered sequence words until the block
         ' is full, a pause entry is written, or vScratch runs out. Each block is committed with
         ' nv_save and restarts at word 0. Write enable is cleared after the last save.
@@ -549,9 +550,9 @@ Public Class frmEEPROM
                         daddr += 1
                     Next
                     vaddr += 1
-                    'handle any possible messagebox commands, i.e. 0xFE
+                    'handle any possible messagebox commands, i.e. 0xFE (shown once this block is saved)
                     If (ventry(0) = &HFE) Then
-                        System.Windows.MessageBox.Show("Make desired device register changes before continuing. Press OK to Continue.", "EEPROM Save Paused...", MessageBoxButton.OK)
+                        paused = True
                         daddr = 0 'pause end-of-block, return to start of new block 
                         state = saveState.SAVE_TO_EEPROM
                     ElseIf vaddr < vScratch.Length Then
@@ -569,6 +570,10 @@ Public Class frmEEPROM
                     ' With an empty vScratch this still runs once, so an empty block is committed
                     ' before write enable is cleared.
                     DevCommWrapper.SetBitfield(apiBase.eeprom.nv_save.UniqueName, Hex(1))
+                    If paused Then
+                        System.Windows.MessageBox.Show("Make desired device register changes before continuing. Press OK to Continue.", "EEPROM Save Paused...", MessageBoxButton.OK)
+                        paused = False
+                    End If
                     daddr = 0 'pause end-of-block, return to start of new block 
                     If vaddr < vScratch.Length() Then 'More entries in scratchpad
                         state = saveState.GET_ENTRY

@@ -54,6 +54,10 @@ Partial Public Class frmWizardUpdated
         binding2.Converter = Resources("InvertBoolean")
         btnNext.SetBinding(UIElement.IsEnabledProperty, binding2)
 
+        ' One-shot timer that turns the flashing Load Results button solid (see btn_calc_Click).
+        AddHandler dt.Tick, AddressOf dispatcherTimer_Tick
+        dt.Interval = New TimeSpan(0, 0, 0, 6)
+
     End Sub
 
     Public Sub SetReferences(ByRef apiRef As Container, ByRef mgmt As ChipManager)
@@ -261,6 +265,9 @@ Partial Public Class frmWizardUpdated
 
         ' Enable the Load Results button
         btn_load.Visibility = Windows.Visibility.Visible
+        btn_load.BeginStoryboard(CType(MainWindow.mw.Resources("flashAnimation"), Storyboard))
+        btn_load.BeginStoryboard(CType(MainWindow.mw.Resources("flashAnimation_bb"), Storyboard))
+        dt.Start()
 
         My.Settings.Save()
 

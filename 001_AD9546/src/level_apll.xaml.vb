@@ -13,13 +13,13 @@ Public Class level_apll
         ' This call is required by the designer.
         InitializeComponent()
         RenderView()
-        pfd._linkedcontrolnets = New List(Of tcs.control.net_control) From {net_pfd, net_lf}
-        pfd._linkedcnets = New List(Of tcs.control.net_connector) From {control.net_io(0)}
-        pfd._linkeddisplays = New tcs.control.net_display() {pfd_freq0, pfd_freq1}
-        lf._linkedcnets = New List(Of tcs.control.net_connector) From {osc.net_io(0)}
-        osc._linkedgnets = New List(Of tcs.control.net_generic) From {net_osc0, net_osc1, net_osc2}
-        osc._linkedcnets = New List(Of tcs.control.net_connector) From {m.net_io(0), p.net_io(0)}
-        osc._linkeddisplays = New tcs.control.net_display() {osc_freq}
+        pfd._linkedcontrolnets = New List(Of net_control) From {net_pfd, net_lf}
+        pfd._linkedcnets = New List(Of net_connector) From {control.net_io(0)}
+        pfd._linkeddisplays = New net_display() {pfd_freq0, pfd_freq1}
+        lf._linkedcnets = New List(Of net_connector) From {osc.net_io(0)}
+        osc._linkedgnets = New List(Of net_generic) From {net_osc0, net_osc1, net_osc2}
+        osc._linkedcnets = New List(Of net_connector) From {m.net_io(0), p.net_io(0)}
+        osc._linkeddisplays = New net_display() {osc_freq}
         ' Add any initialization after the InitializeComponent() call.
         _linkedcnets = New List(Of Object) From {pfd.net_io(0), m.net_io(0), lf.net_io(0), osc.net_io(0), control.net_io(0), p.net_io(0)}
     End Sub
@@ -56,9 +56,9 @@ Public Class level_apll
         ' Channel must be set before this call because it selects which VCO limits apply.
         Dim f As Double = limits.min.apll.vco(Channel)
         Dim ff As Double = limits.max.apll.vco(Channel)
-        Dim b As List(Of tcs.control.baseBlock) = New List(Of tcs.control.baseBlock) From {osc}
-        For Each bb As tcs.control.baseBlock In b
-            For Each hh As tcs.control.net_generic In bb._linkedgnets
+        Dim b As List(Of baseBlock) = New List(Of baseBlock) From {osc}
+        For Each bb As baseBlock In b
+            For Each hh As net_generic In bb._linkedgnets
                 hh._fminimum = f
                 hh._fmaximum = ff
             Next
@@ -67,7 +67,7 @@ Public Class level_apll
         ' m get it as block limits.
         b.Add(p)
         b.Add(m)
-        For Each bb As tcs.control.baseBlock In b
+        For Each bb As baseBlock In b
             bb._fminimum = f
             bb._fmaximum = ff
         Next
@@ -76,9 +76,9 @@ Public Class level_apll
 
         f = limits.min.dist.fin
         ff = limits.max.dist.fin
-        b = New List(Of tcs.control.baseBlock) From {p}
-        For Each bb As tcs.control.baseBlock In b
-            For Each hh As tcs.control.net_generic In bb._linkedgnets
+        b = New List(Of baseBlock) From {p}
+        For Each bb As baseBlock In b
+            For Each hh As net_generic In bb._linkedgnets
                 hh._fminimum = f
                 hh._fmaximum = ff
             Next
@@ -86,33 +86,33 @@ Public Class level_apll
 
         f = limits.min.apll.pfd
         ff = limits.max.apll.pfd
-        b = New List(Of tcs.control.baseBlock) From {pfd, lf}
-        For Each c As tcs.control.baseBlock In b
+        b = New List(Of baseBlock) From {pfd, lf}
+        For Each c As baseBlock In b
             c._fminimum = f
             c._fmaximum = ff
         Next
         ' m joins only now, so the m block keeps the VCO limits set above while its linked nets
         ' and hops take the PFD range of its divided-down output.
         b.Add(m)
-        For Each bb As tcs.control.baseBlock In b
-            For Each hh As tcs.control.net_generic In bb._linkedgnets
+        For Each bb As baseBlock In b
+            For Each hh As net_generic In bb._linkedgnets
                 hh._fminimum = f
                 hh._fmaximum = ff
             Next
-            For Each hh As tcs.control.net_hop In bb._linked_hops
+            For Each hh As net_hop In bb._linked_hops
                 hh._fminimum = f
                 hh._fmaximum = ff
             Next
         Next
-        For Each nd As tcs.control.net_display In {pfd_freq0, pfd_freq1}
+        For Each nd As net_display In {pfd_freq0, pfd_freq1}
             nd._fminimum = f
             nd._fmaximum = ff
         Next
         f = limits.min.control
         ff = limits.max.control
         ' b still holds pfd, lf and m, so their control nets take the control range.
-        For Each bb As tcs.control.baseBlock In b
-            For Each hh As tcs.control.net_control In bb._linkedcontrolnets
+        For Each bb As baseBlock In b
+            For Each hh As net_control In bb._linkedcontrolnets
                 hh._fminimum = f
                 hh._fmaximum = ff
             Next

@@ -92,6 +92,10 @@ Partial Public Class level_auxrefChannel
         Me.pin._pinLabel = _pinNumbers.Item(index)
     End Sub
 
+    ''' <summary>
+    ''' The position of this channel within its source level, as the layout gives it.
+    ''' </summary>
+    Public Property ChannelIndex As UShort
     Public Property AuxRefIndex() As UShort
         Get
             Return Me._auxrefIndex

@@ -46,12 +46,12 @@ Partial Public Class level_auxref_sources
         Next
         For Each src In Sources
             If src.AuxRefIndex >= Globals.NumAuxRefs Then
-                src.Visibility = Windows.Visibility.Collapsed
+                src.Visibility = System.Windows.Visibility.Collapsed
             End If
         Next
         For i = 0 To Summaries.Count - 1
             If i >= Globals.NumAuxRefs Then
-                Summaries(i).Visibility = Windows.Visibility.Collapsed
+                Summaries(i).Visibility = System.Windows.Visibility.Collapsed
             End If
         Next
         If Manager.HasDigitalRefs Then

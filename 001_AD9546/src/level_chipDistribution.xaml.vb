@@ -60,6 +60,10 @@ Public Class level_refChannel
     End Sub
 
 
+    ''' <summary>
+    ''' The position of this channel within its source level, as the layout gives it.
+    ''' </summary>
+    Public Property ChannelIndex As UShort
     Public Property IsSecondary As Boolean
         Get
             Return _secondary

@@ -4,6 +4,7 @@ Public Class level_dpll_cascade_ref
 
     Sub New()
         InitializeComponent()
+        RenderView()
 
         divide._linkeddisplays.Add(input_freq)
         divide._linkedgnets.Add(net_out)

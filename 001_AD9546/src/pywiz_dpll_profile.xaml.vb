@@ -30,6 +30,7 @@ Partial Public Class pywiz_dpll_profile
     Private _sourceItems As ListCollectionView
     Private _feedbackIntItems As ICollectionView
     Private _feedbackExtItems As ICollectionView
+    Private _tagModeItems As New ObjectModel.ObservableCollection(Of KeyValuePair(Of UShort, String))
 
     ''' <summary>
     ''' Each of these is replaced by a named parameter in InitInputParams. input_test keeps this
@@ -317,6 +318,13 @@ Partial Public Class pywiz_dpll_profile
         _feedbackExtItems = CollectionViewSource.GetDefaultView(items)
         Me.NotifyPropertyChanged("ExternalFeedbackSourcesList")
 
+        ' Tag modes for the tag mode box, from the profile's tag mode field.
+        sources = _apiRef.channel(Channel).profile(Index).tag_mode.BitField.UISettings
+        For Each uiItem As DortaTor.Memory.BitFields.EnumUISettingsItem In sources.Items
+            _tagModeItems.Add(New KeyValuePair(Of UShort, String)(uiItem.Value, uiItem.DisplayName))
+        Next uiItem
+        Me.NotifyPropertyChanged("TagModesList")
+
         MyBase.InitCollections()
 
     End Sub
@@ -597,6 +605,12 @@ Partial Public Class pywiz_dpll_profile
     ReadOnly Property ExternalFeedbackSourcesList As ICollectionView
         Get
             Return _feedbackExtItems
+        End Get
+    End Property
+
+    ReadOnly Property TagModesList As ObjectModel.ObservableCollection(Of KeyValuePair(Of UShort, String))
+        Get
+            Return _tagModeItems
         End Get
     End Property
 

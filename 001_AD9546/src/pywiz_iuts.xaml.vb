@@ -86,7 +86,7 @@ Partial Public Class pywiz_iuts
         Set(value As Boolean)
             input_enable.Value = _bool2intDict(value)
             UpdateWizInputParam(input_enable)
-            TopRef.NotifyPropertyChanged(Name & "Enable")
+            TopRef.NotifyPropertyChanged(Name.ToUpper() & "Enable")
         End Set
     End Property
 

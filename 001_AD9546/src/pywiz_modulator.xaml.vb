@@ -8,7 +8,7 @@ Partial Public Class pywiz_modulator
     Public Sub New()
         InitializeComponent()
         ' Read once here, so later Globals changes do not affect which params are registered.
-        IsTdcLegacy = Globals.IsTdcLegacy()
+        IsTdcLegacy = Globals.IsTdcLegacy
         _children.Add(InputFrequency.Name, InputFrequency)
     End Sub
 

@@ -69,7 +69,7 @@ Class pywiz_output
         _output_params.Add(_paramRef.Method, _paramRef)
         pdParam = _paramRef
 
-        Dim _regRef As DORMELIA.Evaluation.BitFieldContainer
+        Dim _regRef As BitFieldContainer
         ' Index 0 maps to clk2_en_a and 1 to clk2_en_b. Any other index, including values above 2,
         ' maps to clk2_en_c.
         If _index = 0 Then

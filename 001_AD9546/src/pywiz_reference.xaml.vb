@@ -166,6 +166,14 @@ Partial Public Class pywiz_reference
         UpdateWizInputParam(input_setPoint)
     End Sub
 
+    ''' <summary>
+    ''' Receiver mode values: 0 leaves the differential receiver off (single-ended), which frees the
+    ''' paired secondary reference.
+    ''' </summary>
+    Public Enum ModeEnum As UShort
+        Receiver_Disable = 0
+    End Enum
+
     Public Delegate Sub ModeChangedEventHandler(Mode As UShort)
     Public Event ModeChanged As ModeChangedEventHandler
 

@@ -232,7 +232,7 @@ Public Class pywiz_top
 
     Public Sub Reset()
         Dim prod_name As String = PRODUCT_NAME.ToLower()
-        UpdateDisallowError("Reset('" + prod_name + "')")
+        UpdateDisallowError("Reset('" + prod_name + "')", "")
     End Sub
 
     Public Sub ExportJson(ByRef writer As JsonWriter)

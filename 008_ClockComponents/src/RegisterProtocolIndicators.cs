@@ -6,6 +6,7 @@ namespace Clock.Components
     public enum RegisterProtocolIndicators
     {
         Spi,
-        I2C
+        I2C,
+        UNKNOWN
     }
 }

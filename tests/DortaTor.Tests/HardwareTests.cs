@@ -17,6 +17,7 @@ using Xunit;
 namespace DortaTor.Tests
 {
     /// <summary>Through the peripheral manager to the simulated evaluation board (stubs/adiclockeval).</summary>
+    [Collection("Board")]
     public class HardwareTests
     {
         private static IPeripheralHardware ConnectBoard()

@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Interactivity;
+using TriggerBase = System.Windows.Interactivity.TriggerBase;
+using TriggerCollection = System.Windows.Interactivity.TriggerCollection;
 
 namespace DortaTor.Memory.Wpf.Interactivity
 {

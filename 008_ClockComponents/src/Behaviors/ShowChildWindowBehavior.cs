@@ -30,6 +30,11 @@ namespace Clock.Components.Behaviors
         /// </summary>
         public static DependencyProperty ContextParameterProperty;
 
+        /// <summary>
+        /// Style applied to each window this behavior creates.
+        /// </summary>
+        public static DependencyProperty WindowStyleProperty;
+
         #endregion
 
         #region Constructors
@@ -39,6 +44,7 @@ namespace Clock.Components.Behaviors
             WindowTypeProperty = DependencyProperty.Register("WindowType", typeof(Type), typeof(ShowChildWindowBehavior), new PropertyMetadata(typeof(Window)));
             ViewModelProviderProperty = DependencyProperty.Register("ViewModelProvider", typeof(IViewModelProvider), typeof(ShowChildWindowBehavior), new PropertyMetadata(null, _ViewModelProviderChanged));
             ContextParameterProperty = DependencyProperty.Register("ContextParameter", typeof(object), typeof(ShowChildWindowBehavior), new PropertyMetadata(null));
+            WindowStyleProperty = DependencyProperty.Register("WindowStyle", typeof(Style), typeof(ShowChildWindowBehavior), new PropertyMetadata(null));
         }
 
         #endregion
@@ -61,6 +67,12 @@ namespace Clock.Components.Behaviors
         {
             get { return GetValue(ContextParameterProperty); }
             set { SetValue(ContextParameterProperty, value); }
+        }
+
+        public Style WindowStyle
+        {
+            get { return (Style)GetValue(WindowStyleProperty); }
+            set { SetValue(WindowStyleProperty, value); }
         }
 
         /// <summary>
@@ -173,6 +185,7 @@ namespace Clock.Components.Behaviors
                 {
                     windowAlreadyOpen = true;
                     ChildWindow = window;
+                    ChildWindow.Closed += _ChildWindow_Closed;
                     break;
                 }
             }
@@ -188,6 +201,7 @@ namespace Clock.Components.Behaviors
                 ChildWindow.DataContext = viewModel;
                 ChildWindow.Closed += _ChildWindow_Closed;
                 ChildWindow.WindowStartupLocation = WindowStartupLocation.CenterScreen;
+                ChildWindow.Style = WindowStyle ?? ChildWindow.Style;
 
                 ChildWindow.Show();
             }

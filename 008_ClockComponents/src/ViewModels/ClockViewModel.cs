@@ -24,7 +24,6 @@ using DortaTor.Memory.Enumerables;
 using DortaTor.Memory.Maps;
 using DortaTor.Memory.Wpf.Events;
 using DortaTor.Memory.Wpf.ViewModels;
-using DortaTor.Memory.Wpf.Views.Windows;
 using Clock.Components.Commands;
 
 namespace Clock.Components.ViewModels
@@ -515,7 +514,7 @@ namespace Clock.Components.ViewModels
         {
             get
             {
-                return GroupViewModel.Documentation.DisplayName;
+                return GroupViewModel.DisplayName;
             }
         }
 
@@ -688,6 +687,7 @@ public class PeripheralManagerViewModel : ToolWindowViewModel
                 _Update_SelectedHardware_ID();
                 OnSelectedHardwareChanged(new EventArgs());
                 RaisePropertyChanged("SelectedHardware");
+                RaisePropertyChanged("Status");
             }
         }
     }
@@ -764,7 +764,23 @@ public class PeripheralManagerViewModel : ToolWindowViewModel
                 _isSelectedHardwareConnected = value;
                 OnIsSelectedHardwareConnectedChanged(new EventArgs());
                 this.RaisePropertyChanged("IsSelectedHardwareConnected");
+                this.RaisePropertyChanged("Status");
             }
+        }
+    }
+
+    /// <summary>
+    /// Connection status text of the selected hardware, shown in the main window's status bar.
+    /// </summary>
+    public string Status
+    {
+        get
+        {
+            if (SelectedHardware == null)
+            {
+                return "No Hardware";
+            }
+            return IsSelectedHardwareConnected ? "Connected" : "Disconnected";
         }
     }
     #endregion
@@ -868,7 +884,7 @@ public class PeripheralManagerViewModel : ToolWindowViewModel
                 // This commits the current pick as the active hardware. Events fire only if its
                 // UniqueID differs from the previous one.
                 SelectedHardware = SelectedPeripheral.Hardware;
-                _selectedPeripheralID = SelectedHardware.SerialNumber;
+                _selectedPeripheralID = GetHardwareID(SelectedHardware);
             }
             else
             {

@@ -42,9 +42,9 @@ namespace Clock.Components.ViewModels
 
             set
             {
-                // Every assigned value is rebuilt as an 8-bit vector before comparing, so
-                // HardwareData always holds 8 bits whatever length was passed in.
-                BitVector val = new BitVector(8, value);
+                // Every assigned value is rebuilt at the register's length before comparing, so
+                // HardwareData always matches the register whatever length was passed in.
+                BitVector val = new BitVector(Length, value);
                 // Assigning an equal value does nothing, so no change notification is raised and
                 // IsDataEqual is not re-evaluated.
                 if (!val.Equals(this._hardwareData))

@@ -2,7 +2,7 @@ Option Strict On
 
 Namespace Clock
     Public Class ClockBitFieldIOWatcher
-        Implements Memory.BitField.IBitFieldIOWatcher
+        Implements Global.DORMELIA.Evaluation.Memory.BitField.IBitFieldIOWatcher
 
 
         ''' <summary>
@@ -49,7 +49,7 @@ Namespace Clock
         ''' <summary>
         ''' The Bit Field being watched for input/output
         ''' </summary>
-        Public Property BitField As DortaTor.Memory.BitField Implements Memory.BitField.IBitFieldIOWatcher.BitField
+        Public Property BitField As DortaTor.Memory.BitField Implements Global.DORMELIA.Evaluation.Memory.BitField.IBitFieldIOWatcher.BitField
             Get
                 ' The setter ignores its value, so the watched bit field stays the one given to
                 ' the constructor.
@@ -63,12 +63,12 @@ Namespace Clock
         ''' <summary>
         ''' Event raised when the watched Bit Field is Read
         ''' </summary>
-        Public Event Read As EventHandler Implements Memory.BitField.IBitFieldIOWatcher.Read
+        Public Event Read As EventHandler Implements Global.DORMELIA.Evaluation.Memory.BitField.IBitFieldIOWatcher.Read
 
         ''' <summary>
         ''' Event raised when the watched Bit Field is Written.  This event is called after the Bit Field has been changed in the software object
         ''' </summary>
-        Public Event Write As EventHandler Implements Memory.BitField.IBitFieldIOWatcher.Write
+        Public Event Write As EventHandler Implements Global.DORMELIA.Evaluation.Memory.BitField.IBitFieldIOWatcher.Write
 
         Protected Event Writing As EventHandler
         Protected Event Reading As EventHandler

@@ -114,7 +114,7 @@ Namespace Clock
 
         End Function
 
-        Public Function TestSerialCommuncation() As Boolean Implements IClockDevice.TestSerialCommuncation
+        Public Function TestSerialCommunication() As Boolean Implements IClockDevice.TestSerialCommunication
 
             Return _SerialBusTester.VerifyCommunication
 

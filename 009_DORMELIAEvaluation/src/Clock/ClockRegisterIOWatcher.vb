@@ -2,7 +2,7 @@ Option Strict On
 
 Namespace Clock
     Public Class ClockRegisterIOWatcher
-        Implements Memory.Register.IRegisterIOWatcher
+        Implements Global.DORMELIA.Evaluation.Memory.Register.IRegisterIOWatcher
 
 
 
@@ -33,7 +33,7 @@ Namespace Clock
         ''' <summary>
         ''' The Register being watched for input/output
         ''' </summary>
-        Public Property Register As DortaTor.Memory.Register Implements Memory.Register.IRegisterIOWatcher.Register
+        Public Property Register As DortaTor.Memory.Register Implements Global.DORMELIA.Evaluation.Memory.Register.IRegisterIOWatcher.Register
             Get
                 Return _register
             End Get
@@ -47,12 +47,12 @@ Namespace Clock
         ''' <summary>
         ''' Event raised when the watched Register is Read
         ''' </summary>
-        Public Event Read As EventHandler Implements Memory.Register.IRegisterIOWatcher.Read
+        Public Event Read As EventHandler Implements Global.DORMELIA.Evaluation.Memory.Register.IRegisterIOWatcher.Read
 
         ''' <summary>
         ''' Event raised when the watched Register is Written.  This event is called after the Register has been changed in the software object
         ''' </summary>
-        Public Event Write As EventHandler Implements Memory.Register.IRegisterIOWatcher.Write
+        Public Event Write As EventHandler Implements Global.DORMELIA.Evaluation.Memory.Register.IRegisterIOWatcher.Write
 
         Protected Event Writing As EventHandler
         Protected Event Reading As EventHandler

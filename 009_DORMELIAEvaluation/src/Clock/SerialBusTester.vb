@@ -352,7 +352,7 @@ Namespace Clock
 
             ' Restore the original settings
             _cvm.ActiveRegisterProtocol = originalProtocol
-            _cvm.I2CProtocol.Settings.I2CSpeed = originalSpeed
+            _cvm.I2CProtocol.SetSpeed(originalSpeed)
 
             ' Results keep the input order, and a duplicated input address that answers appears
             ' twice.
@@ -439,14 +439,10 @@ Namespace Clock
                     ' Mirror the configuration nibbles
                     Dim spiConfig As New BitVector(_cvm.GetRegister(0).Data)
 
-                    ' Each nibble is made the bit reverse of the other, so the byte reads the same
-                    ' MSB-first or LSB-first. For example, an upper nibble of 0001 gives 0x18,
+                    ' The lower nibble is made the bit reverse of the upper one, so the byte reads the
+                    ' same MSB-first or LSB-first. For example, an upper nibble of 0001 gives 0x18,
                     ' which is 00011000 in both bit orders.
-                    If spiConfig(7, 4) <> CType(0, BitVector) Then
-                        spiConfig(3, 0) = spiConfig(7, 4).Reverse()
-                    Else
-                        spiConfig(7, 4) = spiConfig(3, 0).Reverse()
-                    End If
+                    spiConfig(3, 0) = spiConfig(7, 4).Reverse()
 
                     ' This write goes to address 0, whichever register the constructor found for
                     ' the HSC SPI bitfields.

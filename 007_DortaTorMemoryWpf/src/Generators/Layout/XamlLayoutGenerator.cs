@@ -101,9 +101,8 @@ namespace DortaTor.Memory.Wpf.Generators.Layout
         [SuppressMessage("Microsoft.Globalization", "CA1308:NormalizeStringsToUppercase", Justification = "Lower case strings are intentional")]
         public void UpdateOrientation(string value)
         {
-            // Only the exact lowercase "horizontal" gives Horizontal; any other text, including
-            // "Horizontal" and null, gives Vertical.
-            Orientation = (value == "horizontal") 
+            // "horizontal" in any casing gives Horizontal; any other text, and null, gives Vertical.
+            Orientation = (value?.ToLowerInvariant() == "horizontal") 
                 ? Orientation.Horizontal 
                 : Orientation.Vertical;
         }

@@ -20,9 +20,8 @@ Public Class DORMELIARegisterVMToGrid
     Private Class SliceLengthComparer
         Implements IComparer(Of BitSlice)
         Public Function Compare(x As BitSlice, y As BitSlice) As Integer Implements IComparer(Of BitSlice).Compare
-            ' CInt of a Boolean gives -1 for True and 0 for False, so the result is -1 when x is
-            ' shorter and 0 otherwise.
-            Return CInt(x.Length < y.Length)
+            ' Shorter slices sort first.
+            Return x.Length.CompareTo(y.Length)
         End Function
     End Class
 
