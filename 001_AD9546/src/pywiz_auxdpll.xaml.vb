@@ -28,9 +28,12 @@ Public Class pywiz_auxdpll
         ' registered. Legacy uses a single Source, otherwise Primary and Secondary.
         If Me.IsLegacy = True Then
             _children.Add(Me.Source.Name, Me.Source)
+            Me.Primary.Visibility = Windows.Visibility.Collapsed
+            Me.Secondary.Visibility = Windows.Visibility.Collapsed
         Else
             _children.Add(Me.Primary.Name, Me.Primary)
             _children.Add(Me.Secondary.Name, Me.Secondary)
+            Me.Source.Visibility = Windows.Visibility.Collapsed
         End If
 
         _children.Add(Me.InputBandwidth.Name, Me.InputBandwidth)
