@@ -1505,6 +1505,7 @@ Public Class MainWindow
     ''' </summary>
     Private Sub mnuEnableAutoIOU_Checked_Changed(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles mnuEnableAutoIOU.Checked, mnuEnableAutoIOU.Unchecked
         My.Settings.autoupdate = mnuEnableAutoIOU.IsChecked
+        My.Settings.Save()
         DevCommWrapper._update = My.Settings.autoupdate
         ClkViewModel.Controller.IsAutoIOUpdateEnabled = My.Settings.autoupdate
     End Sub
