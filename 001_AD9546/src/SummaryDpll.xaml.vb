@@ -40,6 +40,8 @@ Public Class SummaryDpll
         Bind.Mode = Data.BindingMode.OneWay
         phase_locked.SetBinding(Primitives.ToggleButton.IsCheckedProperty, Bind)
 
+        ' The active profile's name, as level_dpll shows it.
+        active_profile.SetBinding(TextBlock.TextProperty, New Data.Binding("ActiveProfileDisplay") With {.Source = Manager, .Mode = Data.BindingMode.OneWay})
     End Sub
 
 

@@ -87,7 +87,7 @@ Public Class baseDividerPreUpDownBypass
     End Sub
 
     ''' <summary>
-    ''' The limit is kept in _fmax(0) and used for the range check.
+    ''' The limit is kept in _fmax(0) and in the base's ar, which the range check reads.
     ''' </summary>
     Public Overrides Property _fmaximum() As Double
         Get

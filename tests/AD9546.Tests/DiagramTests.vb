@@ -1,0 +1,114 @@
+Imports System.IO
+Imports System.Reflection
+Imports System.Runtime.CompilerServices
+Imports Clock.Components.ViewModels
+Imports Xunit
+
+''' <summary>
+''' 001 block diagram: the frequencies its blocks show come from the managers (MainWindow hands each
+''' level its manager). The containers are bound by hand to a small map, as in WizardTests.
+''' </summary>
+Public Class DiagramTests
+
+    Private Shared ReadOnly Widths As New Dictionary(Of String, Integer) From {
+        {"pd_reg", 1}, {"calibrate_reg", 1}, {"all_calibrate_reg", 1}, {"fbdiv_ratio", 8}, {"apll_ld", 1},
+        {"ftw", 48}, {"inactive_profile_index", 3}, {"dpll0_active_profile", 6}, {"dpll_pld", 1}, {"dpll_fld", 1},
+        {"dpll_freerun", 1}, {"dpll_holdover", 1}, {"dpll_switching", 1}, {"dpll_active", 1}, {"dpll_htw_status", 1},
+        {"dpll_htw", 8}, {"fbdiv_sync_edge", 1}, {"divide", 8}, {"half_divide", 1}, {"dist_ctrl_drv_a_pd", 1}}
+
+    ''' <summary>Each field in 8-bit registers of its own, from address 0x100 on.</summary>
+    Private Shared Function MapXml() As XElement
+        Dim m = <module acronym="T"><module-data/></module>
+        Dim addr = &H100
+        For Each f In Widths
+            m.Element("module-data").Add(
+                <field acronym=<%= f.Key %> bitfieldType="HW" visibility="Public"><width><%= f.Value %></width>
+                    <enum format="x" default="0"/><access mode="RW"/><UISettings uiFormat="RANGE" dataFormat="UNSIGNED"><toolTip/></UISettings></field>)
+            For b = 0 To f.Value - 1 Step 8
+                m.Element("module-data").Add(
+                    <register acronym=<%= "r" & Hex(addr) %>><address><%= "0x" & Hex(addr) %></address><width>8</width>
+                        <fieldPointer mappedToBitfield=<%= f.Key %>><width><%= Math.Min(8, f.Value - b) %></width>
+                            <regStartOffset>0</regStartOffset><bitStartOffset><%= b %></bitStartOffset></fieldPointer></register>)
+                addr += 1
+            Next
+        Next
+        Return m
+    End Function
+
+    Private Class TestClockViewModel
+        Inherits ClockViewModel
+        Public Sub New()
+            MyBase.New("AD9546", New MemoryStream(Text.Encoding.UTF8.GetBytes(MapXml().ToString())), Nothing, New Integer() {}, "pd_reg")
+        End Sub
+    End Class
+
+    Private ReadOnly vm As New TestClockViewModel()
+    Private ReadOnly top As AD9546.Container = Blank(Of AD9546.Container)()
+
+    Private Shared Function Blank(Of T)() As T
+        Return CType(RuntimeHelpers.GetUninitializedObject(GetType(T)), T)
+    End Function
+
+    Private Shared Sub SetField(obj As Object, type As Type, name As String, value As Object)
+        type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(obj, value)
+    End Sub
+
+    ''' <summary>A node whose named bit-field members are bound to the map's fields of the same name.</summary>
+    Private Function Node(Of T)(ParamArray names As String()) As T
+        Dim n = Blank(Of T)()
+        For Each name In names
+            Dim c = Blank(Of AD9546.BitFieldContainer)()
+            For Each f In New (String, Object)() {("_clkVm", vm), ("_bitfield", vm.GetBitField(name)), ("_exists", True), ("_apiname", name), ("_parent", top)}
+                SetField(c, GetType(AD9546.BitFieldContainer), f.Item1, f.Item2)
+            Next
+            SetField(n, GetType(T), name, c)
+        Next
+        Return n
+    End Function
+
+    Private Sub Data(name As String, value As ULong)
+        vm.GetBitField(name).Data = DortaTor.Common.BitVector.Parse(Hex(value), 16, Widths(name))
+    End Sub
+
+    <Fact>
+    Public Sub AChannelsOutputFrequencyFollowsTheDpllNcoTheApllVcoAndTheOutputDivider()
+        SetField(top, GetType(AD9546.hierarchyContainer), "_isTop", True)
+        Dim divider = Node(Of AD9546.channel_distribution_dividerContainer)("divide", "half_divide", "dist_ctrl_drv_a_pd")
+        Dim ch = Node(Of AD9546.channelContainer)("pd_reg", "calibrate_reg")
+        ch.dpll = Node(Of AD9546.channel_dpllContainer)("ftw", "inactive_profile_index", "dpll0_active_profile")
+        ch.apll = Node(Of AD9546.channel_apllContainer)("fbdiv_ratio")
+        ch.status = Node(Of AD9546.channel_statusContainer)("apll_ld", "dpll_pld", "dpll_fld", "dpll_freerun", "dpll_holdover",
+                                                          "dpll_switching", "dpll_active", "dpll_htw_status", "dpll_htw")
+        ch.distribution = Node(Of AD9546.channel_distributionContainer)("fbdiv_sync_edge")
+        ch._profile = {}
+        Dim noDriver = Blank(Of AD9546.channel_distribution_dividerContainer)()
+        noDriver.dist_ctrl_drv_a_pd = Blank(Of AD9546.BitFieldContainer)()
+        ch.distribution._divider = {noDriver, noDriver, noDriver, noDriver, noDriver, noDriver}
+        Dim chip = Node(Of AD9546.Container)("all_calibrate_reg")
+        Dim mgr As New AD9546.ChannelManager(ch, chip)
+
+        ' The output's manager as its constructor builds it, less the frequency limits it reads from
+        ' the main window (WPF); ChannelManager adds it where the driver exists.
+        Dim out = Blank(Of AD9546.DistributionChannelManager)()
+        GetType(AD9546.BaseManager).GetConstructor(Type.EmptyTypes).Invoke(out, Nothing)
+        SetField(out, GetType(AD9546.DistributionChannelManager), "channelRef", ch)
+        SetField(out, GetType(AD9546.DistributionChannelManager), "divRef", divider)
+        For Each setup In {"ConfigureEventDictionary", "InitializeEvents"}
+            GetType(AD9546.DistributionChannelManager).GetMethod(setup, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(out, Nothing)
+        Next
+        mgr.DistChannels.Add(out)
+
+        ' DPLL divide 2^48 / FTW = 16, APLL feedback divide 20, output divide 12.5.
+        Data("ftw", 1UL << 44)
+        Data("fbdiv_ratio", 20)
+        Data("divide", 12)
+        Data("half_divide", 1)
+        mgr.SyncValues()
+        out.SyncValues()
+        mgr.Dpll.UserFreq = 2400   ' the system clock VCO, in MHz (ChipManager.SystemClockVcoChanged)
+
+        Assert.Equal(150.0, mgr.Apll.PfdFrequency)
+        Assert.Equal(3000.0, mgr.Apll.VcoFrequency)
+        Assert.Equal(120.0, out.OutputFrequency)   ' 3000 / 2 / 12.5
+    End Sub
+End Class
