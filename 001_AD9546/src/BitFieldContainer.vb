@@ -74,11 +74,11 @@ Public Class BitFieldContainer
 
     End Sub
     Public Sub SyncBuffered2Value()
-        _bufferedValue = _bitfield.Data.ToString
+        _bufferedValue = CULng(_bitfield.Data).ToString
     End Sub
 
     Public Sub SyncBuffered2Default()
-        _bufferedValue = _bitfield.Implementation.DefaultData.ToString
+        _bufferedValue = CULng(_bitfield.Implementation.DefaultData).ToString
     End Sub
 
     Public Sub SetBitFieldData(ByVal HexValue As String)

@@ -18,7 +18,7 @@ Partial Public Class DebugWindow
         InitializeComponent()
 
         ' The XAML places a sample item directly in Pins, and WPF will not let ItemsSource be used
-        ' while Items holds entries, so clear it before the DataContexts below make the PinList
+        ' while Items holds entries, so clear it before the DataContexts below make the PinGroups
         ' binding take effect.
         If Pins.HasItems Then Pins.Items.Clear()
 

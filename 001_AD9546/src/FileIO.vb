@@ -6,7 +6,7 @@ Imports Newtonsoft
 Public Class FileIO
 
     ''' <summary>
-    ''' Reads a setup file line by line into the structure, My.Settings and MainWindow fields.
+    ''' Reads a setup file line by line into the structure, My.Settings and the ref and sysclk managers' frequencies.
     ''' Returns False on any failure, without undoing changes already made.
     ''' </summary>
     Public Function ParseSTPFile(ByVal FilePath As String, ByRef ThisSTPStructure As STPStructure, ByRef ThisWizardInputStructure As WizardInputStructure) As Boolean
@@ -155,30 +155,30 @@ Public Class FileIO
                                 ' used and leaves the setting unchanged.
                                 If ThisSTPStructure.legacy = True Then
                                     If values(1) <> "-1" Then
-                                        MainWindow.mw.frefa = Convert.ToDouble(values(1)) * Hz_to_MHz
+                                        MainWindow.mw.chipMgmt.InputSources.Refs(0).UserFreq = Convert.ToDouble(values(1)) * Hz_to_MHz
                                         My.Settings.RefA = values(1)
 
                                     End If
 
                                     If values(2) <> "-1" Then
-                                        MainWindow.mw.frefb = Convert.ToDouble(values(2)) * Hz_to_MHz
+                                        MainWindow.mw.chipMgmt.InputSources.Refs(1).UserFreq = Convert.ToDouble(values(2)) * Hz_to_MHz
                                         My.Settings.RefB = values(2)
 
                                     End If
 
                                     If values(3) <> "-1" Then
-                                        MainWindow.mw.frefc = Convert.ToDouble(values(3)) * Hz_to_MHz
+                                        MainWindow.mw.chipMgmt.InputSources.Refs(2).UserFreq = Convert.ToDouble(values(3)) * Hz_to_MHz
                                         My.Settings.RefC = values(3)
 
                                     End If
 
                                     If values(4) <> "-1" Then
-                                        MainWindow.mw.frefd = Convert.ToDouble(values(4)) * Hz_to_MHz
+                                        MainWindow.mw.chipMgmt.InputSources.Refs(3).UserFreq = Convert.ToDouble(values(4)) * Hz_to_MHz
                                         My.Settings.RefD = values(4)
 
                                     End If
 
-                                    MainWindow.mw.fsysin = Convert.ToDouble(values(0)) * Hz_to_MHz
+                                    MainWindow.mw.chipMgmt.SystemClock.UserFreq = Convert.ToDouble(values(0)) * Hz_to_MHz
                                     ' RefA to RefD keep the text from the file, but the system
                                     ' clock setting is stored already scaled by Hz_to_MHz.
                                     My.Settings.sysclk = Convert.ToString(Convert.ToDouble(values(0)) * Hz_to_MHz)
@@ -200,11 +200,11 @@ Public Class FileIO
 
 
                                 Else
-                                    MainWindow.mw.frefa = Convert.ToDouble(values(0)) * Hz_to_MHz
-                                    MainWindow.mw.frefb = Convert.ToDouble(values(1)) * Hz_to_MHz
-                                    MainWindow.mw.frefc = Convert.ToDouble(values(2)) * Hz_to_MHz
-                                    MainWindow.mw.frefd = Convert.ToDouble(values(3)) * Hz_to_MHz
-                                    MainWindow.mw.fsysin = Convert.ToDouble(values(4)) * Hz_to_MHz
+                                    MainWindow.mw.chipMgmt.InputSources.Refs(0).UserFreq = Convert.ToDouble(values(0)) * Hz_to_MHz
+                                    MainWindow.mw.chipMgmt.InputSources.Refs(1).UserFreq = Convert.ToDouble(values(1)) * Hz_to_MHz
+                                    MainWindow.mw.chipMgmt.InputSources.Refs(2).UserFreq = Convert.ToDouble(values(2)) * Hz_to_MHz
+                                    MainWindow.mw.chipMgmt.InputSources.Refs(3).UserFreq = Convert.ToDouble(values(3)) * Hz_to_MHz
+                                    MainWindow.mw.chipMgmt.SystemClock.UserFreq = Convert.ToDouble(values(4)) * Hz_to_MHz
                                 End If
 
 
@@ -544,11 +544,11 @@ Public Class FileIO
 
                 filecontents &= vbCrLf & "<frequencies>" & vbCrLf
                 ' Saved in Hz; ParseSTPFile multiplies by Hz_to_MHz on load.
-                filecontents &= Convert.ToString(MainWindow.mw.refa._frequency(0) * MHz_to_Hz) & ";" &
-                                Convert.ToString(MainWindow.mw.refb._frequency(0) * MHz_to_Hz) & ";" &
-                                Convert.ToString(MainWindow.mw.refc._frequency(0) * MHz_to_Hz) & ";" &
-                                Convert.ToString(MainWindow.mw.refd._frequency(0) * MHz_to_Hz) & ";" &
-                                Convert.ToString(MainWindow.mw.sysin._frequency(0) * MHz_to_Hz)
+                filecontents &= Convert.ToString(MainWindow.mw.chipMgmt.InputSources.Refs(0).Freq * MHz_to_Hz) & ";" &
+                                Convert.ToString(MainWindow.mw.chipMgmt.InputSources.Refs(1).Freq * MHz_to_Hz) & ";" &
+                                Convert.ToString(MainWindow.mw.chipMgmt.InputSources.Refs(2).Freq * MHz_to_Hz) & ";" &
+                                Convert.ToString(MainWindow.mw.chipMgmt.InputSources.Refs(3).Freq * MHz_to_Hz) & ";" &
+                                Convert.ToString(MainWindow.mw.chipMgmt.SystemClock.Freq * MHz_to_Hz)
                 filecontents &= vbCrLf & "</frequencies>" & vbCrLf
 
                 filecontents &= vbCrLf & "<ftwfreq>" & vbCrLf

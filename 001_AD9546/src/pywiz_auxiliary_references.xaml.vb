@@ -83,8 +83,8 @@ Partial Public Class pywiz_aux_references
             For Each reference In _auxRefs.Values
             ' A disabled reference is skipped, so any pin it held keeps its current settings.
             If Not reference.Enable Then Continue For
-            ' Function code for this reference. With a signed Index the shift rounds down: Index 0
-            ' gives 42, 1 gives 43, 2 gives 45, 3 gives 46.
+            ' Function code for this reference, from its Index 4 to 7: 48, 49, 51 or 52 (the M-pin
+            ' functions of aux refs 0 to 3).
             _ctrlval = (44 + reference.Index() + ((reference.Index() - 4) >> 1)).ToString()
             For mpin_ind = 0 To 6
                 _bitname = "OutputEnable" + mpin_ind.ToString()

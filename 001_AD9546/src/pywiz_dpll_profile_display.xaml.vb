@@ -254,7 +254,7 @@ Public Class pywiz_dpll_profile_display
 
     End Sub
 
-    Public Sub SyncBandwidth() Handles InputBandwidth.Sync
+    Public Sub SyncBandwidth()
         ' Purpose: Sub that when getting called, will advanced our local property to the
         '           newly updated value from within pywiz_number_input. 
         ReadWizInputParam(input_lbw)
@@ -297,7 +297,7 @@ Public Class pywiz_dpll_profile_display
     ''' Overload that writes a given text to the bandwidth input and pushes it to the wizard. It
     ''' does not update the control.
     ''' </summary>
-    Protected Sub SyncBandwidth(ByVal valueRef As String)
+    Protected Sub SyncBandwidth(ByVal valueRef As String) Handles InputBandwidth.Sync
         input_lbw.Value = valueRef
         UpdateWizInputParam(input_lbw)
     End Sub

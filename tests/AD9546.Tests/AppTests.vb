@@ -4,7 +4,7 @@ Imports Xunit
 
 ''' <summary>
 ''' 001 (AD9546) application level: the register order of a saved setup and the debug window's
-''' register-write validation.
+''' register-write validation, the APLL/DISTRIBUTION window titles.
 ''' </summary>
 Public Class AppTests
 
@@ -34,5 +34,13 @@ Public Class AppTests
         Assert.Null(vm.Item("Data"))
         Assert.True(vm.IsValid)
         Assert.Equal(&HA5, CInt(reg.Data))
+    End Sub
+
+    <Fact>
+    Public Sub ApllAndDistributionWindowsHaveTheTitleMainWindowSeeksBeforeOpeningAnother()
+        ' MainWindow brings forward an open "Analog PLL N"/"Distribution N"; the window's title is its group's.
+        Dim provider As Clock.Components.IViewModelProvider = New AD9546.Components.AD9546ClockViewModel({&H3001}, "serial_port_io_update_reg")
+        Assert.Equal("Analog PLL 1", CType(provider.GetViewModel("win_apll1"), FunctionalDialogViewModel).Title)
+        Assert.Equal("Distribution 0", CType(provider.GetViewModel("win_dist0"), FunctionalDialogViewModel).Title)
     End Sub
 End Class

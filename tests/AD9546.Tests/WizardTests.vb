@@ -115,4 +115,16 @@ Public Class WizardTests
         Assert.Equal(13, Value("divide"))
         Assert.Equal(1, Value("half_divide"))
     End Sub
+
+    ''' <summary>Load Results on the aux refs: a pin's function code is read back (pyWizBitfieldParam.Sync2Value),
+    ''' compared with the reference's decimal code and written again (Load).</summary>
+    <Fact>
+    Public Sub AFieldReadBackIntoTheBufferLoadsUnchanged()
+        Dim field = Bf("divide")
+        vm.GetBitField("divide").Data = New DortaTor.Common.BitVector(6, 45)
+        field.SyncBuffered2Value()
+        Assert.Equal("45", field.BufferedValue)
+        field.LoadBufferedValue()
+        Assert.Equal(45, Value("divide"))
+    End Sub
 End Class
