@@ -1,6 +1,4 @@
-Imports System.IO
 Imports System.Reflection
-Imports System.Runtime.CompilerServices
 Imports Clock.Components.ViewModels
 Imports Xunit
 
@@ -35,23 +33,8 @@ Public Class DiagramTests
         Return m
     End Function
 
-    Private Class TestClockViewModel
-        Inherits ClockViewModel
-        Public Sub New()
-            MyBase.New("AD9546", New MemoryStream(Text.Encoding.UTF8.GetBytes(MapXml().ToString())), Nothing, New Integer() {}, "pd_reg")
-        End Sub
-    End Class
-
-    Private ReadOnly vm As New TestClockViewModel()
+    Private ReadOnly vm As New MapClockViewModel(MapXml(), "pd_reg")
     Private ReadOnly top As AD9546.Container = Blank(Of AD9546.Container)()
-
-    Private Shared Function Blank(Of T)() As T
-        Return CType(RuntimeHelpers.GetUninitializedObject(GetType(T)), T)
-    End Function
-
-    Private Shared Sub SetField(obj As Object, type As Type, name As String, value As Object)
-        type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(obj, value)
-    End Sub
 
     ''' <summary>A node whose named bit-field members are bound to the map's fields of the same name.</summary>
     Private Function Node(Of T)(ParamArray names As String()) As T

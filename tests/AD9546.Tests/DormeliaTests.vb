@@ -1,6 +1,4 @@
-Imports System.IO
 Imports System.Reflection
-Imports System.Runtime.CompilerServices
 Imports Clock.Components
 Imports Clock.Components.ViewModels
 Imports DORMELIA.Evaluation.Clock
@@ -45,18 +43,11 @@ Public Class DormeliaTests
             <%= Reg(&H102, Ptr("word", 4, 0, 8), Ptr("flag", 1, 7, 0)) %>
         </module-data></module>
 
-    Private Class TestClockViewModel
-        Inherits ClockViewModel
-        Public Sub New()
-            MyBase.New("AD9546", New MemoryStream(Text.Encoding.UTF8.GetBytes(MapXml.ToString())), Nothing, New Integer() {}, "serial_port_io_update_reg")
-        End Sub
-    End Class
-
     ' Made without running its constructor (NewComponentManager).
     Private Class TestComponentManager
         Inherits ClockComponentManager
         Private Sub New()
-            MyBase.New(New TestClockViewModel())
+            MyBase.New(New MapClockViewModel(MapXml, "serial_port_io_update_reg"))
         End Sub
     End Class
 
@@ -65,10 +56,10 @@ Public Class DormeliaTests
     ''' starting a WPF DispatcherTimer, which cannot run here, so its initialisation is run up to there.
     ''' </summary>
     Private Shared Function NewComponentManager() As ClockComponentManager
-        Dim cm = CType(RuntimeHelpers.GetUninitializedObject(GetType(TestComponentManager)), ClockComponentManager)
+        Dim cm = CType(Blank(Of TestComponentManager)(), ClockComponentManager)
         Try
             GetType(ClockComponentManager).GetMethod("_initialize", BindingFlags.NonPublic Or BindingFlags.Instance).
-                Invoke(cm, New Object() {New TestClockViewModel(), New String() {"AD9546 Evaluation Board"}})
+                Invoke(cm, New Object() {New MapClockViewModel(MapXml, "serial_port_io_update_reg"), New String() {"AD9546 Evaluation Board"}})
         Catch ex As TargetInvocationException When cm.CommandController Is Nothing AndAlso cm.PeripheralManagerViewModel IsNot Nothing
         End Try
         Return cm

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports System.Runtime.CompilerServices
 Imports Clock.Components.ViewModels
 Imports Xunit
 
@@ -26,19 +25,12 @@ Public Class SetupTests
                 <fieldPointer mappedToBitfield="s"><width>6</width><regStartOffset>0</regStartOffset><bitStartOffset>0</bitStartOffset></fieldPointer></register>
         </module-data></module>
 
-    Private Class TestClockViewModel
-        Inherits ClockViewModel
-        Public Sub New()
-            MyBase.New("AD9546", New MemoryStream(Text.Encoding.UTF8.GetBytes(MapXml.ToString())), Nothing, New Integer() {}, "d0")
-        End Sub
-    End Class
-
-    Private ReadOnly vm As New TestClockViewModel()
+    Private ReadOnly vm As New MapClockViewModel(MapXml, "d0")
 
     Private Shared Function Blank(Of T)(type As Type, ParamArray fieldValues As Object()) As T
-        Dim o = CType(RuntimeHelpers.GetUninitializedObject(GetType(T)), T)
+        Dim o = TestSupport.Blank(Of T)()
         For i = 0 To fieldValues.Length - 1 Step 2
-            type.GetField(CStr(fieldValues(i)), BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(o, fieldValues(i + 1))
+            SetField(o, type, CStr(fieldValues(i)), fieldValues(i + 1))
         Next
         Return o
     End Function

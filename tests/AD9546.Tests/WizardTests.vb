@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports System.Runtime.CompilerServices
 Imports Clock.Components.ViewModels
 Imports Xunit
 
@@ -29,22 +28,7 @@ Public Class WizardTests
             <register acronym="r101"><address>0x101</address><width>8</width><%= Ptr("divide", 6, 0) %></register>
         </module-data></module>
 
-    Private Class TestClockViewModel
-        Inherits ClockViewModel
-        Public Sub New()
-            MyBase.New("AD9546", New MemoryStream(Text.Encoding.UTF8.GetBytes(MapXml.ToString())), Nothing, New Integer() {}, "pd")
-        End Sub
-    End Class
-
-    Private ReadOnly vm As New TestClockViewModel()
-
-    Private Shared Function Blank(Of T)() As T
-        Return CType(RuntimeHelpers.GetUninitializedObject(GetType(T)), T)
-    End Function
-
-    Private Shared Sub SetField(obj As Object, type As Type, name As String, value As Object)
-        type.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(obj, value)
-    End Sub
+    Private ReadOnly vm As New MapClockViewModel(MapXml, "pd")
 
     ''' <summary>A BitFieldContainer bound to the map's field, as SyncBitField binds it.</summary>
     Private Function Bf(name As String) As AD9546.BitFieldContainer
