@@ -7,7 +7,6 @@ using System.Windows.Markup;
 using System.Windows.Media.Animation;
 
 [assembly: XmlnsDefinition("http://schemas.microsoft.com/expression/2010/interactivity", "System.Windows.Interactivity")]
-[assembly: XmlnsPrefix("http://schemas.microsoft.com/expression/2010/interactivity", "i")]
 
 namespace System.Windows.Interactivity
 {

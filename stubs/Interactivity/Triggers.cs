@@ -97,15 +97,6 @@ namespace System.Windows.Interactivity
         private Delegate _handler;
         private EventInfo _event;
 
-        public EventTrigger()
-        {
-        }
-
-        public EventTrigger(string eventName)
-        {
-            EventName = eventName;
-        }
-
         public string EventName { get; set; }
 
         protected override void OnAttached()

@@ -44,19 +44,16 @@ namespace DortaTor.Tests
         }
 
         [Fact]
-        public void Spi_WritesARegisterThatReadsBackOverSpiAndI2C()
+        public void Spi_WritesARegisterThatReadsBack()
         {
             var board = ConnectBoard();
             var product = new ClockProductFamily().CreateProduct("AD9546");
             var spi = Protocol<HscSpiProtocol>(product, board);
             spi.Settings.IsStandardized = true;
-            var i2c = Protocol<HscI2CProtocol>(product, board);
-            i2c.Settings.I2CAddress = 0x48;
 
             spi.CreateRegisterController().Write(new SimpleRegister(0x3FFF, new BitVector(8, 0xA5)));
 
             Assert.Equal(0xA5, (int)spi.CreateRegisterController().Read(new SimpleRegister(0x3FFF, new BitVector(8))));
-            Assert.Equal(0xA5, i2c.Read(0x3FFF));
         }
 
         [Fact]

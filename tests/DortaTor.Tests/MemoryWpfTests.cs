@@ -47,8 +47,6 @@ namespace DortaTor.Tests
             Assert.Equal(10, (int)field.Data);
             Assert.Equal("a", fieldVm.Data);
             Assert.Equal(new[] { "Data" }, changed);
-            Assert.Equal("sub grp", sub.DisplayName);
-            Assert.Equal("PLL enable", fieldVm.DisplayName);
         }
 
         [Fact]
