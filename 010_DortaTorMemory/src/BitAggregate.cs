@@ -6,20 +6,26 @@ namespace DortaTor.Memory
     using DortaTor.Common;
 
     /// <summary>
-    /// The bits shared between a bit field and its registers: each slice binds a section on this side
-    /// to a section on the other side (a field's registers, a register's fields).
+    /// The named bits shared between a bit field and its registers: each slice binds a section on this
+    /// side to a section on the other side (a field's registers, a register's fields).
     /// </summary>
     public abstract class BitAggregate : IBitAggregate
     {
         private BitVector _data;
 
-        protected BitAggregate(BitVector data)
+        protected BitAggregate(string name, MapComponentDocumentation documentation, BitVector data)
         {
+            Name = name;
+            Documentation = documentation;
             Slices = new List<BitSlice>();
             _data = data;
         }
 
         public event EventHandler DataChanged;
+
+        public string Name { get; private set; }
+
+        public MapComponentDocumentation Documentation { get; private set; }
 
         public List<BitSlice> Slices { get; private set; }
 

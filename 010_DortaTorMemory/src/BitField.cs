@@ -11,17 +11,11 @@ namespace DortaTor.Memory
     {
         public BitField(string name, MapComponentDocumentation documentation, int length,
                         BitImplementation implementation, BitFieldUISettings uiSettings)
-            : base(new BitVector(length))
+            : base(name, documentation, new BitVector(length))
         {
-            Name = name;
-            Documentation = documentation;
             Implementation = implementation;
             UISettings = uiSettings;
         }
-
-        public string Name { get; private set; }
-
-        public MapComponentDocumentation Documentation { get; private set; }
 
         public BitImplementation Implementation { get; private set; }
 

@@ -8,10 +8,8 @@ namespace DortaTor.Memory
     public class Register : BitAggregate, IRegister, IMapComponent
     {
         public Register(string name, MapComponentDocumentation documentation, int address, BitVector data)
-            : base(new BitVector(data))
+            : base(name, documentation, new BitVector(data))
         {
-            Name = name;
-            Documentation = documentation;
             Address = address;
         }
 
@@ -19,10 +17,6 @@ namespace DortaTor.Memory
             : this(name, new MapComponentDocumentation(string.Empty, string.Empty, string.Empty, string.Empty), address, data)
         {
         }
-
-        public string Name { get; private set; }
-
-        public MapComponentDocumentation Documentation { get; private set; }
 
         public int Address { get; private set; }
 
