@@ -446,10 +446,10 @@ Public Class DevCommWrapper
     Public Shared Sub WriteAllRegistersToDUT()
         Dim viewModel As Clock.Components.ViewModels.ClockViewModel = GetComponentManager().ClockViewModel
 
-        ' This holds True unless the key register reads 249 on the device. In that case only
-        ' registers at or below KeyRegisterAddress are written, one at a time. Otherwise (unlocked)
-        ' the whole map is written in one call.
-        Dim _locked As Boolean = Not IsKeyUnlocked()
+        ' This holds True when the key register reads 249 on the device. In that case only
+        ' registers at or below KeyRegisterAddress are written, one at a time. Otherwise the whole
+        ' map is written in one call.
+        Dim _locked As Boolean = IsKeyUnlocked()
 
         ' Engineering registers are read from the device into the cache first, so any later write
         ' of them sends back their device values, not earlier cache edits. GetEngRegisters leaves

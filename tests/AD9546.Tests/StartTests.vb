@@ -70,4 +70,38 @@ Public Class StartTests
             vm.GetRegister(address)
         Next
     End Sub
+
+    ''' <summary>
+    ''' ChipManager builds an AuxNcoTagManager for each aux NCO at start: it reads the tag ratio's limits
+    ''' and display offset from the shipped map. The register holds the ratio less 1, and ratio 1 (the
+    ''' minimum) means the tag is off.
+    ''' </summary>
+    <Fact>
+    Public Sub AuxNcoTagRatioIsReadFromTheMapLessItsDisplayOffset()
+        Dim vm As New AD9546.Components.AD9546ClockViewModel({&H3001}, "serial_port_io_update_reg")
+        Dim field = vm.GetBitField("aux_nco_0_tag_ratio")
+        Dim top = Blank(Of AD9546.Container)()
+        SetField(top, GetType(AD9546.hierarchyContainer), "_isTop", True)
+        Dim nco = Blank(Of AD9546.aux_ncoContainer)()
+        nco.tag_ratio = Blank(Of AD9546.BitFieldContainer)()
+        For Each f In New (String, Object)() {("_clkVm", vm), ("_bitfield", field), ("_exists", True), ("_apiname", "aux_nco_0_tag_ratio"), ("_parent", top)}
+            SetField(nco.tag_ratio, GetType(AD9546.BitFieldContainer), f.Item1, f.Item2)
+        Next
+        Dim tag As New AD9546.AuxNcoTagManager(nco)
+
+        tag.SyncValues()
+        Assert.Equal(1UI, tag.Ratio)
+        Assert.False(tag.Enabled)
+        tag.CarrierFreq = 1000
+        field.Data = New DortaTor.Common.BitVector(16, 3)
+        tag.SyncValues()
+        Assert.Equal(4UI, tag.Ratio)
+        Assert.True(tag.Enabled)
+        Assert.Equal(250.0, tag.Freq)
+
+        ' 1000 / 0.001 is clamped to the largest ratio the 16-bit field holds, 65536, stored as FFFF.
+        tag.UserFreq = 0.001
+        Assert.Equal(65536UI, tag.Ratio)
+        Assert.Equal(&HFFFF, CInt(field.Data))
+    End Sub
 End Class
