@@ -39,6 +39,28 @@ Public Class basePara
         MyBase.Inlines.Clear()
         MyBase.Inlines.Add(_content)
     End Sub
+    ''' <summary>
+    ''' Once the table has set ParaType, Status and MetricShift, the cell shows that limit of
+    ''' MainWindow.FreqLimits (filled before the window's XAML loads) in Hz. The "s_in" rows differ
+    ''' by MetricShift: "metric" is the crystal, "x2" the input doubled.
+    ''' </summary>
+    Protected Overrides Sub OnInitialized(e As EventArgs)
+        MyBase.OnInitialized(e)
+        Dim limits As FreqChip = If(Status = "min", MainWindow.FreqLimits.min, MainWindow.FreqLimits.max)
+        Dim value As Double
+        Select Case ParaType
+            Case "ref" : value = limits.inputs.ref_diff
+            Case "dpfd" : value = limits.dpll.dpd
+            Case "apfd" : value = limits.apll.pfd
+            Case "vco0" : value = limits.apll.vco(0)
+            Case "dist" : value = limits.dist.fin
+            Case "outa" : value = limits.dist.fout
+            Case "s_in" : value = If(MetricShift = "metric", limits.sysclk.xtal, If(MetricShift = "x2", 2, 1) * limits.sysclk.fin)
+            Case "pfd_s" : value = limits.sysclk.pfd
+            Case "vco_s" : value = limits.sysclk.vco
+        End Select
+        content = Format(value / Globals.Hz_to_Default, "#,0")
+    End Sub
     Public Sub blink(state As Boolean)
         If state Then
             Try
