@@ -1,5 +1,6 @@
 using System;
 using DortaTor.Common;
+using DortaTor.Common.BitFields;
 using Xunit;
 
 namespace DortaTor.Tests
@@ -38,6 +39,24 @@ namespace DortaTor.Tests
             Assert.Equal(-1, (short)new BitVector(16, 0xFFFF));
             Assert.True((bool)new BitVector(3, 4));
             Assert.Equal(0xFFFFFFFFUL, (ulong)(BitVector)(-1));
+        }
+
+        [Fact]
+        public void BitGroup_StillNotifiesFieldChangesAfterASetThatThrew()
+        {
+            var group = new BitGroup("G", "", 4);
+            var field = new SimpleBitField("A", "", new BitVector(4));
+            group.AddFullField(0, field);
+            bool writeFails = true;
+            field.DataChanged += (s, e) => { if (writeFails) throw new InvalidOperationException("write failed"); };
+            int changes = 0;
+            group.DataChanged += (s, e) => changes++;
+
+            Assert.Throws<InvalidOperationException>(() => group.Data = 1);
+            writeFails = false;
+            field.Data = 2;
+
+            Assert.Equal(1, changes);
         }
     }
 }

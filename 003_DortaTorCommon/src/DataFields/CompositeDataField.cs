@@ -208,11 +208,17 @@ namespace DortaTor.Common.DataFields
             set
             {
                 // With the flag set, each sub-field change only marks the change, and the one
-                // DataChanged below covers them all. If SetData throws, the flag stays set and
-                // later notices are held back.
+                // DataChanged below covers them all. If SetData throws, the flag is still
+                // cleared.
                 _isActive = true;
-                SetData(value);
-                _isActive = false;
+                try
+                {
+                    SetData(value);
+                }
+                finally
+                {
+                    _isActive = false;
+                }
 
                 // When no sub-field actually changed, _isItemChanged is false and no event is
                 // raised.
