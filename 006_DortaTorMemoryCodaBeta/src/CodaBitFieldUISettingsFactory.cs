@@ -329,7 +329,7 @@ namespace DortaTor.Memory.Coda.Beta
 
             #region Load Common UISettings
 
-            string uiType = (string)uiSettingsElement.Attribute(_ATTRIBUTE_UI_TYPE);
+            string uiType = (string)uiSettingsElement.Attribute(_ATTRIBUTE_UI_TYPE) ?? string.Empty;
             int length = Convert.ToInt32(lengthElement.Value);
             BitFieldUIControlType controlType = _GetControlType(uiSettingsElement);
             string toolTip = toolTipElement.Value;

@@ -119,4 +119,11 @@ public class MemoryTests
     {
         Assert.Throws<NullReferenceException>(() => Load(Coda.Replace("<access mode='RW'/>", "")));
     }
+
+    [Fact]
+    public void FieldWithoutUiFormatGetsStringSettings()
+    {
+        MemoryMap map = Load(Coda.Replace(" uiFormat='X'", ""));
+        Assert.IsType<StringUISettings>(Item(map.BitFieldMap, "SPAN").UISettings);
+    }
 }
