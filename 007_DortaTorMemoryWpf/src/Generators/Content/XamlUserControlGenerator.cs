@@ -135,8 +135,8 @@ namespace DortaTor.Memory.Wpf.Generators.Content
 
             // Each underscore-separated part is capitalised and joined. For example, "rx_ctrl"
             // becomes "RxCtrl" and then "RxCtrlView". An empty part, such as one produced by a
-            // leading or doubled underscore, makes Substring throw ArgumentOutOfRangeException.
-            string[] split = ViewModel.Name.Split('_');
+            // leading or doubled underscore, is skipped.
+            string[] split = ViewModel.Name.Split(new[] { '_' }, StringSplitOptions.RemoveEmptyEntries);
             foreach (string element in split)
             {
                 name += element.Substring(0, 1).ToUpper() + element.Substring(1);
