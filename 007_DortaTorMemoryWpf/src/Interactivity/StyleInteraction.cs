@@ -60,13 +60,15 @@ namespace DortaTor.Memory.Wpf.Interactivity
         }
 
         /// <summary>
-        /// The items are copied into the element's real Interaction collection. Setting null throws
-        /// in the loop, and setting the property again adds items on top of the old ones instead of
+        /// The items are copied into the element's real Interaction collection. Setting null adds
+        /// nothing, and setting the property again adds items on top of the old ones instead of
         /// replacing them.
         /// </summary>
         private static void OnBehaviorsPropertyChanged(DependencyObject obj, DependencyPropertyChangedEventArgs e)
         {
             BehaviorList b = e.NewValue as BehaviorList;
+            if (b == null)
+                return;
             BehaviorCollection bc = Interaction.GetBehaviors(obj);
             foreach (Behavior behavior in b)
             {
@@ -77,11 +79,13 @@ namespace DortaTor.Memory.Wpf.Interactivity
         }
 
         /// <summary>
-        /// Same copy rule as for behaviors: null throws, and items accumulate across repeated sets.
+        /// Same copy rule as for behaviors: null adds nothing, and items accumulate across repeated sets.
         /// </summary>
         private static void OnTriggersPropertyChanged(DependencyObject obj, DependencyPropertyChangedEventArgs e)
         {
             TriggerList tl = e.NewValue as TriggerList;
+            if (tl == null)
+                return;
             TriggerCollection tc = Interaction.GetTriggers(obj);
             foreach (TriggerBase trigger in tl)
             {
