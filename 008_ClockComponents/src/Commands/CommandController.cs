@@ -123,7 +123,7 @@ namespace Clock.Components.Commands
             // another thread waits until the tick has finished.
             lock (_commands)
             {
-                foreach (ICommand command in _commands)
+                foreach (ICommand command in _commands.ToArray())
                 {
                     if (command.CanExecute(null))
                     {
