@@ -41,7 +41,7 @@ Partial Public Class block_buffer_sync
         Me.block.ToolTip = "Click to toggle receiver power state." & vb.ControlChars.Cr &
                            "Ctrl + Click to toggle Sync Enable."
         Me.chan_no.ToolTip = "Click to toggle receiver power state." & vb.ControlChars.Cr &
-                             "Freq range: " & Me._fmin.ToString & "-" & Me.ar.ToString & " MHz"
+                             "Freq range: " & Me._fmin.ToString & "-" & Me._fmaxLimit.ToString & " MHz"
     End Sub
 #End Region
 

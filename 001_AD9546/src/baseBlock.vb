@@ -37,9 +37,9 @@ Public Class baseBlock
     Public net_io() As net_connector = New net_connector() {}
     Public _frequency() As Double = New Double() {0}
     ''' <summary>
-    ''' Range limits in MHz. ar holds the maximum; both are widened by _ftolerance when checked.
+    ''' Range limits in MHz. _fmaxLimit holds the maximum; both are widened by _ftolerance when checked.
     ''' </summary>
-    Protected _fmin As Double = 0, ar As Double = 500
+    Protected _fmin As Double = 0, _fmaxLimit As Double = 500
     Public _ftolerance As Double = 0.0000001
     Public _error As Boolean = False
     Protected _error_override As Boolean = False
@@ -166,7 +166,7 @@ Public Class baseBlock
         Next
     End Sub
     ''' <summary>
-    ''' In error when input index lies outside _fmin to ar (each widened by _ftolerance) or is not a
+    ''' In error when input index lies outside _fmin to _fmaxLimit (each widened by _ftolerance) or is not a
     ''' number. An unpowered block is never in error.
     ''' </summary>
     Public Overridable Sub error_check(Optional ByVal index As Short = 0)
@@ -175,7 +175,7 @@ Public Class baseBlock
         _error_low(index) = 0
         _error_high(index) = 0
         _error = False
-        If ar + _ftolerance < _frequency(index) Then
+        If _fmaxLimit + _ftolerance < _frequency(index) Then
             _error = True
             _error_high(index) = 1
         ElseIf _frequency(index) < _fmin - _ftolerance Or Double.IsNaN(_frequency(index)) Then
@@ -377,10 +377,10 @@ Public Class baseBlock
     End Property
     Public Overridable Property _fmaximum As Double
         Get
-            Return ar
+            Return _fmaxLimit
         End Get
         Set(value As Double)
-            ar = value
+            _fmaxLimit = value
             Update_tooltip()
         End Set
     End Property

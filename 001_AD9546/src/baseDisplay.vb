@@ -52,7 +52,7 @@ Public Class baseDisplay
         ToolTip = ("Click to interface." & Chr(13) &
             "Press Enter to latch freq input." & Chr(13) &
             "Freq range: ") + Validator.displaystringunits(_fmin, 0) +
-            " - " + Validator.displaystringunits(ar, 0)
+            " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
     ''' <summary>
     ''' The base fill is not used. When in error, the border and text are red. Otherwise the border

@@ -28,7 +28,7 @@ Public Class baseDivider : Inherits baseDoubler
 
 
     Protected Overrides Sub Update_tooltip()
-        Me.ToolTip = ("Click to interface." & Chr(13) & "Press Enter to latch divide value." & Chr(13) & "Div range: " & _divminimum.ToString & "-" & _divmaximum.ToString & Chr(13) & "Freq range: ") + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        Me.ToolTip = ("Click to interface." & Chr(13) & "Press Enter to latch divide value." & Chr(13) & "Div range: " & _divminimum.ToString & "-" & _divmaximum.ToString & Chr(13) & "Freq range: ") + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
 

@@ -98,7 +98,7 @@ Public Class baseDividerExpanding
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        tooltip = "Click to Expand." + Chr(13) + "Div range: " + _divminimum.ToString + "-" + _divmaximum.ToString + Chr(13) + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        tooltip = "Click to Expand." + Chr(13) + "Div range: " + _divminimum.ToString + "-" + _divmaximum.ToString + Chr(13) + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     ''' <summary>

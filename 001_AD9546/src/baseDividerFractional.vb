@@ -141,11 +141,11 @@ Public Class baseDividerFractional
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        ' The upper frequency comes from ar, which is where _fmaximum stores its value in this
+        ' The upper frequency comes from _fmaxLimit, which is where _fmaximum stores its value in this
         ' class.
         Me.ToolTip = ("Click to Expand." & Chr(13) & _
                     "Div range: " & _divminimum.ToString & "-" & _divmaximum.ToString & Chr(13) & _
-                    "Freq range: ") + displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0)
+                    "Freq range: ") + displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Public Overrides Sub entryInput(ByVal val As Double)
@@ -324,10 +324,10 @@ Public Class baseDividerFractional
 
     Public Overrides Property _fmaximum() As Double
         Get
-            Return ar
+            Return _fmaxLimit
         End Get
         Set(ByVal val As Double)
-            ar = val
+            _fmaxLimit = val
             nEntry._fmaximum = val
             fEntry._fmaximum = val
             mEntry._fmaximum = val

@@ -165,7 +165,7 @@ Public Class baseDividerFractionalAD9546
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        tooltip = "Click to Expand." + Chr(13) + "Div range: " + _divminimum.ToString + "-" + _divmaximum.ToString + Chr(13) + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        tooltip = "Click to Expand." + Chr(13) + "Div range: " + _divminimum.ToString + "-" + _divmaximum.ToString + Chr(13) + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Public Overrides Sub Update_fill()
@@ -272,12 +272,12 @@ Public Class baseDividerFractionalAD9546
 
     Public Overrides Property _fmaximum As Double
         Get
-            Return ar
+            Return _fmaxLimit
         End Get
         Set(value As Double)
-            ar = value
+            _fmaxLimit = value
             For Each d As block_divider_embedded In _divEmbedded.Values
-                ' Mirrors _fminimum: the limit is stored in ar, pushed to every entry, and the
+                ' Mirrors _fminimum: the limit is stored in _fmaxLimit, pushed to every entry, and the
                 ' tooltip is rebuilt.
                 d._fmaximum = value
             Next

@@ -87,7 +87,7 @@ Public Class baseDividerPreUpDownBypass
     End Sub
 
     ''' <summary>
-    ''' The limit is kept in _fmax(0) and in the base's ar, which the range check reads.
+    ''' The limit is kept in _fmax(0) and in the base's _fmaxLimit, which the range check reads.
     ''' </summary>
     Public Overrides Property _fmaximum() As Double
         Get

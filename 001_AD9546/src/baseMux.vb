@@ -47,7 +47,7 @@ Public Class baseMux
         cover.Cursor = Cursors.Hand
     End Sub
     Protected Overrides Sub Update_tooltip()
-        ToolTip = "Click to change selection." & ControlChars.Cr & "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0)
+        ToolTip = "Click to change selection." & ControlChars.Cr & "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0)
 
     End Sub
     Public Overrides Sub Update_fill()

@@ -113,7 +113,7 @@ Public Class block_auxnco
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        ToolTip = "Click to Expand." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        ToolTip = "Click to Expand." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Protected Overrides Sub Update_size()

@@ -19,8 +19,8 @@ Public Class block_buffer_out
         RenderView(MainCanvas)
     End Sub
     Protected Overrides Sub Update_tooltip()
-        block.ToolTip = ("Click to toggle receiver power state." + vbCr + "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0))
-        chan_no.ToolTip = ("Click to toggle receiver power state." + vbCr + "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0))
+        block.ToolTip = ("Click to toggle receiver power state." + vbCr + "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0))
+        chan_no.ToolTip = ("Click to toggle receiver power state." + vbCr + "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0))
 
     End Sub
     ''' <summary>

@@ -30,7 +30,7 @@ Public Class block_buffer_out_ad9546
         If HasFeedbackTags() Then
             _P &= ("Ctrl + Click to toggle Modulator Enable" & vbCr)
         End If
-        _P += (displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0))
+        _P += (displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0))
         ' Assigning ToolTip through Object is late bound, which works only because this file does
         ' not turn Option Strict on.
         For Each b As Object In {block, chan_no}

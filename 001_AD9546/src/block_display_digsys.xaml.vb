@@ -34,7 +34,7 @@ Partial Public Class block_display_digsys
 #Region "Methods"
 
     Protected Overrides Sub Update_tooltip()
-        Me.ToolTip = "Freq range: " + Validator.displaystringunits(Me._fmin) + " - " + Validator.displaystringunits(Me.ar)
+        Me.ToolTip = "Freq range: " + Validator.displaystringunits(Me._fmin) + " - " + Validator.displaystringunits(Me._fmaxLimit)
     End Sub
 
     ''' <summary>

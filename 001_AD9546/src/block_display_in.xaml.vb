@@ -37,7 +37,7 @@ Partial Public Class block_display_in
         Me.ToolTip = "Click to interface." +
                     ControlChars.Cr + "Ctrl + Click for auto power on." +
                     ControlChars.Cr + "Press Enter to latch freq input." +
-                    ControlChars.Cr + "Freq range: " + Validator.displaystringunits(Me._fmin) + " - " + Validator.displaystringunits(Me.ar)
+                    ControlChars.Cr + "Freq range: " + Validator.displaystringunits(Me._fmin) + " - " + Validator.displaystringunits(Me._fmaxLimit)
     End Sub
 
     ''' <summary>

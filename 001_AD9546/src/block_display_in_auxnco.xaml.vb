@@ -44,7 +44,7 @@ Class block_display_in_auxnco
     Protected Overrides Sub Update_tooltip()
         Me.ToolTip = "Click to interface." + vbCr +
                     "Press Enter to latch freq input." + vbCr +
-                    "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0)
+                    "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0)
     End Sub
 
 #End Region
@@ -95,8 +95,8 @@ Class block_display_in_auxnco
             Exit Sub
         End If
 
-        ' Input outside _fmin..ar is dropped without touching the fields.
-        If freq <= ar And freq >= _fmin Then
+        ' Input outside _fmin.._fmaxLimit is dropped without touching the fields.
+        If freq <= _fmaxLimit And freq >= _fmin Then
             ' Frequency as a count of 2^-24 units. The conversion to ULong throws
             ' OverflowException if the product does not fit.
             Dim val As ULong = freq * MHz_to_Hz * 2 ^ 24

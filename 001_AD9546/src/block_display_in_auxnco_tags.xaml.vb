@@ -76,7 +76,7 @@ Partial Public Class block_display_in_auxnco_tags
     Protected Overrides Sub Update_tooltip()
         Me.ToolTip = "Click to interface." +
                     ControlChars.Cr + "Press Enter to latch freq input." +
-                    ControlChars.Cr + "Freq range: " + Validator.displaystringunits(Me._fmin) + " - " + Validator.displaystringunits(Me.ar)
+                    ControlChars.Cr + "Freq range: " + Validator.displaystringunits(Me._fmin) + " - " + Validator.displaystringunits(Me._fmaxLimit)
     End Sub
 #End Region
 
@@ -128,7 +128,7 @@ Partial Public Class block_display_in_auxnco_tags
 
     End Sub
     ''' <summary>
-    ''' Zero picks RatioMin, and anything at or above _frequency(1) picks 1. Within _fmin to ar, the
+    ''' Zero picks RatioMin, and anything at or above _frequency(1) picks 1. Within _fmin to _fmaxLimit, the
     ''' rounded quotient is clamped to the limits, e.g. 100 / 30 = 3.33 gives 3. Any other value
     ''' keeps RatioMin.
     ''' </summary>
@@ -140,7 +140,7 @@ Partial Public Class block_display_in_auxnco_tags
         ElseIf freq >= Me._frequency(1) Then
             maxRatio = 1
 
-        ElseIf freq <= Me.ar And freq >= Me._fmin Then
+        ElseIf freq <= Me._fmaxLimit And freq >= Me._fmin Then
             maxRatio = Math.Max(Math.Min(Math.Round((Me._frequency(1) / freq)), Me.RatioMax), Me.RatioMin)
 
         End If

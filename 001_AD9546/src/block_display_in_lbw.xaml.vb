@@ -8,9 +8,9 @@ Public Class block_display_in_lbw
 
     ' update the tooltip... should be defined in the derived class for the application
     Protected Overrides Sub Update_tooltip()
-        ' Shows the same _fmin to ar range that lbw_to_bitfield accepts.
+        ' Shows the same _fmin to _fmaxLimit range that lbw_to_bitfield accepts.
         Me.ToolTip = "Click to interface." + Chr(13) + "Press Enter to latch freq input." + Chr(13) + _
-                    "BW range: " + displaystringunits(_fmin * Hz_to_MHz, 0) + " - " + displaystringunits(ar * Hz_to_MHz, 0)
+                    "BW range: " + displaystringunits(_fmin * Hz_to_MHz, 0) + " - " + displaystringunits(_fmaxLimit * Hz_to_MHz, 0)
     End Sub
 
     Public Sub New()
@@ -50,7 +50,7 @@ Public Class block_display_in_lbw
     Protected Overridable Sub lbw_to_bitfield(ByVal freq As Double, Optional ByVal _i As Integer = 0)
         Dim val As ULong = 0
         ' limit the range
-        If (freq <= ar) And (freq >= _fmin) Then
+        If (freq <= _fmaxLimit) And (freq >= _fmin) Then
             ' Stored in tenths. For example, 12.5 becomes 125 and is written as "7D". Values
             ' outside the range write nothing and raise no error.
             val = CULng(freq * 10)

@@ -28,7 +28,7 @@ Partial Public Class block_display_in_ref
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        Me.ToolTip = ("Click to interface." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Ctrl + Click for auto power on." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Press Enter to latch freq input." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Freq range: ") + AD9546.Validator.displaystringunits(_fmin, 0) + " - " + AD9546.Validator.displaystringunits(ar, 0)
+        Me.ToolTip = ("Click to interface." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Ctrl + Click for auto power on." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Press Enter to latch freq input." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Freq range: ") + AD9546.Validator.displaystringunits(_fmin, 0) + " - " + AD9546.Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Public Overrides Sub Frequency(_fin As Double, index As UShort)
@@ -52,7 +52,7 @@ Partial Public Class block_display_in_ref
         Dim period As UInt64 = 0
 
         ' A frequency out of range writes nothing, so the previous period stays.
-        If (freq <= Me.ar And freq >= _fmin) Then
+        If (freq <= Me._fmaxLimit And freq >= _fmin) Then
             ' The period is 1e9 / freq, rounded: a freq of 10 gives 100000000, written as hex
             ' "5F5E100".
             period = System.Convert.ToUInt64(1000000000.0 / freq)

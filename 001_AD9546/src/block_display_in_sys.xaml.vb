@@ -20,7 +20,7 @@ Partial Public Class block_display_in_sys
     Protected Overrides Sub Update_tooltip()
         Me.ToolTip = "Click to interface." + vbCr +
             "Press Enter to latch freq input." + vbCr +
-            "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+            "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Public Overrides Sub Frequency(_fin As Double, index As UInt16)
@@ -41,12 +41,12 @@ Partial Public Class block_display_in_sys
     ''' <summary>
     ''' Updates input frequency and FTW bitfields.
     ''' </summary>
-    ''' <param name="freq">Input freq. in GHz.  Boundaries between _fmin and ar.</param>
+    ''' <param name="freq">Input freq. in GHz.  Boundaries between _fmin and _fmaxLimit.</param>
     ''' <param name="_i">gets index i, default = 0</param>
     Protected Overridable Sub freq_to_bitfield(ByVal freq As Double, Optional _i As Integer = 0)
         Dim ftw_holder As UInt64 = 0
         ' Out-of-range input writes nothing, so the register keeps its previous value.
-        If freq <= ar And freq >= _fmin Then
+        If freq <= _fmaxLimit And freq >= _fmin Then
             'Freq is within limits. Get ftw.
             ftw_holder = Convert.ToUInt64(freq * 10 ^ 9)
             ' For example, 1.5 GHz gives 1500000000, written as hex 59682F00.

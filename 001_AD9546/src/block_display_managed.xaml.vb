@@ -38,7 +38,7 @@ Public Class block_display_managed
         Me.ToolTip = "Click to interface." + Chr(13) +
                                          "Ctrl + Click for auto power on." + Chr(13) +
                                          "Press Enter to latch freq input." + Chr(13) +
-                                         "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(ar, 0)
+                                         "Freq range: " + displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0)
     End Sub
     ''' <summary>
     ''' Power state lives in Manager.Enabled, so reading it back returns False while the manager is

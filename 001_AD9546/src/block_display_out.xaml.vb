@@ -14,7 +14,7 @@ Public Class block_display_out
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        Me.ToolTip = "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        Me.ToolTip = "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Public Overrides Sub Update_fill()

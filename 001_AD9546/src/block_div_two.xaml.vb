@@ -26,7 +26,7 @@ Public Class block_div_two
     Protected Overrides Sub Update_tooltip()
         Me.ToolTip = "Click to toggle divide value." + vbCr _
                    + "Div range: " + _divminimum.ToString + "-" + _divmaximum.ToString + vbCr _
-                   + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+                   + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     ''' <summary>

@@ -27,7 +27,7 @@ Class block_divider_exp
         Next
 
         str += (2 ^ (maxExp)).ToString + "."
-        Me.ToolTip = ("Click to interface." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Press Enter to latch divide value." + (Global.Microsoft.VisualBasic.ChrW(13)) + str + (Global.Microsoft.VisualBasic.ChrW(13)) + "Freq range: ") + AD9546.Validator.displaystringunits(_fmin, 0) + " - " + AD9546.Validator.displaystringunits(ar, 0)
+        Me.ToolTip = ("Click to interface." + (Global.Microsoft.VisualBasic.ChrW(13)) + "Press Enter to latch divide value." + (Global.Microsoft.VisualBasic.ChrW(13)) + str + (Global.Microsoft.VisualBasic.ChrW(13)) + "Freq range: ") + AD9546.Validator.displaystringunits(_fmin, 0) + " - " + AD9546.Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     Public Overrides Function bitfield_to_divide() As Object

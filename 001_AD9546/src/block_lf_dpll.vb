@@ -106,7 +106,7 @@ Class block_lf_dpll
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        Me.ToolTip = ("Click to enter bandwidth." + (Global.Microsoft.VisualBasic.ChrW(13)) + "BW range: ") + AD9546.Validator.displaystringunits(_bwminimum * Hz_to_MHz, _dec) + " - " + AD9546.Validator.displaystringunits(_bwmaxused * Hz_to_MHz, _dec) + (Global.Microsoft.VisualBasic.ChrW(13)) + "Freq range: " + AD9546.Validator.displaystringunits(_fmin, 0) + " - " + AD9546.Validator.displaystringunits(ar, 0)
+        Me.ToolTip = ("Click to enter bandwidth." + (Global.Microsoft.VisualBasic.ChrW(13)) + "BW range: ") + AD9546.Validator.displaystringunits(_bwminimum * Hz_to_MHz, _dec) + " - " + AD9546.Validator.displaystringunits(_bwmaxused * Hz_to_MHz, _dec) + (Global.Microsoft.VisualBasic.ChrW(13)) + "Freq range: " + AD9546.Validator.displaystringunits(_fmin, 0) + " - " + AD9546.Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     ''' <summary>
@@ -151,7 +151,7 @@ Class block_lf_dpll
         ' least two entries.
         For i As Integer = 0 To _net_io_lindex
 
-            If (ar < _frequency(i) - _ftolerance) Or (_frequency(i) < _fmin - _ftolerance) Then
+            If (_fmaxLimit < _frequency(i) - _ftolerance) Or (_frequency(i) < _fmin - _ftolerance) Then
                 _error = True
             End If
         Next

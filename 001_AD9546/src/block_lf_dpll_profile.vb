@@ -99,7 +99,7 @@ Partial Public Class block_lf_dpll_profile
     Protected Overrides Sub Update_tooltip()
         ' Bandwidth limits are scaled by Hz_to_MHz before display, while the frequency limits are
         ' shown as stored.
-        Me.ToolTip = "Click to enter bandwidth." + vbCr + "BW range: " + Validator.displaystringunits(_bwminimum * Hz_to_MHz, _dec) + " - " + Validator.displaystringunits(_bwmaxused * Hz_to_MHz, _dec) + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        Me.ToolTip = "Click to enter bandwidth." + vbCr + "BW range: " + Validator.displaystringunits(_bwminimum * Hz_to_MHz, _dec) + " - " + Validator.displaystringunits(_bwmaxused * Hz_to_MHz, _dec) + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
     End Sub
 
     'Set frequency function - this is replaced in the blocks with muxes
@@ -146,7 +146,7 @@ Partial Public Class block_lf_dpll_profile
     End Sub
 
     ''' <summary>
-    ''' Flags an error if any input from 0 through _net_io_lindex lies outside _fmin to ar
+    ''' Flags an error if any input from 0 through _net_io_lindex lies outside _fmin to _fmaxLimit
     ''' widened by _ftolerance. It also flags one if the bandwidth lies outside _bwminimum to
     ''' _bwmaxused.
     ''' </summary>
@@ -154,7 +154,7 @@ Partial Public Class block_lf_dpll_profile
         _error = False
 
         For i As Integer = 0 To Me._net_io_lindex
-            If ar < _frequency(i) - _ftolerance Or _frequency(i) < _fmin - _ftolerance Then
+            If _fmaxLimit < _frequency(i) - _ftolerance Or _frequency(i) < _fmin - _ftolerance Then
                 _error = True
             End If
         Next

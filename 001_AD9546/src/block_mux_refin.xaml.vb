@@ -62,9 +62,9 @@ Partial Public Class block_mux_refin
     Protected Overrides Sub Update_tooltip()
 
         If _mansel.IsChecked Then
-            Me.ToolTip = "Click to change selection." & Chr(13) & "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+            Me.ToolTip = "Click to change selection." & Chr(13) & "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
         Else
-            Me.ToolTip = "Check 'Manual Ref Select' to enable user interface" & Chr(13) & "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+            Me.ToolTip = "Check 'Manual Ref Select' to enable user interface" & Chr(13) & "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
         End If
 
 
@@ -86,7 +86,7 @@ Partial Public Class block_mux_refin
                 _error_high(i) = 0
                 ' and freq check
 
-                If ar + _ftolerance < _frequency(i) Then
+                If _fmaxLimit + _ftolerance < _frequency(i) Then
                     _error = True
                     _error_high(i) = 1
                 ElseIf _frequency(i) < _fmin - _ftolerance Then
@@ -120,7 +120,7 @@ Partial Public Class block_mux_refin
             _error_low(index) = 0
             _error_high(index) = 0
 
-            If ar + _ftolerance < _frequency(index) Then
+            If _fmaxLimit + _ftolerance < _frequency(index) Then
                 _error = True
                 _error_high(index) = 1
             ElseIf _frequency(index) < _fmin - _ftolerance Then

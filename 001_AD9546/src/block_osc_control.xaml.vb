@@ -42,7 +42,7 @@ Partial Public Class block_osc_control
     End Sub
 
     Protected Overrides Sub Update_tooltip()
-        Me.ToolTip = "Click to issue calibration." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        Me.ToolTip = "Click to issue calibration." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
 
     End Sub
 
@@ -134,7 +134,7 @@ Partial Public Class block_osc_control
                 _error_low(i) = 0
                 _error_high(i) = 0
 
-                If ar + _ftolerance < _frequency(i) Then
+                If _fmaxLimit + _ftolerance < _frequency(i) Then
                     _error = True
                     _error_high(i) = 1
                 ElseIf _frequency(i) < _fmin - _ftolerance Then
@@ -167,7 +167,7 @@ Partial Public Class block_osc_control
             _error_high(index) = 0
 
             ' min and max freq
-            If ar + _ftolerance < _frequency(index) Then
+            If _fmaxLimit + _ftolerance < _frequency(index) Then
                 _error = True
                 _error_high(index) = 1
             ElseIf _frequency(index) < _fmin - _ftolerance Then
@@ -179,12 +179,12 @@ Partial Public Class block_osc_control
             ' With _pfdflag set, the overall error reflects every net, not only this index.
             If _pfdflag = True Then
                 For i = 0 To _net_io_lindex
-                    If ar + _ftolerance < _frequency(i) Or _frequency(i) < _fmin - _ftolerance Then
+                    If _fmaxLimit + _ftolerance < _frequency(i) Or _frequency(i) < _fmin - _ftolerance Then
                         _error = True
                     End If
                 Next i
             Else
-                If ar + _ftolerance < _frequency(index) Or _frequency(index) < _fmin - _ftolerance Then
+                If _fmaxLimit + _ftolerance < _frequency(index) Or _frequency(index) < _fmin - _ftolerance Then
                     _error = True
 
                 End If

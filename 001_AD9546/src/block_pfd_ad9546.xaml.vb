@@ -40,11 +40,11 @@ Public Class block_pfd_ad9546
     End Function
 
     ''' <summary>
-    ''' The tolerance widens both ends of the _fmin to ar range. A frequency counts as an error only
-    ''' beyond ar + _ftolerance or below _fmin - _ftolerance.
+    ''' The tolerance widens both ends of the _fmin to _fmaxLimit range. A frequency counts as an error only
+    ''' beyond _fmaxLimit + _ftolerance or below _fmin - _ftolerance.
     ''' </summary>
     Protected Function ErrorCheckFrequency(freq As Double) As Boolean
-        Return ar + _ftolerance < freq Or freq < _fmin - _ftolerance
+        Return _fmaxLimit + _ftolerance < freq Or freq < _fmin - _ftolerance
     End Function
     Protected Function ErrorCheckInputs() As Boolean
         ' Tag rates are checked only on a tagged side, so unused tag slots never raise an error.

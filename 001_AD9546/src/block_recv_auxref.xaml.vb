@@ -20,7 +20,7 @@ Public Class block_recv_auxref
         If Globals.HasAuxRefDemod() Then
             _message += "Ctrl + Click to toggle demodulator enable." & vbCr
         End If
-        _message += "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        _message += "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
         ToolTip = _message
     End Sub
 

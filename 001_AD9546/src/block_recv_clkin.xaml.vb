@@ -16,7 +16,7 @@ Partial Public Class block_recv_clkin
 
     Protected Overrides Sub Update_tooltip()
 
-        ToolTip = "Click to toggle dpll reference enable." + vbCr + "Ctrl + Click to toggle reference pd." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+        ToolTip = "Click to toggle dpll reference enable." + vbCr + "Ctrl + Click to toggle reference pd." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
 
     End Sub
 

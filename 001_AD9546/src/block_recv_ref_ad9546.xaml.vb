@@ -22,7 +22,7 @@ Public Class block_recv_ref_ad9546
         ' reference name.
         _message += "Shares a common receiver with Ref" & _name
         If IsSecondary Then
-            _message = _message + "." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(ar, 0)
+            _message = _message + "." + vbCr + "Freq range: " + Validator.displaystringunits(_fmin, 0) + " - " + Validator.displaystringunits(_fmaxLimit, 0)
         Else
             _message += _name & "."
         End If
