@@ -362,7 +362,7 @@ Public Class DpllManager : Inherits BaseManager
     ''' </summary>
     Public Property InactiveProfile As UShort
         Get
-            Return CUShort(InactiveProfileBitfieldValue)
+            Return InactiveProfileBitfieldValue
         End Get
         Set(value As UShort)
             If (value <> InactiveProfile) Then

@@ -75,9 +75,8 @@ Public Class EnumItemsViewModel
     ''' </summary>
     Public Overridable Sub SelectItem(ByVal itemValue As Integer)
         For Each itm As EnumItem In Items.SourceCollection
-            Dim cItem As EnumItem = DirectCast(itm, EnumItem)
-            If cItem.Value = itemValue Then
-                Items.MoveCurrentTo(cItem)
+            If itm.Value = itemValue Then
+                Items.MoveCurrentTo(itm)
                 Return
             End If
         Next
@@ -86,9 +85,8 @@ Public Class EnumItemsViewModel
 
     Public Overridable Sub SelectItem(ByVal itemName As String)
         For Each itm As EnumItem In Items.SourceCollection
-            Dim cItem As EnumItem = DirectCast(itm, EnumItem)
-            If cItem.Name = itemName Then
-                Items.MoveCurrentTo(cItem)
+            If itm.Name = itemName Then
+                Items.MoveCurrentTo(itm)
                 Return
             End If
         Next
@@ -100,9 +98,8 @@ Public Class EnumItemsViewModel
     ''' </summary>
     Public Overridable Sub SelectItem(ByVal item As EnumItem)
         For Each itm As EnumItem In Items.SourceCollection
-            Dim cItem As EnumItem = DirectCast(itm, EnumItem)
-            If cItem.Value = item.Value And cItem.Name = item.Name Then
-                Items.MoveCurrentTo(cItem)
+            If itm.Value = item.Value And itm.Name = item.Name Then
+                Items.MoveCurrentTo(itm)
                 Return
             End If
         Next

@@ -279,7 +279,7 @@ Partial Public Class block_mux_refin
         ' The bitfield name uses the main window index, e.g. 1 gives dpll1_loop_mode; the old mode
         ' is kept before 2 is forced.
         _prevval = DevCommWrapper.GetBitfieldValueBuffer("dpll" + CStr(MainWindow.mw._index) + "_loop_mode")
-        DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(Convert.ToInt16(2)))
+        DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(2))
         For i As Integer = 0 To _net_io_lindex
             _wipers(i).Cursor = Cursors.Hand
         Next
@@ -295,7 +295,7 @@ Partial Public Class block_mux_refin
     Private Sub _mansel_Unchecked(sender As Object, e As System.Windows.RoutedEventArgs) Handles _mansel.Unchecked
         'revert to the "saved bitfield" or current bitfield value
         If _prevval > 1 Then
-            DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(Convert.ToInt16(0)))
+            DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(0))
         Else
             DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(Convert.ToInt16(_prevval)))
         End If

@@ -270,15 +270,15 @@ Partial Public Class block_osc_control
     Protected Overridable Sub _block_click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles _sineplot.MouseLeftButtonDown, block.MouseLeftButtonDown
         ' Sends "1" on press and "0" on release or mouse leave, so a press stays reported until
         ' either happens.
-        UpdateUserClick.Invoke(CType(1, String))
+        UpdateUserClick.Invoke("1")
     End Sub
 
     Private Sub _block_MouseLeave(ByVal sender As Object, ByVal e As System.Windows.Input.MouseEventArgs) Handles Me.MouseLeave
-        UpdateUserClick.Invoke(CType(0, String))
+        UpdateUserClick.Invoke("0")
     End Sub
 
     Private Sub _block_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles _sineplot.MouseLeftButtonUp, block.MouseLeftButtonUp
-        UpdateUserClick.Invoke(CType(0, String))
+        UpdateUserClick.Invoke("0")
     End Sub
 
 

@@ -203,7 +203,7 @@ Partial Public Class eeprom_condition_entry
             Dim slice As BitSlice
             ' Every register a slice touches is monitored, so a register shared by two slices is
             ' listed twice.
-            For Each slice In CType(bf(i).Slices, List(Of BitSlice))
+            For Each slice In bf(i).Slices
                 Dim reg As Register = slice.TargetBinding.Aggregate
                 Dim j As Integer = regs.Length
                 ReDim Preserve regs(0 To j)

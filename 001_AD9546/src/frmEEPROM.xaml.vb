@@ -165,7 +165,7 @@ Public Class frmEEPROM
             edtb._type = 1
 
             ' Item "Set Condition 1" (index 0) gives &HB1, index 14 gives &HBF.
-            edtb._val = CInt(&HB1 + condition.SelectedIndex)
+            edtb._val = &HB1 + condition.SelectedIndex
             edtb._update_opcode(edtb._val)
         End If
 

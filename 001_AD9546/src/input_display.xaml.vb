@@ -117,7 +117,7 @@ Partial Public Class input_display
                 ' NullReferenceException caught below.
                 For Each cn In linkedNet
                     ' Late-bound call: each linked object needs a writable Frequency property.
-                    cn.Frequency = CType(frequency, Double)
+                    cn.Frequency = frequency
                 Next
             Catch e1 As NullReferenceException
                 'nothing linked to this input, suppress message

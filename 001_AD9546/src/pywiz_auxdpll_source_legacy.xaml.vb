@@ -33,19 +33,19 @@ Public Class pywiz_auxdpll_source_legacy
     Protected Overrides Sub InitOutputParams()
         ' The parameter is keyed by its Method name, and InputSourceOutput reads it back through
         ' OutputReturn.
-        sourceParam = DirectCast(New pyWizBitfieldParam(Me, _apiRef.Dclk.Domain.Dpll.closed_src_path, Me.wizObj, "InputSourceOutput"), pyWizBitfieldParam)
+        sourceParam = New pyWizBitfieldParam(Me, _apiRef.Dclk.Domain.Dpll.closed_src_path, Me.wizObj, "InputSourceOutput")
         Me._output_params.Add(sourceParam.Method, sourceParam)
         MyBase.InitOutputParams()
     End Sub
 
     Protected Overrides Sub InitInputParams()
-        input_source = DirectCast(New pyWizInputParam(Me.wizObj, "InputSource", "0"), pyWizInputParam)
+        input_source = New pyWizInputParam(Me.wizObj, "InputSource", "0")
         _input_params.Add(input_source.Method, input_source)
         MyBase.InitInputParams()
     End Sub
 
     Protected Overrides Sub InitDisplayParams()
-        display_freq = DirectCast(New pyWizInputParam(Me.wizObj, "FreqDisplay", "0"), pyWizInputParam)
+        display_freq = New pyWizInputParam(Me.wizObj, "FreqDisplay", "0")
         _display_params.Add(display_freq.Method, display_freq)
         MyBase.InitDisplayParams()
     End Sub

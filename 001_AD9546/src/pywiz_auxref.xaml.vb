@@ -218,7 +218,7 @@ Class pywiz_auxiliary_reference
             Me.Demodulator.ForceDisable = Not value
             TopRef.NotifyPropertyChanged(Me.Name & "Enable")
             If _update Then
-                Me.SelectedMPin = CType(_AvailableMPins(0), String)
+                Me.SelectedMPin = _AvailableMPins(0)
             End If
             ' The selection is renotified and the shared pin list refreshed after every change, so
             ' sibling references filter again.

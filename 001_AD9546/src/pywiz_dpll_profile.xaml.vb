@@ -273,7 +273,7 @@ Partial Public Class pywiz_dpll_profile
             Dim uiItemValue As ULong
             ' Shifting the channel left by 3 adds channel × 8, so value 2 on channel 1 looks up
             ' key 10. A key missing from _intFbNameDict throws here while the list is being built.
-            uiItemValue = uiItem.Value + CUShort(_ch << 3) 'use the uiItem value and bitwise shift channel to convert to register address. (binary addition) 
+            uiItemValue = uiItem.Value + (_ch << 3) 'use the uiItem value and bitwise shift channel to convert to register address. (binary addition) 
 
             item.Content = TopRef._intFbNameDict(uiItemValue)
             item.Index = uiItem.Value

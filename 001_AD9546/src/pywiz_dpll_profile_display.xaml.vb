@@ -444,8 +444,8 @@ Public Class pywiz_dpll_profile_display
             ' Tag mode value to flags: 0 sets neither, 1 sets reference only, 2 sets feedback
             ' only, and 3 or more sets both. Convert.ToUInt16 throws if the register text is empty
             ' or not a number.
-            IsTaggedFeedback = CBool(intOutput > 1)
-            IsTaggedReference = CBool(intOutput > 2) Or CBool(intOutput = 1)
+            IsTaggedFeedback = intOutput > 1
+            IsTaggedReference = intOutput > 2 Or intOutput = 1
             NotifyPropertyChanged("IsTaggedFeedback")
             NotifyPropertyChanged("IsTaggedReference")
             Return output
