@@ -40,8 +40,8 @@ namespace DortaTor.Clock.Hardware
             }
             // The ID arrays are built once here; boards added to the list later are not searched
             // for by FindHardware.
-            _vids = AllHardwareInfo.Select((info) => { return (int)(info as UsbHardwareInfo).VendorID; }).ToArray();
-            _pids = AllHardwareInfo.Select((info) => { return (int)(info as UsbHardwareInfo).ProductID; }).ToArray();
+            _vids = AllHardwareInfo.Select((info) => { return (info as UsbHardwareInfo).VendorID; }).ToArray();
+            _pids = AllHardwareInfo.Select((info) => { return (info as UsbHardwareInfo).ProductID; }).ToArray();
         }
 
         protected override void Refresh()

@@ -16,8 +16,7 @@ namespace DortaTor.Clock.Hardware
         }
         public override byte[] Read(byte i2cAddress, byte[] writeData, int readLength)
         {
-            byte[] readData = RaldarenClockEval.I2CRead( _evalBoard.Handle, i2cAddress, writeData, readLength );
-            return readData;
+            return RaldarenClockEval.I2CRead( _evalBoard.Handle, i2cAddress, writeData, readLength );
         }
 
         public override void Write(byte i2cAddress, byte[] writeData)
@@ -29,17 +28,14 @@ namespace DortaTor.Clock.Hardware
         {
             // The enum value is passed to the driver as-is, so the I2CSpeed numbering must agree
             // with what I2CSetSpeed expects.
-            int speedInt = (int)speed;
-            RaldarenClockEval.I2CSetSpeed( _evalBoard.Handle, speedInt );
+            RaldarenClockEval.I2CSetSpeed( _evalBoard.Handle, (int)speed );
         }
 
         public override int GetSpeed()
         {
-            byte[] i2cSpeed = new byte[1];
-            i2cSpeed = RaldarenClockEval.I2CGetSpeed( _evalBoard.Handle );
+            byte[] i2cSpeed = RaldarenClockEval.I2CGetSpeed( _evalBoard.Handle );
             // Only the first byte returned by the driver is used as the speed.
-            int i2cSpeedInt = (int)i2cSpeed[0];
-            return i2cSpeedInt;
+            return i2cSpeed[0];
         }
 
         public override int Ping(byte i2cAddress)

@@ -20,8 +20,7 @@ namespace DortaTor.Clock.Hardware
         {
             // The last argument tells the driver whether the board is wired four-wire; any other
             // connection is passed as false.
-            byte[] readData = RaldarenClockEval.SpiRead( _evalBoard.Handle, writeData, readLength, Connection == SpiConnection.FourWire );
-            return readData;
+            return RaldarenClockEval.SpiRead( _evalBoard.Handle, writeData, readLength, Connection == SpiConnection.FourWire );
         }
 
         public override void Write(byte[] writeData)

@@ -347,7 +347,7 @@ Namespace Clock
                 If Not CType(value, Object).Equals(_LSBFirstBitField) Then
                     ' Check for change in existing bitfield
 
-                    _LSBFirstBitField = CType(value, BitField)
+                    _LSBFirstBitField = value
                 End If
             End Set
         End Property
@@ -368,7 +368,7 @@ Namespace Clock
                 If Not CType(value, Object).Equals(_SDOActiveBitField) Then
                     ' Check for change in existing bitfield
 
-                    _SDOActiveBitField = CType(value, BitField)
+                    _SDOActiveBitField = value
                 End If
             End Set
         End Property

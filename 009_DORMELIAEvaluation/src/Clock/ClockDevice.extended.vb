@@ -67,11 +67,11 @@ Namespace Clock
 
         Public Function GetRegisters(ByVal field As BitField) As IEnumerable(Of Register) Implements IClockDevice.GetRegisters
 
-            ' Any exception, including a failed cast, gives an empty list. Callers cannot tell a
+            ' Any exception gives an empty list. Callers cannot tell a
             ' failure apart from a field with no registers.
             Try
                 Return New DortaTor.Memory.Enumerables.MapComponentContextEnumerable(Of DortaTor.Memory.Register)(
-                    CType(field, DortaTor.Memory.IMapComponent))
+                    field)
 
             Catch ex As Exception
                 ' If the field's target binding is not to a register (a site), then this error will occur
@@ -88,7 +88,7 @@ Namespace Clock
             ' bitfields.
             Try
                 Return New DortaTor.Memory.Enumerables.MapComponentContextEnumerable(Of DortaTor.Memory.BitField) _
-                    (CType(register, DortaTor.Memory.IMapComponent))
+                    (register)
 
             Catch ex As Exception
                 ' If the bitfield does not belong to a register (a site), then this error will occur

@@ -111,7 +111,7 @@ namespace DortaTor.Clock.Hardware.Imports
         static extern int _GetClkConfig(int handle, ref byte value);
 
         [DllImport(_DLL_NAME, EntryPoint = "DownloadFirmware")]
-        static extern _RET_ERROR _DownlaodFirmware(int handle, string filePath);
+        static extern _RET_ERROR _DownloadFirmware(int handle, string filePath);
 
         [DllImport(_DLL_NAME, EntryPoint = "SetAutoCSB")]
         static extern int _SetAutoCSB(int handle, byte value);
@@ -358,9 +358,7 @@ namespace DortaTor.Clock.Hardware.Imports
 
         public static int I2CPing_0(DllHandle handle, byte i2cAddress)
         {
-            var ret = _I2CPing_0(handle, i2cAddress);
-
-            return ret;
+            return _I2CPing_0(handle, i2cAddress);
         }
 
         public static byte GetPortConfig(DllHandle handle, FX2IOPort port)
@@ -478,7 +476,7 @@ namespace DortaTor.Clock.Hardware.Imports
         #region FireWare
         public static void DownloadFirmware(DllHandle handle, string filePath)
         {
-            var ret = _DownlaodFirmware(handle, filePath);
+            var ret = _DownloadFirmware(handle, filePath);
 
             // Only a non-success result throws: a missing file gives FileNotFoundException
             // carrying the path, a corrupted file and every other code give ApplicationException.

@@ -116,12 +116,11 @@ namespace DortaTor.Hardware.Protocols.I2C
         {
             if (_handler != null)
             {
-                int result = _handler.GetSpeed();
-                return result;
+                return _handler.GetSpeed();
             }
-            // -55 means no handler is attached. It is negative, so it reads as a failure under the
+            // No handler is attached. The code is negative, so it reads as a failure under the
             // Ping return convention.
-            return -55;
+            return (int)ERRORS.ERROR_NO_HANDLE;
         }
         /// <summary>
         /// Pings the device attached to the specified address.
@@ -132,10 +131,9 @@ namespace DortaTor.Hardware.Protocols.I2C
         {
             if (_handler != null)
             {
-                int result = _handler.Ping(i2cAddress);
-                return result;
+                return _handler.Ping(i2cAddress);
             }
-            return -55;
+            return (int)ERRORS.ERROR_NO_HANDLE;
         }
 
         /// <summary>
