@@ -16,11 +16,11 @@ namespace DortaTor.Memory
     /// </summary>
     public class BitImplementation
     {
-        /// <param name="isHardwareOnly">True for a field the chip's hardware really has.</param>
-        public BitImplementation(BitVector defaultData, bool isHardwareOnly, BitFieldAccessType accessType, bool isVisible)
+        /// <param name="isSoftwareDefined">True for a field the chip's hardware really has.</param>
+        public BitImplementation(BitVector defaultData, bool isSoftwareDefined, BitFieldAccessType accessType, bool isVisible)
         {
             DefaultData = defaultData;
-            IsSoftwareDefined = isHardwareOnly;
+            IsSoftwareDefined = isSoftwareDefined;
             AccessType = accessType;
             Visible = isVisible;
         }

@@ -25,7 +25,7 @@ typedef uint16_t wch;
 static char names[MAXVARS][160], values[MAXVARS][MAXLEN];
 static int count;
 
-static void to_utf8(const wch *s, char *out, int cap)
+static void to_ascii(const wch *s, char *out, int cap)
 {
     int n = 0;
     for (; s && *s && n < cap - 1; s++) out[n++] = (char)(*s < 128 ? *s : '?');
@@ -106,7 +106,7 @@ EXPORT int pyDeInitInterpreter(void) { count = 0; return 0; }
 EXPORT int pyExecStr(const wch *stmt, wch *err)
 {
     char text[MAXLEN], out[MAXLEN], *eq;
-    to_utf8(stmt, text, sizeof text);
+    to_ascii(stmt, text, sizeof text);
     err[0] = 0;
     eq = strchr(text, '=');
     if (!eq) { to_wide("SyntaxError: invalid syntax", err); return -1; }
@@ -122,7 +122,7 @@ EXPORT int pyExecStr(const wch *stmt, wch *err)
 EXPORT int pyGetValue(const wch *name, wch *value)
 {
     char key[160];
-    to_utf8(name, key, sizeof key);
+    to_ascii(name, key, sizeof key);
     to_wide(get(key, ""), value);
     return 0;
 }

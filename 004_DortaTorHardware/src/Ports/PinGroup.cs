@@ -97,13 +97,13 @@ namespace DortaTor.Hardware.Ports
             // direction, nothing changes even when individual pins differ.
             set
             {
-                PinDirection value1 = ((bool)((IPinField)this).Direction) ? PinDirection.Output : PinDirection.Input;
-                PinDirection value2 = ((bool)value) ? PinDirection.Output : PinDirection.Input;
-                if (value2 != value1)
+                PinDirection currentDirection = ((bool)((IPinField)this).Direction) ? PinDirection.Output : PinDirection.Input;
+                PinDirection newDirection = ((bool)value) ? PinDirection.Output : PinDirection.Input;
+                if (newDirection != currentDirection)
                 {
                     _changingDirection = true;
                     // Every child gets the same single value: 1 for output, 0 for input.
-                    int newValue = (value2 == PinDirection.Output) ? 1 : 0;
+                    int newValue = (newDirection == PinDirection.Output) ? 1 : 0;
                     foreach (KeyValuePair<BitVector.Section, IBitField> field in Fields)
                     {
                         (field.Value as IPinField).Direction = (BitVector)newValue;

@@ -127,11 +127,11 @@ namespace DortaTor.Memory.Wpf.ViewModels
         protected virtual void OnIsFocusedChanged(EventArgs e)
         {
             // Copy to temporary variable to be thread-safe.
-            EventHandler isFocused = this.IsFocusedChanged;
+            EventHandler handler = this.IsFocusedChanged;
             // Reading the delegate into a local means a handler removed on another thread between
             // the check and the call cannot leave a null to invoke.
-            if (isFocused != null)
-                isFocused(this, e);
+            if (handler != null)
+                handler(this, e);
         }
 
         #endregion Protected Methods

@@ -91,14 +91,14 @@ namespace Clock.Components.ViewModels
             I2CProtocol = WrappedProduct.Protocols.First(p => p.GetType().Equals(typeof(HscI2CProtocol))) as HscI2CProtocol;
             GpioProtocol = WrappedProduct.Protocols.First(p => p.GetType().Equals(typeof(GpioProtocol))) as GpioProtocol;
 
-            // Grabbing port groups
-            var resetPortGroup = GpioProtocol.PinGroups.FirstOrDefault(pg => pg.ID.Equals("RESETB"));
-            var syncPortGroup = GpioProtocol.PinGroups.FirstOrDefault(pg => pg.ID.Equals("SYNCB"));
+            // Grabbing pin groups
+            var resetPinGroup = GpioProtocol.PinGroups.FirstOrDefault(pg => pg.ID.Equals("RESETB"));
+            var syncPinGroup = GpioProtocol.PinGroups.FirstOrDefault(pg => pg.ID.Equals("SYNCB"));
 
             // Create the clock controller
             _controller = new StandardClockController(_GetBitFieldOrNull(IoUpdateBitField),
-                resetPortGroup,
-                syncPortGroup,
+                resetPinGroup,
+                syncPinGroup,
                 GpioProtocol.CreatePortController());
             // SPI is the starting register controller. _SetupRegisterProtocol replaces it when the
             // protocol changes or handlers are attached.

@@ -54,7 +54,7 @@ namespace DortaTor.Memory.Wpf.Generators.Field
         /// A null view model is tolerated here only; the other steps of GenerateElement dereference
         /// it.
         /// </summary>
-        protected virtual void AddDatabaseAttributes(XElement fieldElement)
+        protected virtual void AddToolTipAttributes(XElement fieldElement)
         {
             if(ViewModel != null)
             {
@@ -62,10 +62,10 @@ namespace DortaTor.Memory.Wpf.Generators.Field
                 if (ViewModel.UISettings.ToolTip.Trim() != string.Empty)
                 {
                     // 25000 ms keeps long tooltips open for 25 seconds.
-                    XAttribute visibilityAttribute
+                    XAttribute showDurationAttribute
                         = new XAttribute(XName.Get("ToolTipService.ShowDuration"), "25000");
 
-                    fieldElement.Add(visibilityAttribute);
+                    fieldElement.Add(showDurationAttribute);
 
                     // The tooltip content is built in a separate tree, so the styles are merged in
                     // locally for its elements to resolve.
@@ -225,7 +225,7 @@ namespace DortaTor.Memory.Wpf.Generators.Field
             XElement fieldElement = this.CreateControlElement(ElementName);
 
             this.AddElementContent(fieldElement);
-            this.AddDatabaseAttributes(fieldElement);
+            this.AddToolTipAttributes(fieldElement);
             this.AddStyleAttribute(fieldElement);
             this.AddDataContextAttribute(fieldElement);
             // The combo box and text box generators add their label and control here, as the last

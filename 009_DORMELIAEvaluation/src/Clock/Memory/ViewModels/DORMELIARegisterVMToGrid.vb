@@ -149,14 +149,14 @@ Public Class DORMELIARegisterVMToGrid
         Next
 
         ' Now iterate through the sorted lists of slices and draw the result
-        For rowOfSlices As Integer = 1 To sortedSlices.Count()
-            Dim slices As List(Of BitSlice) = sortedSlices(rowOfSlices - 1)
+        For row As Integer = 1 To sortedSlices.Count()
+            Dim slices As List(Of BitSlice) = sortedSlices(row - 1)
             ' The background row is added before the slice cells; later Grid children draw on top,
             ' so the cells cover it.
             AddDataRow(resultGrid)
             For Each slice In slices
                 Dim col As Integer = slice.TargetBinding.Section.High()
-                AddCell(resultGrid, slice, hCols - col, rowOfSlices)
+                AddCell(resultGrid, slice, hCols - col, row)
             Next
         Next
 
