@@ -35,8 +35,8 @@ Public Class DevCommWrapper
 
         ' In hex these addresses are 0x3001 to 0x300A, 0x301F to 0x3023, 0x3100 to 0x310C and
         ' 0x3200 to 0x320C.
-        Dim AddressesForIoUpdate As IEnumerable(Of Integer) = {12289, 12290, 12291, 12292, 12293, 12294, 12295, 12296, 12297, 12298, 12319, 12320, 12321, 12322, 12323, 12544, 12545, 12546, 12547, 12548, 12549, 12550, 12551, 12552, 12553, 12554, 12555, 12556, 12800, 12801, 12802, 12803, 12804, 12805, 12806, 12807, 12808, 12809, 12810, 12811, 12812}
-        ThisComponentManager = New Components.AD9546ComponentManager(AddressesForIoUpdate, "serial_port_io_update_reg", {"AD9546 Evaluation Board"})
+        Dim StatusRegisterAddresses As IEnumerable(Of Integer) = {12289, 12290, 12291, 12292, 12293, 12294, 12295, 12296, 12297, 12298, 12319, 12320, 12321, 12322, 12323, 12544, 12545, 12546, 12547, 12548, 12549, 12550, 12551, 12552, 12553, 12554, 12555, 12556, 12800, 12801, 12802, 12803, 12804, 12805, 12806, 12807, 12808, 12809, 12810, 12811, 12812}
+        ThisComponentManager = New Components.AD9546ComponentManager(StatusRegisterAddresses, "serial_port_io_update_reg", {"AD9546 Evaluation Board"})
         With ThisComponentManager.ClockViewModel
             ' Create the ClockDevice for which serial communication is to be established.
             DUT_SPIInfo = New DORMELIA.Evaluation.Device.HscSpiDeviceInfo()

@@ -37,7 +37,7 @@ Module FreqMath
         Dim msg As String
         Dim title As String
         Dim defaultVal As String
-        Dim LaunchWizardButton As String
+        Dim foutText As String
 
         ' Val reads only a leading number and returns 0 for non-numeric text, which fails the
         ' strict lower bound, so the prompt repeats until a value strictly between 0 and 3000 is
@@ -47,9 +47,9 @@ Module FreqMath
             msg = "Enter desired ouput frequency in MHz " & CStr(FOUTLO) & "< Fout < " & CStr(FOUTHI)
             title = "Output Frequency"
             defaultVal = "1474.56"
-            LaunchWizardButton = InputBox(msg, title, defaultVal, 100, 100)
+            foutText = InputBox(msg, title, defaultVal, 100, 100)
 
-        Loop Until FOUTLO < Val(LaunchWizardButton) And Val(LaunchWizardButton) < FOUTHI
+        Loop Until FOUTLO < Val(foutText) And Val(foutText) < FOUTHI
 
     End Sub
 

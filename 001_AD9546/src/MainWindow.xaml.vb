@@ -30,7 +30,7 @@ Public Class MainWindow
     Public Shared FreqLimits As New FreqLim
 
 
-    Public Shared _sh As Boolean = False
+    Public Shared _useHistory As Boolean = False
     Public Shared NewSetupFileLoaded As Boolean = False
     Protected WithEvents _ViewModelEventManager As ViewModelEvent
     Dim tempbfs() As String = {}
@@ -1837,17 +1837,17 @@ Public Class MainWindow
 #Region "Sequence History"
 
     Private Sub cbx_history_Unchecked(sender As Object, e As RoutedEventArgs) Handles cbx_history.Unchecked
-        _sh = False
+        _useHistory = False
         top_level.Ch0.dpll.sdm.entryInput(top_level.Ch0.dpll.sdm.bitfield_to_divide())
         top_level.Ch0.dpll.sdm.net_io(0).Frequency(top_level.Ch0.dpll.sdm._frequency(0))
     End Sub
 
     ''' <summary>
-    ''' Both history handlers set _sh first, then recompute the Ch0 SDM divide from the current
+    ''' Both history handlers set _useHistory first, then recompute the Ch0 SDM divide from the current
     ''' bitfields and push its frequency again.
     ''' </summary>
     Private Sub cbx_history_Checked(sender As Object, e As RoutedEventArgs) Handles cbx_history.Checked
-        _sh = True
+        _useHistory = True
         top_level.Ch0.dpll.sdm.entryInput(top_level.Ch0.dpll.sdm.bitfield_to_divide())
         top_level.Ch0.dpll.sdm.net_io(0).Frequency(top_level.Ch0.dpll.sdm._frequency(0))
     End Sub

@@ -82,8 +82,8 @@ Public Class block_divider_dpll_dds_nco
     Public Overrides Function bitfield_to_divide()
         Dim k As Double = fEntry.bitfield_to_divide 'ftw field value
         Dim m As Double = 2 ^ 48
-        If MainWindow._sh Then
-            ' When _sh is set and the feedback divider field is nonzero, that field replaces the
+        If MainWindow._useHistory Then
+            ' When _useHistory is set and the feedback divider field is nonzero, that field replaces the
             ' FTW as the denominator.
             If DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1)) <> 0 Then 'check if NCO Feedback Divider is not 0
 

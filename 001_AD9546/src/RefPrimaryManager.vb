@@ -278,7 +278,7 @@ Public Class RefPrimaryManager
         ' Receiver-mode and single-ended-mode changes affect enable. Receiver-mode and
         ' differential-mode changes affect the input error. The two flags keep each recalculation
         ' to its own causes.
-        Dim trigenCalc As Boolean = False
+        Dim errorTrig As Boolean = False
         Dim enableTrig As Boolean = False
         ' A field value equal to ReceiverMode.Diff (1) means differential. Any other value counts
         ' as single-ended.
@@ -289,7 +289,7 @@ Public Class RefPrimaryManager
             DifferentialBitfieldValue = value
             Differential = value
             enableTrig = True
-            trigenCalc = True
+            errorTrig = True
         End If
 
 
@@ -297,7 +297,7 @@ Public Class RefPrimaryManager
 
         If (DifferentialModeBitfieldValue <> modevalue) Or ForceUpdate Then
             DifferentialModeBitfieldValue = modevalue
-            trigenCalc = True
+            errorTrig = True
         End If
         modevalue = apiRef.receiver.single_ended_mode_div1.BitField.Data
         If (SingleEndedModeBitfieldValue <> modevalue) Or ForceUpdate Then
@@ -310,7 +310,7 @@ Public Class RefPrimaryManager
         If enableTrig Then
             CalcEnable()
         End If
-        If trigenCalc Then
+        If errorTrig Then
             CalcInputError()
         End If
 

@@ -902,16 +902,16 @@ Public Class Wizard
                 _out_primes_dpfd_div = _out_primes_dpfd_div.Concat(Primes(_out_primes_N_Dm_Div_2(0))).ToArray()
                 _out_primes_dpfd_div = _out_primes_dpfd_div.Concat(Primes(_out_primes_N_Dm_Div_2(1))).ToArray()
                 _mfrac = cancel(_out_primes_dpfd_div, _in_primes)
-                Dim _mdenom2 As Numerics.BigInteger = _mfrac(0)
-                Dim _mnum2 As Numerics.BigInteger = _mfrac(1)
+                Dim _mnum2 As Numerics.BigInteger = _mfrac(0)
+                Dim _mdenom2 As Numerics.BigInteger = _mfrac(1)
 
-                t_m = _mdenom2
-                _m_den = _mnum2
+                t_m = _mnum2
+                _m_den = _mdenom2
                 Dim Q As Double = t_m
                 Dim R As Double = _m_den
                 ' N is the integer quotient; the remainder over the reduced denominator gives
                 ' FRAC/MOD. E.g. 1000/3 gives N 333, FRAC 1, MOD 3.
-                Dim _nnow As UInteger = Math.Round(CDbl(BigInteger.DivRem(_mdenom2, _mnum2, _m_num)))
+                Dim _nnow As UInteger = Math.Round(CDbl(BigInteger.DivRem(_mnum2, _mdenom2, _m_num)))
                 Dim _Fnow1 As Double = CDbl(_m_num) / R
                 Dim _Fnow As UInteger
                 Dim _modnow As Double

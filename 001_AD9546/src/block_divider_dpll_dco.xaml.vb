@@ -55,7 +55,7 @@ Public Class block_divider_dpll_dco
         ' Example: n = 6 and f = 536,870,912 give 6 + 0.5 = 6.5.
         Dim m As Double = Math.Pow(2, 30)
 
-        If MainWindow._sh Then
+        If MainWindow._useHistory Then
             'bf_sdm_dither is LSB of sdm_frac bitfield
             If DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(2)) <> 0 Then
                 Dim _sdmFrac As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(3))

@@ -89,18 +89,18 @@ Partial Public Class frmWizardUpdated
 
     Public Sub LoadConfigurationJson()
 
-        Dim filewatcher As New OpenFileDialog()
-        filewatcher.DefaultExt = ".json"
-        filewatcher.Filter = "Setup Files (.json)|*.json"
+        Dim openDialog As New OpenFileDialog()
+        openDialog.DefaultExt = ".json"
+        openDialog.Filter = "Setup Files (.json)|*.json"
 
         ' Show open file dialog box
-        Dim result? As Boolean = filewatcher.ShowDialog()
+        Dim result? As Boolean = openDialog.ShowDialog()
 
         Dim myFile As String = Nothing
         ' Process open file dialog box results
         If result = True Then
             ' Open document
-            myFile = filewatcher.FileName
+            myFile = openDialog.FileName
         End If
 
         ' A cancelled dialog leaves myFile as Nothing, so nothing is parsed and no message
@@ -156,17 +156,17 @@ Partial Public Class frmWizardUpdated
     End Function
 
     Private Sub SaveConfigurationJson()
-        Dim filewatcher As New SaveFileDialog()
-        filewatcher.DefaultExt = "." & configExt
-        filewatcher.Filter = "Configuration Files (.json)|*.json"
+        Dim saveDialog As New SaveFileDialog()
+        saveDialog.DefaultExt = "." & configExt
+        saveDialog.Filter = "Configuration Files (.json)|*.json"
 
         ' Show save file dialog box
-        Dim result? As Boolean = filewatcher.ShowDialog()
+        Dim result? As Boolean = saveDialog.ShowDialog()
 
         Dim myFile As String = Nothing
         ' Process save file dialog box results
         If result = True Then
-            myFile = filewatcher.FileName
+            myFile = saveDialog.FileName
         End If
 
         If Not myFile Is Nothing Then

@@ -134,7 +134,7 @@ Partial Public Class input_display
         End Set
     End Property
 
-    Private Sub textOUT_GotFocus(sender As Object, e As RoutedEventArgs) Handles textIN.GotFocus
+    Private Sub textIN_GotFocus(sender As Object, e As RoutedEventArgs) Handles textIN.GotFocus
         selected = True
         UpdateFill()
     End Sub

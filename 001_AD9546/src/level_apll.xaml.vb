@@ -54,13 +54,13 @@ Public Class level_apll
     Public Overrides Sub SetFrequencyLimits(ByVal limits As FreqLim)
         MyBase.SetFrequencyLimits(limits)
         ' Channel must be set before this call because it selects which VCO limits apply.
-        Dim f As Double = limits.min.apll.vco(Channel)
-        Dim ff As Double = limits.max.apll.vco(Channel)
+        Dim fmin As Double = limits.min.apll.vco(Channel)
+        Dim fmax As Double = limits.max.apll.vco(Channel)
         Dim b As List(Of baseBlock) = New List(Of baseBlock) From {osc}
         For Each bb As baseBlock In b
             For Each hh As net_generic In bb._linkedgnets
-                hh._fminimum = f
-                hh._fmaximum = ff
+                hh._fminimum = fmin
+                hh._fmaximum = fmax
             Next
         Next
         ' p and m are added after the osc loop, so only osc's nets get the VCO range, while p and
@@ -68,56 +68,56 @@ Public Class level_apll
         b.Add(p)
         b.Add(m)
         For Each bb As baseBlock In b
-            bb._fminimum = f
-            bb._fmaximum = ff
+            bb._fminimum = fmin
+            bb._fmaximum = fmax
         Next
-        osc_freq._fminimum = f
-        osc_freq._fmaximum = ff
+        osc_freq._fminimum = fmin
+        osc_freq._fmaximum = fmax
 
-        f = limits.min.dist.fin
-        ff = limits.max.dist.fin
+        fmin = limits.min.dist.fin
+        fmax = limits.max.dist.fin
         b = New List(Of baseBlock) From {p}
         For Each bb As baseBlock In b
             For Each hh As net_generic In bb._linkedgnets
-                hh._fminimum = f
-                hh._fmaximum = ff
+                hh._fminimum = fmin
+                hh._fmaximum = fmax
             Next
         Next
 
-        f = limits.min.apll.pfd
-        ff = limits.max.apll.pfd
+        fmin = limits.min.apll.pfd
+        fmax = limits.max.apll.pfd
         b = New List(Of baseBlock) From {pfd, lf}
         For Each c As baseBlock In b
-            c._fminimum = f
-            c._fmaximum = ff
+            c._fminimum = fmin
+            c._fmaximum = fmax
         Next
         ' m joins only now, so the m block keeps the VCO limits set above while its linked nets
         ' and hops take the PFD range of its divided-down output.
         b.Add(m)
         For Each bb As baseBlock In b
             For Each hh As net_generic In bb._linkedgnets
-                hh._fminimum = f
-                hh._fmaximum = ff
+                hh._fminimum = fmin
+                hh._fmaximum = fmax
             Next
             For Each hh As net_hop In bb._linked_hops
-                hh._fminimum = f
-                hh._fmaximum = ff
+                hh._fminimum = fmin
+                hh._fmaximum = fmax
             Next
         Next
         For Each nd As net_display In {pfd_freq0, pfd_freq1}
-            nd._fminimum = f
-            nd._fmaximum = ff
+            nd._fminimum = fmin
+            nd._fmaximum = fmax
         Next
-        f = limits.min.control
-        ff = limits.max.control
+        fmin = limits.min.control
+        fmax = limits.max.control
         ' b still holds pfd, lf and m, so their control nets take the control range.
         For Each bb As baseBlock In b
             For Each hh As net_control In bb._linkedcontrolnets
-                hh._fminimum = f
-                hh._fmaximum = ff
+                hh._fminimum = fmin
+                hh._fmaximum = fmax
             Next
         Next
-        control._fminimum = f
-        control._fmaximum = ff
+        control._fminimum = fmin
+        control._fmaximum = fmax
     End Sub
 End Class

@@ -111,7 +111,7 @@ GetType(net_hop),
 
 
     ''' <summary>
-    ''' Here yo is the x coordinate and xo the y offset. The line runs from y=5 to y=-5 at x=4.5.
+    ''' The line runs from y=5 to y=-5 at x=4.5.
     ''' The arc spans y=4 to y=-4. The 1x1 radius is too small for that 8-unit span, so WPF scales
     ''' it up to 4, a half circle.
     ''' </summary>
@@ -121,13 +121,13 @@ GetType(net_hop),
         Dim pf As New PathFigure()
 
 
-        Dim yo As Double = 4.5
-        Dim xo As Double = -5
+        Dim xo As Double = 4.5
+        Dim yo As Double = -5
 
-        pf.StartPoint = New Point(yo, 10 + xo)
-        pf.Segments.Add(New PolyLineSegment(New Point() {New Point(yo, 9 + xo)}, True))
-        pf.Segments.Add(New ArcSegment(New Point(yo, 1 + xo), New Size(1, 1), 0, False, SweepDirection.Clockwise, True))
-        pf.Segments.Add(New PolyLineSegment(New Point() {New Point(yo, 0 + xo)}, True))
+        pf.StartPoint = New Point(xo, 10 + yo)
+        pf.Segments.Add(New PolyLineSegment(New Point() {New Point(xo, 9 + yo)}, True))
+        pf.Segments.Add(New ArcSegment(New Point(xo, 1 + yo), New Size(1, 1), 0, False, SweepDirection.Clockwise, True))
+        pf.Segments.Add(New PolyLineSegment(New Point() {New Point(xo, 0 + yo)}, True))
         rtn.Figures.Add(pf)
 
 

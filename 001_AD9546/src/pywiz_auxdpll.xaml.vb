@@ -81,7 +81,7 @@ Public Class pywiz_auxdpll
     End Sub
 
     'Properties
-    Protected Sub SyncFrequency(ByVal valueRef As String) Handles InputBandwidth.Sync
+    Protected Sub SyncBandwidth(ByVal valueRef As String) Handles InputBandwidth.Sync
         input_lbw.Value = valueRef
         UpdateWizInputParam(input_lbw)
     End Sub

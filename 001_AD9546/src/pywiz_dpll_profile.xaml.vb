@@ -520,7 +520,7 @@ Partial Public Class pywiz_dpll_profile
         Me.CheckConfigurationErrors()
     End Sub
 
-    Protected Sub SyncFrequency(valueRef As String) Handles InputBandwidth.Sync
+    Protected Sub SyncBandwidth(valueRef As String) Handles InputBandwidth.Sync
         input_lbw.Value = valueRef
         UpdateWizInputParam(input_lbw)
     End Sub
