@@ -64,8 +64,7 @@ Public Class PinGroupsViewModel : Inherits ViewModelBase : Implements DortaTor.C
     ''' <remarks>If no hardware is connected, all known pin groups are exposed;
     ''' otherwise only the mapped groups are exposed. This runs on every hardware change</remarks>
     Protected Sub _UpdatePinGroups()
-        ' This local shares the field's name; the field is reached only through Me. below.
-        Dim _pinGroups As New List(Of PinGroupViewModel)
+        Dim groupViewModels As New List(Of PinGroupViewModel)
 
         '- we are not connected, so get all known groups
         If Not (_pmvm.IsSelectedHardwareConnected) Then
@@ -73,18 +72,18 @@ Public Class PinGroupsViewModel : Inherits ViewModelBase : Implements DortaTor.C
             ' groups are.
             For Each _Group In _cvm.GpioProtocol.PinGroups
                 Dim vm As New PinGroupViewModel(_Group)
-                _pinGroups.Add(vm)
+                groupViewModels.Add(vm)
             Next
         Else
             '- find exposed pingroups
             For Each _mappedgroup In _cvm.GpioProtocol.MappedGroups
                 Dim vm As New PinGroupViewModel(_mappedgroup)
-                _pinGroups.Add(vm)
+                groupViewModels.Add(vm)
             Next
         End If
 
         '- set exposed property
-        Me._pinGroups = CollectionViewSource.GetDefaultView(_pinGroups)
+        Me._pinGroups = CollectionViewSource.GetDefaultView(groupViewModels)
         ' Each rebuild produces a new list and a new default view, so any selection or sorting on
         ' the old view is lost. The notification makes bindings pick up the new view.
         onPropertyChanged("PinGroups")

@@ -6,7 +6,7 @@ Public Class PyWizComboBoxItem
     ''' <summary>
     ''' Index reads -1 until a caller assigns one.
     ''' </summary>
-    Private _value As Integer = -1
+    Private _index As Integer = -1
     Private _Catagory As String
 
     Sub New()
@@ -17,10 +17,10 @@ Public Class PyWizComboBoxItem
 
     Property Index As Integer
         Get
-            Return _value
+            Return _index
         End Get
         Set(ByVal value As Integer)
-            _value = value
+            _index = value
         End Set
     End Property
 

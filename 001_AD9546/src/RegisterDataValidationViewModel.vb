@@ -55,11 +55,11 @@ Public Class RegisterDataValidationViewModel
         ' initialize data formatting info
         _DataFormatInfo = New Dictionary(Of RegisterDataTextFormat, RegisterDataFormatInfo)
         ' Both patterns also match an empty string; empty text is rejected separately in
-        ' VaidateData before the pattern is tried. The regex is built with IgnoreCase, so "A-F" is
+        ' ValidateData before the pattern is tried. The regex is built with IgnoreCase, so "A-F" is
         ' accepted too.
         Dim hexPattern As String = "^[a-f0-9]*$"
         Dim binPattern As String = "^[0-1]*$"
-        ' Every enum value needs an entry here, because VaidateData looks up the current format
+        ' Every enum value needs an entry here, because ValidateData looks up the current format
         ' and would throw KeyNotFoundException otherwise.
         _DataFormatInfo.Add(RegisterDataTextFormat.Hex, New RegisterDataFormatInfo("hexadecimal", 16, hexPattern))
         _DataFormatInfo.Add(RegisterDataTextFormat.Bin, New RegisterDataFormatInfo("binary", 2, binPattern))
@@ -169,7 +169,7 @@ Public Class RegisterDataValidationViewModel
                 ' validate data
                 Dim val As New BitVector(_wrappedRegister.Data)
                 ' perform validation
-                Dim msg As String = Me.VaidateData(val)
+                Dim msg As String = Me.ValidateData(val)
                 If Not (String.IsNullOrEmpty(msg)) Then
                     Me.IsValid = False
                     Return msg
@@ -185,11 +185,11 @@ Public Class RegisterDataValidationViewModel
     ''' <summary> Validates the data text and converts it to the specified <paramref name="value">data</paramref>.</summary>
     ''' <param name="value">The value that receives the converted data.</param>
     ''' <returns>A string containing the validation error message.</returns>
-    Protected Overridable Function VaidateData(ByRef value As BitVector) As String
+    Protected Overridable Function ValidateData(ByRef value As BitVector) As String
         ' An empty message means the text is valid and value has been set.
         Dim msg As String = ""
-        Dim param As String = _DataFormatInfo(Me.DataFormat).ValidatePattern
-        Dim regex As Regex = New Regex(param, RegexOptions.IgnoreCase)
+        Dim pattern As String = _DataFormatInfo(Me.DataFormat).ValidatePattern
+        Dim regex As Regex = New Regex(pattern, RegexOptions.IgnoreCase)
         ' Null, empty and whitespace-only text are all rejected here.
         If String.IsNullOrEmpty(_dataText) Or String.IsNullOrWhiteSpace(_dataText) Then
             msg = "Please enter a value!"

@@ -197,19 +197,19 @@ Public Class SystemClockManager
     Public Sub UpdateDivideValue(ByVal divide As Double, ByVal ref As BitFieldContainer)
 
         ' Determine the display offset
-        Dim _ref As DortaTor.Memory.BitFields.RangeUISettings
+        Dim rangeSettings As DortaTor.Memory.BitFields.RangeUISettings
 
         ' this is a bit hacky.  Should add these to the divider controls...
-        _ref = ref.BitField.UISettings
+        rangeSettings = ref.BitField.UISettings
 
         Dim hex_divide As UInt64
 
         ' Range Check, rounding
         hex_divide = divide
-        hex_divide = Math.Max(hex_divide, _ref.DisplayMinimum)
-        hex_divide = Math.Min(hex_divide, _ref.DisplayMaximum)
+        hex_divide = Math.Max(hex_divide, rangeSettings.DisplayMinimum)
+        hex_divide = Math.Min(hex_divide, rangeSettings.DisplayMaximum)
         ' The clamped display value is shifted by DisplayOffset to get the raw register code.
-        hex_divide = hex_divide - _ref.DisplayOffset
+        hex_divide = hex_divide - rangeSettings.DisplayOffset
 
         ' Convert to hex
         ref.SetBitFieldValue(Hex(hex_divide))
@@ -217,10 +217,10 @@ Public Class SystemClockManager
     Sub UpdateExpDivideValue(ByVal divide As Double, ByVal ref As BitFieldContainer)
 
         ' Determine the display offset
-        Dim _ref As DortaTor.Memory.BitFields.RangeUISettings
+        Dim rangeSettings As DortaTor.Memory.BitFields.RangeUISettings
 
         ' this is a bit hacky.  Should add these to the divider controls...
-        _ref = ref.BitField.UISettings
+        rangeSettings = ref.BitField.UISettings
 
         Dim hex_divide As UInt64 = divide
         Dim exp_divide As UInt16 = 0
@@ -234,9 +234,9 @@ Public Class SystemClockManager
         End While
 
         ' Range Check, rounding
-        exp_divide = Math.Max(exp_divide, _ref.DisplayMinimum)
-        exp_divide = Math.Min(exp_divide, _ref.DisplayMaximum)
-        exp_divide = exp_divide - _ref.DisplayOffset
+        exp_divide = Math.Max(exp_divide, rangeSettings.DisplayMinimum)
+        exp_divide = Math.Min(exp_divide, rangeSettings.DisplayMaximum)
+        exp_divide = exp_divide - rangeSettings.DisplayOffset
 
         ' Update Divider Register
         ref.SetBitFieldValue(Hex(exp_divide))

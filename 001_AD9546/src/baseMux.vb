@@ -101,7 +101,7 @@ Public Class baseMux
             Return True
         End If
     End Function
-    Protected Overridable Sub selection_to_bitfield(ByVal [bool] As Int32)
+    Protected Overridable Sub selection_to_bitfield(ByVal selection As Int32)
     End Sub
 
     Protected Overrides Sub associateBitfields()

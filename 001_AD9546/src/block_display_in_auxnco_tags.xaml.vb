@@ -27,7 +27,7 @@ Partial Public Class block_display_in_auxnco_tags
     Private _auxncoRef As aux_ncoContainer
     Private tagBfs As New List(Of String)
 
-    Private _tags As Double
+    Private _tagRatio As Double
     ''' <summary>
     ''' Ratio limits stay zero until read from the tag bitfield's UI settings.
     ''' </summary>
@@ -134,21 +134,21 @@ Partial Public Class block_display_in_auxnco_tags
     ''' </summary>
     Protected Sub freq_to_bitfield(ByVal freq As Double, Optional ByVal _i As Integer = 0)
 
-        Dim maxRatio As Double = Me.RatioMin
+        Dim newRatio As Double = Me.RatioMin
         If freq = 0 Then
-            maxRatio = Me.RatioMin
+            newRatio = Me.RatioMin
         ElseIf freq >= Me._frequency(1) Then
-            maxRatio = 1
+            newRatio = 1
 
         ElseIf freq <= Me._fmaxLimit And freq >= Me._fmin Then
-            maxRatio = Math.Max(Math.Min(Math.Round((Me._frequency(1) / freq)), Me.RatioMax), Me.RatioMin)
+            newRatio = Math.Max(Math.Min(Math.Round((Me._frequency(1) / freq)), Me.RatioMax), Me.RatioMin)
 
         End If
 
         ' An unchanged ratio writes nothing, so no bitfield change arrives, and the display is
         ' refreshed directly.
-        If Not maxRatio = Me.TagRatio Then
-            Me.TagRatio = maxRatio
+        If Not newRatio = Me.TagRatio Then
+            Me.TagRatio = newRatio
             ' The register holds the ratio minus the display offset in hex, e.g. ratio 3 with
             ' offset 1 writes "2".
             Me._auxncoRef.tag_ratio.SetBitFieldValue(Hex(Me.TagRatio - Me.RatioOffset))
@@ -198,10 +198,10 @@ Partial Public Class block_display_in_auxnco_tags
     End Property
     Public Property TagRatio As Double
         Get
-            Return Me._tags
+            Return Me._tagRatio
         End Get
         Set(value As Double)
-            Me._tags = value
+            Me._tagRatio = value
             Me.NotifyPropertyChanged("TagRatio")
         End Set
     End Property

@@ -31,10 +31,10 @@ Partial Public Class block_mux_pll2
     Protected Overrides Function bitfield_to_selection()
         Return CBool(DevCommWrapper.GetBitfieldValueBuffer(_selectionbf(0)))
     End Function
-    Protected Overloads Sub selection_to_bitfield(ByVal bool As Short)
+    Protected Overloads Sub selection_to_bitfield(ByVal selection As Short)
         'parse value for bitfield value
         '0, 1
-        DevCommWrapper.SetBitfield(_selectionbf(0), Hex(bool))
+        DevCommWrapper.SetBitfield(_selectionbf(0), Hex(selection))
 
     End Sub
     Public Overrides Sub initializeBFStates(Optional update As Boolean = False)

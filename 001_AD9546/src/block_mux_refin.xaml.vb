@@ -176,12 +176,12 @@ Partial Public Class block_mux_refin
     Protected Overrides Function bitfield_to_selection()
         Return CDbl(DevCommWrapper.GetBitfieldValueBuffer(_selectionbf(0)))
     End Function
-    Protected Overrides Sub selection_to_bitfield(ByVal bool As Integer)
+    Protected Overrides Sub selection_to_bitfield(ByVal selection As Integer)
         'parse value for bitfield value
         '0, 1
         'bits 21, 22, 23, 24
         'hex is equivalent to binary number with 0 as LSB in bitfield
-        DevCommWrapper.SetBitfield(_selectionbf(0), Hex(bool))
+        DevCommWrapper.SetBitfield(_selectionbf(0), Hex(selection))
     End Sub
     Protected Sub bitfield_to_mansel()
         ' Only values above 1 tick the box; 0 and 1 both leave it unchecked.

@@ -223,7 +223,7 @@ Partial Public Class block_osc_control
     End Function
 
 
-    Protected Overridable Sub cal_to_bitfield(ByVal [bool] As Integer)
+    Protected Overridable Sub cal_to_bitfield(ByVal calibration As Integer)
 
     End Sub
 

@@ -48,14 +48,14 @@ Public Class block_pfd_ad9546
     End Function
     Protected Function ErrorCheckInputs() As Boolean
         ' Tag rates are checked only on a tagged side, so unused tag slots never raise an error.
-        Dim _received As Boolean = ErrorCheckFrequency(InputCarrier) Or ErrorCheckFrequency(FeedbackCarrier)
+        Dim inError As Boolean = ErrorCheckFrequency(InputCarrier) Or ErrorCheckFrequency(FeedbackCarrier)
         If IsInputTagged Then
-            _received = _received Or ErrorCheckFrequency(InputTagRate)
+            inError = inError Or ErrorCheckFrequency(InputTagRate)
         End If
         If IsFeedbackTagged Then
-            _received = _received Or ErrorCheckFrequency(FeedbackTagRate)
+            inError = inError Or ErrorCheckFrequency(FeedbackTagRate)
         End If
-        Return _received
+        Return inError
     End Function
 
     Public Overrides Sub error_check(Optional ByVal index As Short = 0)

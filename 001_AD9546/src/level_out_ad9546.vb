@@ -157,8 +157,8 @@ Partial Public Class level_out_ad9546
         Dim fminimum As Double = limits.min.dist.fin
         Dim fmaximum As Double = limits.max.dist.fin
 
-        Dim bc2 As New List(Of baseBlock) From {qa, qaUntagged, modulator}
-        For Each b As baseBlock In bc2
+        Dim blocks As New List(Of baseBlock) From {qa, qaUntagged, modulator}
+        For Each b As baseBlock In blocks
             b._fminimum = fminimum
             b._fmaximum = fmaximum
         Next
@@ -167,8 +167,8 @@ Partial Public Class level_out_ad9546
         fmaximum = limits.max.dist.fout
 
         ' From here on fminimum and fmaximum hold fout, and buffer0's nets get them as well.
-        bc2.Add(buffer0)
-        For Each b As baseBlock In bc2
+        blocks.Add(buffer0)
+        For Each b As baseBlock In blocks
             For Each g As net_generic In b._linkedgnets
                 g._fminimum = fminimum
                 g._fmaximum = fmaximum
@@ -179,15 +179,15 @@ Partial Public Class level_out_ad9546
             Next
         Next
 
-        bc2 = New List(Of baseBlock) From {buffer0, output.carrier}
-        For Each b As baseBlock In bc2
+        blocks = New List(Of baseBlock) From {buffer0, output.carrier}
+        For Each b As baseBlock In blocks
             b._fminimum = fminimum
             b._fmaximum = fmaximum
         Next
 
         If HasExternalTags Then
-            bc2 = New List(Of baseBlock) From {output.embedded}
-            For Each b As baseBlock In bc2
+            blocks = New List(Of baseBlock) From {output.embedded}
+            For Each b As baseBlock In blocks
                 b._fminimum = fminimum
                 b._fmaximum = fmaximum
                 ' Reads Manager, so SetManager must run before this or it throws

@@ -160,14 +160,14 @@ Public Class level_wizFeature
         Dim bulge, bw As Double
         Dim PF As PathFigure
         Dim PG As PathGeometry
-        Dim outerPx, innerPx As UShort(,)
+        Dim xPx, yPx As UShort(,)
         Dim bulges As Double() = {0.0, 7.25}
         Dim arcPaths As Shapes.Path() = {_RbContainer, _RbInline}
         Dim p0, p1, p2 As Point
         Dim firstpx As UShort = 20 'must be evenly space, 4px
         bw = 4.0
         ' Container (bulge 0) takes 6 rows, inline (bulge 7.25) takes 8. Each row gives x from
-        ' outerPx and y from innerPx for three points: a line runs to p0, then a Bezier bends
+        ' xPx and y from yPx for three points: a line runs to p0, then a Bezier bends
         ' through p1 into p2, rounding one corner by bw. With W = _ctrlw + _expW, container row 0
         ' is x {W-4, W, W}, y {0, 0, 4}, the top-right corner.
         For arcIndex As UShort = 0 To 1  '2 arcs
@@ -176,7 +176,7 @@ Public Class level_wizFeature
             If arcIndex <> 0 Then
                 ' The two extra inline rows cut a firstpx-wide notch into the top-right corner.
                 ' The edge drops at x = W-20 from y≈7 to y = 20, then runs right to W-7.25.
-                outerPx = New UShort(,) {{CUShort(Me._ctrlw + Me._expW - bw / 2 - firstpx), CUShort(Me._ctrlw + Me._expW - firstpx), CUShort(Me._ctrlw + Me._expW - firstpx)}, _
+                xPx = New UShort(,) {{CUShort(Me._ctrlw + Me._expW - bw / 2 - firstpx), CUShort(Me._ctrlw + Me._expW - firstpx), CUShort(Me._ctrlw + Me._expW - firstpx)}, _
                                         {CUShort(Me._ctrlw + Me._expW - firstpx), CUShort(Me._ctrlw + Me._expW - firstpx), CUShort(Me._ctrlw + Me._expW - firstpx + bw / 2)}, _
                                         {CUShort(Me._ctrlw + Me._expW - bulge - bw / 2), CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge)}, _
                                         {CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge - bw)}, _
@@ -184,7 +184,7 @@ Public Class level_wizFeature
                                         {CUShort(Me._ctrlw + bulge), CUShort(Me._ctrlw + bulge), CUShort(Me._ctrlw + bulge - bw)}, _
                                         {CUShort(bulge + bw), CUShort(bulge), CUShort(bulge)}, _
                                         {CUShort(bulge), CUShort(bulge), CUShort(bulge + bw)}}
-                innerPx = New UShort(,) {{CUShort(bulge), CUShort(bulge), CUShort(bulge + bw / 2)}, _
+                yPx = New UShort(,) {{CUShort(bulge), CUShort(bulge), CUShort(bulge + bw / 2)}, _
                                         {CUShort(firstpx - bw / 2), firstpx, firstpx}, _
                                         {firstpx, firstpx, CUShort(firstpx + bw / 2)}, _
                                         {CUShort(Me._expH - bulge - bw), CUShort(Me._expH - bulge), CUShort(Me._expH - bulge)}, _
@@ -196,13 +196,13 @@ Public Class level_wizFeature
                 ' CUShort throws OverflowException on a negative result, so _ctrlh and _expH must
                 ' be at least bulge + bw (about 11) or this fails. It also rounds, so 7.25 becomes
                 ' 7 and 11.25 becomes 11.
-                outerPx = New UShort(,) {{CUShort(Me._ctrlw + Me._expW - bw - bulge), CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge)}, _
+                xPx = New UShort(,) {{CUShort(Me._ctrlw + Me._expW - bw - bulge), CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge)}, _
                                         {CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge), CUShort(Me._ctrlw + Me._expW - bulge - bw)}, _
                                         {CUShort(Me._ctrlw + bulge + bw), CUShort(Me._ctrlw + bulge), CUShort(Me._ctrlw + bulge)}, _
                                         {CUShort(Me._ctrlw + bulge), CUShort(Me._ctrlw + bulge), CUShort(Me._ctrlw + bulge - bw)}, _
                                         {CUShort(bulge + bw), CUShort(bulge), CUShort(bulge)}, _
                                         {CUShort(bulge), CUShort(bulge), CUShort(bulge + bw)}}
-                innerPx = New UShort(,) {{CUShort(bulge), CUShort(bulge), CUShort(bulge + bw)}, _
+                yPx = New UShort(,) {{CUShort(bulge), CUShort(bulge), CUShort(bulge + bw)}, _
                                         {CUShort(Me._expH - bulge - bw), CUShort(Me._expH - bulge), CUShort(Me._expH - bulge)}, _
                                         {CUShort(Me._expH - bulge), CUShort(Me._expH - bulge), CUShort(Me._expH - bulge - bw)}, _
                                         {CUShort(Me._ctrlh - bulge + bw), CUShort(Me._ctrlh - bulge), CUShort(Me._ctrlh - bulge)}, _
@@ -212,9 +212,9 @@ Public Class level_wizFeature
 
             ' The upper bound is 5 or 7, matching the 6 or 8 rows built above.
             For segIndex As UShort = 0 To CUShort(5 + 2 * arcIndex)
-                p0 = New Point(outerPx(segIndex, 0), innerPx(segIndex, 0))
-                p1 = New Point(outerPx(segIndex, 1), innerPx(segIndex, 1))
-                p2 = New Point(outerPx(segIndex, 2), innerPx(segIndex, 2))
+                p0 = New Point(xPx(segIndex, 0), yPx(segIndex, 0))
+                p1 = New Point(xPx(segIndex, 1), yPx(segIndex, 1))
+                p2 = New Point(xPx(segIndex, 2), yPx(segIndex, 2))
                 PF.Segments.Add(New LineSegment(p0, True))
                 PF.Segments.Add(New BezierSegment(p0, p1, p2, True))
             Next

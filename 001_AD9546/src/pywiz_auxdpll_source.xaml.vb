@@ -94,7 +94,7 @@ Partial Class pywiz_auxdpll_source : Inherits base_pywiz
         Dim profEnumUI As EnumUISettings
         Dim item As EnumUISettingsItem
 
-        Dim selected As PyWizComboBoxItem
+        Dim sourceItem As PyWizComboBoxItem
         Dim items As New ObservableCollection(Of PyWizComboBoxItem)
 
         ' Only keys that appear both in the source name dictionary and in this bitfield's UI enum
@@ -107,19 +107,19 @@ Partial Class pywiz_auxdpll_source : Inherits base_pywiz
                 ' Exit For stops at the first matching enum value, so each dictionary key adds at
                 ' most one item.
                 If entry.Key = item.Value Then
-                    selected = New PyWizComboBoxItem()
-                    selected.Name = "AuxDPLLsrc_" & entry.Key.ToString
-                    selected.Content = entry.Value
-                    selected.Index = entry.Key
+                    sourceItem = New PyWizComboBoxItem()
+                    sourceItem.Name = "AuxDPLLsrc_" & entry.Key.ToString
+                    sourceItem.Content = entry.Value
+                    sourceItem.Index = entry.Key
                     If item.Value < 31 Then
-                        selected.DataContext = TopRef
+                        sourceItem.DataContext = TopRef
                         ' The binding path is the display name plus "Enable" on TopRef.
                         ' pywiz_auxnco raises Name & "Enable", so an item whose display name
                         ' equals a page name, such as AuxNCO0, follows that page's enable state.
-                        selected.SetBinding(IsEnabledProperty, New Binding(selected.Content + "Enable"))
+                        sourceItem.SetBinding(IsEnabledProperty, New Binding(sourceItem.Content + "Enable"))
                     End If
-                    selected.Style = Me.Resources.Item("PyWizProfileComboBoxItem")
-                    items.Add(selected)
+                    sourceItem.Style = Me.Resources.Item("PyWizProfileComboBoxItem")
+                    items.Add(sourceItem)
                     Exit For
                 End If
             Next item

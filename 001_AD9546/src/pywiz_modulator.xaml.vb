@@ -17,23 +17,23 @@ Partial Public Class pywiz_modulator
     Dim stepParam As pyWizBitfieldParam
     Protected Overrides Sub InitOutputParams()
         Dim param As pyWizBitfieldParam
-        Dim BFC As BitFieldContainer
-        Dim BFC2 As BitFieldContainer
+        Dim enableField As BitFieldContainer
+        Dim counterField As BitFieldContainer
         ' Index 0 selects the A bitfields, 1 selects B, and any other value selects C.
         If _index = 0 Then
-            BFC = _apiRef.channel(_ch).distribution.mod_en_a
-            BFC2 = _apiRef.channel(_ch).distribution.mod_counter_a
+            enableField = _apiRef.channel(_ch).distribution.mod_en_a
+            counterField = _apiRef.channel(_ch).distribution.mod_counter_a
         ElseIf _index = 1 Then
-            BFC = _apiRef.channel(_ch).distribution.mod_en_b
-            BFC2 = _apiRef.channel(_ch).distribution.mod_counter_b
+            enableField = _apiRef.channel(_ch).distribution.mod_en_b
+            counterField = _apiRef.channel(_ch).distribution.mod_counter_b
         Else
-            BFC = _apiRef.channel(_ch).distribution.mod_en_c
-            BFC2 = _apiRef.channel(_ch).distribution.mod_counter_c
+            enableField = _apiRef.channel(_ch).distribution.mod_en_c
+            counterField = _apiRef.channel(_ch).distribution.mod_counter_c
         End If
 
         param = _
             New pyWizBitfieldParam(Me, _
-                                    BFC, _
+                                    enableField, _
                                     wizObj, _
                                     "EnableOutput")
         _output_params.Add(param.Method, param)
@@ -41,7 +41,7 @@ Partial Public Class pywiz_modulator
 
         param = _
             New pyWizBitfieldParam(Me, _
-                                    BFC2, _
+                                    counterField, _
                                     wizObj, _
                                     "Counter")
         _output_params.Add(param.Method, param)

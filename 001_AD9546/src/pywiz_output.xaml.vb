@@ -12,7 +12,7 @@ Class pywiz_output
     Private outdivParam As pyWizBitfieldParam
     Private halfdivParam As pyWizBitfieldParam
     Private pdParam As pyWizBitfieldParam
-    Private sourceParam As pyWizBitfieldParam
+    Private clockTwoParam As pyWizBitfieldParam
 
     ''' <summary>
     ''' InitInputParams replaces these three. Until then they keep the fields non-null for Enable
@@ -82,7 +82,7 @@ Class pywiz_output
 
         _paramRef = New pyWizBitfieldParam(Me, _regRef, wizObj, "ClockTwo")
         _output_params.Add(_paramRef.Method, _paramRef)
-        sourceParam = _paramRef
+        clockTwoParam = _paramRef
 
     End Sub
 
@@ -213,7 +213,7 @@ Class pywiz_output
 
     ReadOnly Property ClockTwo() As String
         Get
-            Return Me.OutputReturn(sourceParam)
+            Return Me.OutputReturn(clockTwoParam)
         End Get
     End Property
 
