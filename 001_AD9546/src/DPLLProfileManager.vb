@@ -363,7 +363,7 @@ Public Class DpllProfileManager
     ''' writes 0 (LoopModeType.Pbo).
     ''' </summary>
     Protected Sub SetHitless()
-        If HitlessMuxSelection = 0 Then
+        If HitlessMuxSelection = ModeMuxType.IntZd Then
             apiRef.loop_mode.SetBitFieldValue(1)
         Else : apiRef.loop_mode.SetBitFieldValue(0)
         End If
@@ -373,7 +373,7 @@ Public Class DpllProfileManager
     ''' hitless selection decides between 0 and 1.
     ''' </summary>
     Protected Sub SetZdTypeMux()
-        If ZeroDelayModeMuxSelection = 0 Then
+        If ZeroDelayModeMuxSelection = ZDMuxType.External Then
             apiRef.loop_mode.SetBitFieldValue(3)
         Else : SetHitless()
         End If
@@ -718,16 +718,16 @@ Public Class DpllProfileManager
     ''' 2, give buildout.
     ''' </summary>
     Protected Sub CalcLoopMode()
-        If LoopMode = 3 Then
-            ZeroDelayModeMuxSelection = 0
+        If LoopMode = LoopModeType.ExtZd Then
+            ZeroDelayModeMuxSelection = ZDMuxType.External
             RaiseEvent TagFeedbackMuxUpdated(0)
         Else
-            ZeroDelayModeMuxSelection = 1
+            ZeroDelayModeMuxSelection = ZDMuxType.Internal
             If (LoopMode Mod 2) = 0 Then
-                HitlessMuxSelection = 1
+                HitlessMuxSelection = ModeMuxType.Pbo
                 RaiseEvent TagFeedbackMuxUpdated(0)
             Else
-                HitlessMuxSelection = 0
+                HitlessMuxSelection = ModeMuxType.IntZd
                 RaiseEvent TagFeedbackMuxUpdated(1)
             End If
             RaiseEvent HitlessMuxUpdated(HitlessMuxSelection)

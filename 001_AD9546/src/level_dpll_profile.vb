@@ -470,7 +470,7 @@ Public Class level_dpll_profile
     Public Sub LoopUpdated(ByVal value As UShort)
         ' Only loop mode 3 switches to external feedback; every other value shows the internal
         ' path.
-        IsExternal = (value = 3)
+        IsExternal = (value = DpllProfileManager.LoopModeType.ExtZd)
     End Sub
 
     Public Sub ExternalFeedbackUpdated(ByVal value As UShort)

@@ -371,9 +371,9 @@ Partial Public Class pywiz_dpll_profile
 
     Protected Function GetFeedbackSource() As Integer
         Select Case Me.OperatingMode
-            Case 1  '''''internal zero delay mode 
+            Case DpllProfileManager.LoopModeType.IntZd  '''''internal zero delay mode 
                 Return GetInternalZeroDelayFeedback()
-            Case 3  '''''external zero delay mode
+            Case DpllProfileManager.LoopModeType.ExtZd  '''''external zero delay mode
                 Dim feedback_Path = GetExternalZeroDelayFeedback()
                 Dim input_path = GetInputSource()
                 ' Mod binds tighter than +, so the second test is feedback = 4 + ((input Mod 9)

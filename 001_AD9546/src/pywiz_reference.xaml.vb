@@ -270,7 +270,7 @@ Partial Public Class pywiz_reference
         Get
             ' Only mode 1 shows the differential format, and every other value hides it.
             ' LoadOutputParameters still loads the differential field for any nonzero mode.
-            If ReceiverMode = 1 Then
+            If ReceiverMode = RefPrimaryManager.ReceiverMode.Diff Then
                 Return Visibility.Visible
             End If
             Return Visibility.Collapsed

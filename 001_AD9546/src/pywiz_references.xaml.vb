@@ -24,12 +24,10 @@ Partial Public Class pywiz_references
     ''' Mode 1 force-disables the paired secondary; any other mode releases it.
     ''' </summary>
     Public Sub RefA_modeChanged(ByVal mode As UShort) Handles RefA.ModeChanged
-        Dim _fdmode As Boolean = mode = 1
-        RefAA.ForceDisable = _fdmode
+        RefAA.ForceDisable = (mode = RefPrimaryManager.ReceiverMode.Diff)
     End Sub
 
     Public Sub RefB_modeChanged(ByVal mode As UShort) Handles RefB.ModeChanged
-        Dim _fdmode As Boolean = mode = 1
-        RefBB.ForceDisable = _fdmode
+        RefBB.ForceDisable = (mode = RefPrimaryManager.ReceiverMode.Diff)
     End Sub
 End Class

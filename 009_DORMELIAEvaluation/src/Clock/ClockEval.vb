@@ -280,11 +280,11 @@ Namespace Clock
         Private Sub _sdoActiveTracker_Write(sender As Object, e As EventArgs) Handles _sdoActiveTracker.Write
             Dim tracker = TryCast(sender, ClockBitFieldIOWatcher)
             If tracker IsNot Nothing Then
-                ' A value of 1 maps to Connection 1. Any other value maps to 0.
+                ' A value of 1 maps to four-wire. Any other value maps to three-wire.
                 If tracker.BitField.Data = 1 Then
-                    _cm.ClockViewModel.SpiProtocol.Settings.Connection = 1
+                    _cm.ClockViewModel.SpiProtocol.Settings.Connection = DortaTor.Hardware.Protocols.Spi.SpiConnection.FourWire
                 Else
-                    _cm.ClockViewModel.SpiProtocol.Settings.Connection = 0
+                    _cm.ClockViewModel.SpiProtocol.Settings.Connection = DortaTor.Hardware.Protocols.Spi.SpiConnection.ThreeWire
                 End If
             End If
         End Sub
