@@ -4,9 +4,7 @@ Public Class ENGWindow
         InitializeComponent()
 
         ' The window binds to the clock view model that DevCommWrapper returns, nothing else.
-        Dim Viewmodel = DevCommWrapper.GetClockViewModel
-
-        Me.DataContext = Viewmodel
+        Me.DataContext = DevCommWrapper.GetClockViewModel
 
     End Sub
 

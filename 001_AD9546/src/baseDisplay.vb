@@ -105,8 +105,7 @@ Public Class baseDisplay
         block.Height = _ctrlh
     End Sub
     Protected Sub UpdateFreqDownStream(value As Double) Handles vm.ViewModelUpdate
-        Dim _fin As Double = value
-        _frequency(_index) = _fin
+        _frequency(_index) = value
         error_check(0)
         Update_nets_freq()
     End Sub

@@ -63,9 +63,7 @@ Public Class baseDoubler
     End Sub
 
     Protected Overrides Function Fout() As Double
-        Dim fout_ As Double
-        fout_ = _frequency(_index) * _divVal
-        Return fout_
+        Return _frequency(_index) * _divVal
     End Function
 
     Protected Overrides Sub Update_size()

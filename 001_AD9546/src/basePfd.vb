@@ -56,8 +56,7 @@ Public Class basePfd
         If ToleranceFrequency > 0.0001 Then
             ToleranceFrequency = 0.0001
         End If
-        Dim iserror = Math.Abs(FrequencyDifference) > ToleranceFrequency
-        Return iserror
+        Return Math.Abs(FrequencyDifference) > ToleranceFrequency
     End Function
     Public Overrides Sub error_check(Optional index As Int16 = 0)
         ' The base check runs first. The mismatch test can only add an error here, never clear

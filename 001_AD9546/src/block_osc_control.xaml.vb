@@ -76,7 +76,7 @@ Partial Public Class block_osc_control
 
         _animation = CType(MainWindow.mw.Resources("blinkAnimation_stroke"), Storyboard)
 
-        Dim colorAnimation As New ColorAnimation
+        Dim colorAnimation As ColorAnimation
 
         ' The first child of the resource storyboard must be a ColorAnimation or this cast throws.
         colorAnimation = CType(_animation.Children(0), ColorAnimation)

@@ -146,9 +146,7 @@ Public Class frmEEPROM
         If (rb_data.IsChecked) Then
             ' Length is stop minus start, so start = stop gives 0. Example: &H100 to &H103 gives
             ' 3.
-            Dim length As UInt32 = reg_stop._current_val - reg_start._current_val
-
-            edtb._length = length
+            edtb._length = reg_stop._current_val - reg_start._current_val
             edtb._reg_start = reg_start._current_val
             edtb._reg_stop = reg_stop._current_val
             edtb._update_text()

@@ -244,8 +244,7 @@ Public Class hierarchyContainer
             bitfieldList.Add(bitfield.Value)
         Next
         For Each Level In _Levels
-            Dim NextList As IEnumerable(Of BitFieldContainer) = Level.Value.GetAllBitfields
-            bitfieldList.AddRange(NextList)
+            bitfieldList.AddRange(Level.Value.GetAllBitfields)
         Next
         Return bitfieldList
     End Function

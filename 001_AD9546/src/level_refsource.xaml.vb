@@ -395,13 +395,12 @@ Public Class level_source_ref
 
         Dim baseblocks As New List(Of baseBlock) From {Me.input.carrier, Me.source.receiver, Me.source.pinn, Me.source.pinp}
 
-        Dim b, bb As baseBlock
+        Dim b As baseBlock
         For Each b In baseblocks
             b._fminimum = min_fin
             b._fmaximum = max_fin
             If Not Me.IsSecondary Then
-                bb = b
-                bb.ToolTip += Me.Manager.InputToolTip
+                b.ToolTip += Me.Manager.InputToolTip
             End If
             Dim gnet As net_generic
             For Each gnet In b._linkedgnets

@@ -52,10 +52,7 @@ Public Class pywiz_dpll
     End Sub
 
     Protected Overrides Sub InitInputParams()
-        Dim param As pyWizInputParam
-        param = New pyWizInputParam(wizObj, "SolveTop", "0", False)
-
-        input_solveTop = param
+        input_solveTop = New pyWizInputParam(wizObj, "SolveTop", "0", False)
 
         MyBase.InitInputParams()
     End Sub

@@ -111,9 +111,7 @@ Partial Public Class pywiz_reference_secondary
         ' The user frequency reaches the chip manager only after an error-free load of an enabled
         ' reference.
         If LocalError = False And Enable Then
-            Dim val As Double
-            val = input_freq.BufferedValue
-            _chipManager.InputSources.Refs(Index).UserFreq = val
+            _chipManager.InputSources.Refs(Index).UserFreq = input_freq.BufferedValue
         End If
     End Sub
 

@@ -231,8 +231,7 @@ Public Class pywiz_top
     End Sub
 
     Public Sub Reset()
-        Dim prod_name As String = PRODUCT_NAME.ToLower()
-        UpdateDisallowError("Reset('" + prod_name + "')", "")
+        UpdateDisallowError("Reset('" + PRODUCT_NAME.ToLower() + "')", "")
     End Sub
 
     Public Sub ExportJson(ByRef writer As JsonWriter)

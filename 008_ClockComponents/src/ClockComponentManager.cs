@@ -105,8 +105,7 @@ namespace Clock.Components
             // adjust handlers
             if (PeripheralManagerViewModel.IsSelectedHardwareConnected)
             {
-                var selectedHardware = PeripheralManagerViewModel.SelectedHardware;
-                ClockViewModel.AttachHandlers(selectedHardware.HandlerFactory);
+                ClockViewModel.AttachHandlers(PeripheralManagerViewModel.SelectedHardware.HandlerFactory);
             }
             else
             {

@@ -225,14 +225,12 @@ namespace Clock.Components
 
         public void ReadBitField(BitField field)
         {
-            var registers = new MapComponentContextEnumerable<Register>(field);
-            ReadRegisters(registers);
+            ReadRegisters(new MapComponentContextEnumerable<Register>(field));
         }
 
         public void WriteBitField(BitField field)
         {
-            var registers = new MapComponentContextEnumerable<Register>(field);
-            WriteRegisters(registers);
+            WriteRegisters(new MapComponentContextEnumerable<Register>(field));
         }
 
         public void ReadRegister(DortaTor.Common.IRegister register)

@@ -27,8 +27,7 @@ namespace Clock.Components.Commands
 
         public override void Execute(object parameter)
         {
-            var registers = GetGroupRegisters();
-            Controller.WriteRegisters(registers);
+            Controller.WriteRegisters(GetGroupRegisters());
         }
 
         #endregion

@@ -27,8 +27,7 @@ namespace Clock.Components.Commands
 
         public override void Execute(object parameter)
         {
-            var registers = GetGroupRegisters();
-            Controller.ReadRegisters(registers);
+            Controller.ReadRegisters(GetGroupRegisters());
         }
 
         #endregion

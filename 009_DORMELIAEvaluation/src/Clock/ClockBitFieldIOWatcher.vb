@@ -98,15 +98,13 @@ Namespace Clock
             ' Enumerable.Contains uses the default equality of the register objects. The event
             ' carries no data, so listeners read the bit field themselves.
             If _containingRegisters.Contains(e.Register) Then
-                Dim ea As New System.EventArgs()
-                OnRead(ea)
+                OnRead(New System.EventArgs())
             End If
         End Sub
 
         Private Sub _controller_RegisterWrite(sender As Object, e As Global.Clock.Components.RegisterEventArgs) Handles _controller.RegisterWrite
             If _containingRegisters.Contains(e.Register) Then
-                Dim ea As New System.EventArgs()
-                OnWrite(ea)
+                OnWrite(New System.EventArgs())
             End If
         End Sub
 

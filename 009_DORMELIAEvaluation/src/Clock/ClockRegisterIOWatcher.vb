@@ -83,15 +83,13 @@ Namespace Clock
             ' address triggers the event. The bit field watcher, by contrast, matches register
             ' objects.
             If e.Register.Address = _register.Address Then
-                Dim ea As New System.EventArgs()
-                OnRead(ea)
+                OnRead(New System.EventArgs())
             End If
         End Sub
 
         Private Sub _controller_RegisterWrite(sender As Object, e As Global.Clock.Components.RegisterEventArgs) Handles _controller.RegisterWrite
             If e.Register.Address = _register.Address Then
-                Dim ea As New System.EventArgs()
-                OnWrite(ea)
+                OnWrite(New System.EventArgs())
             End If
         End Sub
     End Class

@@ -213,13 +213,11 @@ Namespace Clock.ViewModels
         End Sub
 
         Private Sub _Controller_RegisterRead(ByVal sender As Object, ByVal e As Global.Clock.Components.RegisterEventArgs) Handles _Controller.RegisterRead
-            Dim rvme = _GetRegisterViewModel(e.Register)
-            _TransitionData(rvme)
+            _TransitionData(_GetRegisterViewModel(e.Register))
         End Sub
 
         Private Sub _Controller_RegisterWrite(ByVal sender As Object, ByVal e As Global.Clock.Components.RegisterEventArgs) Handles _Controller.RegisterWrite
-            Dim rvme = _GetRegisterViewModel(e.Register)
-            _TransitionData(rvme)
+            _TransitionData(_GetRegisterViewModel(e.Register))
         End Sub
 
 #End Region
