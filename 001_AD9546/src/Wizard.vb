@@ -108,7 +108,7 @@ Public Class Wizard
     Public Function compatibility(_pll As UShort) As Double
         Dim _distance As Double = 0
         Dim _scaler As Double = 1
-        Dim _dummy As Numerics.BigInteger()
+        Dim _reduced As Numerics.BigInteger()
         Dim _pout(0 To 2) As Numerics.BigInteger
         _pout(0) = Convert.ToInt64(_sclr_outa(_pll))
         _pout(1) = Convert.ToInt64(_sclr_outb(_pll))
@@ -116,8 +116,8 @@ Public Class Wizard
         ' gcd. E.g. scalers 4 and 6 give {2,2} over {2,3}, which cancel to 2 and 3, so the scaler
         ' is 2. A 100 MHz base then gives 50 MHz, which divides by 2 into outa (25 MHz) and by 3
         ' into outb.
-        _dummy = cancel(Primes(_pout(0)), Primes(_pout(1)))
-        _scaler = _sclr_outa(_pll) / CDbl(_dummy(0))
+        _reduced = cancel(Primes(_pout(0)), Primes(_pout(1)))
+        _scaler = _sclr_outa(_pll) / CDbl(_reduced(0))
         _distance = (_outbase(_pll) * _fec_out_n(_pll)) / (_fec_out_d(_pll) * _scaler)
         ' Above the distribution limit the result falls back to the A output frequency alone.
         If _distance <= _distlim(_pll, 1) Then
@@ -131,12 +131,12 @@ Public Class Wizard
 
     Public Function compatible(_pll As UShort) As Double
         Dim _scaler As Double = 1
-        Dim _dummy As Numerics.BigInteger()
+        Dim _reduced As Numerics.BigInteger()
         Dim _pout(0 To 2) As Numerics.BigInteger
         _pout(0) = Convert.ToInt64(_sclr_outa(_pll))
         _pout(1) = Convert.ToInt64(_sclr_outb(_pll))
-        _dummy = cancel(Primes(_pout(0)), Primes(_pout(1)))
-        _scaler = _sclr_outa(_pll) / CDbl(_dummy(0))
+        _reduced = cancel(Primes(_pout(0)), Primes(_pout(1)))
+        _scaler = _sclr_outa(_pll) / CDbl(_reduced(0))
         ' Returns -1 (True as an integer in VB) when the common frequency fits the distribution
         ' limit, else 0.
         If ((_outbase(_pll) * _fec_out_n(_pll)) / (_fec_out_d(_pll) * _scaler)) <= _distlim(_pll, 1) Then
@@ -172,7 +172,7 @@ Public Class Wizard
     End Sub
 
     Public Function integerize(ByVal ref As UShort, ByVal pll As UShort)
-        Dim _dummy(0 To 1) As Numerics.BigInteger
+        Dim _scaled(0 To 1) As Numerics.BigInteger
         Dim _f As Numerics.BigInteger
         Dim _l As Numerics.BigInteger
         Dim _sep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
@@ -187,16 +187,16 @@ Public Class Wizard
             _f = Convert.ToDouble(_refstr(ref)) * (10 ^ (_dpllbase.Length - 1 - _dpllbase.IndexOf(_sep)))
             _l = Convert.ToDouble(_dpllbase) * (10 ^ (_dpllbase.Length - 1 - _dpllbase.IndexOf(_sep)))
         End If
-        _dummy(0) = _f
-        _dummy(1) = _l
-        Return _dummy
+        _scaled(0) = _f
+        _scaled(1) = _l
+        Return _scaled
     End Function
 
     ''' <summary>
     ''' Same scaling as integerize, pairing the reference string with the system-clock input string.
     ''' </summary>
     Public Function integerize_sys(ByVal ref As UShort)
-        Dim _dummy(0 To 1) As Numerics.BigInteger
+        Dim _scaled(0 To 1) As Numerics.BigInteger
         Dim _f As Numerics.BigInteger
         Dim _l As Numerics.BigInteger
         Dim _sep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
@@ -207,9 +207,9 @@ Public Class Wizard
             _f = Convert.ToDouble(_refstr(ref)) * (10 ^ (_sinstr.Length - 1 - _sinstr.IndexOf(_sep)))
             _l = Convert.ToDouble(_sinstr) * (10 ^ (_sinstr.Length - 1 - _sinstr.IndexOf(_sep)))
         End If
-        _dummy(0) = _f
-        _dummy(1) = _l
-        Return _dummy
+        _scaled(0) = _f
+        _scaled(1) = _l
+        Return _scaled
     End Function
 
     Public Function _gcd(ByVal a As Numerics.BigInteger, ByVal b As Numerics.BigInteger)
