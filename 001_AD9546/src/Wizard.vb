@@ -873,7 +873,6 @@ Public Class Wizard
     End Sub
 
     Public Sub solve_dpll(refs() As UShort, plls() As UShort)
-        Dim t_m As Numerics.BigInteger
         Dim _mfrac As Numerics.BigInteger()
         For Each ref In refs
             For Each pll In plls
@@ -905,9 +904,7 @@ Public Class Wizard
                 Dim _mnum2 As Numerics.BigInteger = _mfrac(0)
                 Dim _mdenom2 As Numerics.BigInteger = _mfrac(1)
 
-                t_m = _mnum2
                 _m_den = _mdenom2
-                Dim Q As Double = t_m
                 Dim R As Double = _m_den
                 ' N is the integer quotient; the remainder over the reduced denominator gives
                 ' FRAC/MOD. E.g. 1000/3 gives N 333, FRAC 1, MOD 3.
