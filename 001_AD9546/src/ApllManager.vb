@@ -145,14 +145,15 @@ Public Class ApllManager
         Dim divide As UInt16 = apiRef.fbdiv_ratio.BitField.Data
         If Not (Me.FeedbackDivideBitfieldValue = divide) Or Me.ForceUpdate Then
             Me.FeedbackDivideBitfieldValue = divide
+            Dim displayDivide As Double = divide + CType(apiRef.fbdiv_ratio.BitField.UISettings, RangeUISettings).DisplayOffset
             ' FeedbackDivide must be set before CalcVcoFrequency runs, because that calculation
             ' reads it.
-            FeedbackDivide = divide
+            FeedbackDivide = displayDivide
             ' The backing field is written directly; going through the MDivide setter would write
             ' the value back to the register.
-            _mStr = FormatDivideDisplay(divide)
+            _mStr = FormatDivideDisplay(displayDivide)
             NotifyPropertyChanged("MDivide")
-            RaiseEvent FeedbackDivideUpdated(divide)
+            RaiseEvent FeedbackDivideUpdated(displayDivide)
             Call CalcVcoFrequency()
         End If
 
