@@ -271,7 +271,7 @@ Public Class BaseManager
     ''' then "/8". FormatNumber also inserts group separators.
     ''' </summary>
     Function FormatDivideDisplay(symbol As String, value As Double, numDec As UInt16) As String
-        Dim result As String = FormatNumber(value, numDec).TrimEnd("0"c)
+        Dim result As String = If(numDec > 0, FormatNumber(value, numDec).TrimEnd("0"c), FormatNumber(value, numDec))
         ' Uses the current culture, the same one FormatNumber formats with.
         If Right(result, 1) = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator Then
             result = Left(result, result.Length - 1)
