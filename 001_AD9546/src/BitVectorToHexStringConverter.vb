@@ -14,6 +14,7 @@ Public Class BitVectorToHexStringConverter
     Private _bitvector As BitVector
     Public Function Convert(value As Object, targetType As System.Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.Convert
         Me._bitvector = TryCast(value, BitVector)
+        If Me._bitvector Is Nothing Then Return Binding.DoNothing
         Return Me._bitvector.ToString(16)
     End Function
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
