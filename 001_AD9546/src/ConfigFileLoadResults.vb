@@ -16,8 +16,8 @@ Public Class ConfigFileLoadResults
     Public Property UnknownSettings As IEnumerable(Of String) = New List(Of String)
 
     ''' <summary>
-    ''' On full success this returns only the unknown-settings note, so it is empty when nothing was
-    ''' skipped. The note is not shown when Success is False.
+    ''' On full success this returns the success text followed by the unknown-settings note, if any.
+    ''' The note is not shown when Success is False.
     ''' </summary>
     Public ReadOnly Property Message As String
         Get
@@ -42,7 +42,7 @@ Public Class ConfigFileLoadResults
             ElseIf Not Success Then
                 msg = "Some errors were encountered while loading this file." & userInputLoadResult & wizardResult
             Else
-                msg = unknownSettingsResult
+                msg = msg & unknownSettingsResult
             End If
             Return msg
         End Get

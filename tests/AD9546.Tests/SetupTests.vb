@@ -74,5 +74,7 @@ Public Class SetupTests
         SetValues(7, 0, 0)
         Assert.Empty(top.loadFromJson(Newtonsoft.Json.Linq.JToken.Parse(full)))
         Assert.Equal({0, 45, &H3F}, {"d0", "d1", "s"}.Select(Function(f) CInt(vm.GetBitField(f).Data)).ToArray())
+        ' The message shown after a load that met no error.
+        Assert.Equal("Config file loaded successfully!", New AD9546.ConfigFileLoadResults().Message)
     End Sub
 End Class
