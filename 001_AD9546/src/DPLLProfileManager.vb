@@ -405,6 +405,9 @@ Public Class DpllProfileManager
         Set(ByVal value As UInt16)
             If value <> IntZeroDelaySource Then
                 apiRef.zero_delay_path_internal.SetBitFieldValue(value)
+                InternalZeroDelaySourceBitfieldValue = apiRef.zero_delay_path_internal.BitField.Data
+                CalcIntZdFeedback()
+                CalcFeedback()
             End If
         End Set
     End Property
