@@ -586,6 +586,7 @@ Public Class DevCommWrapper
         For Each win As System.Windows.Window In System.Windows.Application.Current.Windows
             If win.Name.ToUpper = WindowName.ToUpper Then
                 win.Close()
+                Success = True
                 Exit For
             End If
         Next
