@@ -68,7 +68,11 @@ Namespace My
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
                     ' A window is built only when none is held, so later reads return the same
                     ' instance.
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return Instance
                 End If
