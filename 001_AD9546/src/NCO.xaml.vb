@@ -87,7 +87,7 @@ Public Class block_divider_dpll_dds_nco
             ' FTW as the denominator.
             If DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1)) <> 0 Then 'check if NCO Feedback Divider is not 0
 
-                Dim n As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(2))
+                Dim n As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1))
                 Return m / n
             Else
                 Return m / k
