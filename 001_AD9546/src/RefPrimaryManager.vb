@@ -253,7 +253,7 @@ Public Class RefPrimaryManager
         MyBase.TriggerOutgoingEvents()
         ' Re-sends the current state even when it has not changed, so newly connected listeners
         ' get in step.
-        RaiseEvent DifferentialEnableChanged(Differential)
+        RaiseEvent DifferentialEnableChanged(DifferentialEnable)
         NotifyPropertyChanged("Differential")
     End Sub
 
