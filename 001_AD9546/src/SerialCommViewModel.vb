@@ -92,8 +92,8 @@ Friend Class SerialCommViewModel : Implements INotifyPropertyChanged, IDataError
 
     Public ReadOnly Property DataNeedsWrite As Boolean
         Get
-            ' Requires a selected register.
-            Return Not _selectedRegister.IsDataEqual
+            ' False when no register is selected.
+            Return _selectedRegister IsNot Nothing AndAlso Not _selectedRegister.IsDataEqual
         End Get
     End Property
 
@@ -179,6 +179,9 @@ Friend Class SerialCommViewModel : Implements INotifyPropertyChanged, IDataError
             ' The new validation view model can differ in IsValid, so commands must re-query
             ' CanExecute.
             Me.onCanExecuteChanged()
+        Else
+            onPropertyChanged("DataNeedsWrite")
+            Me.onCanExecuteChanged()
         End If
     End Sub
 
@@ -240,10 +243,11 @@ Friend Class SerialCommViewModel : Implements INotifyPropertyChanged, IDataError
         If _regDataValidationViewModel Is Nothing Then cmd = String.Empty
         Select Case cmd
             Case "WriteRegister"
-                ' Write is gated only on valid text. Read is gated only on the controller.
-                result = _regDataValidationViewModel.IsValid
+                ' Write is gated on a selected register and valid text, read on a selected register
+                ' and the controller.
+                result = _selectedRegister IsNot Nothing AndAlso _regDataValidationViewModel.IsValid
             Case "ReadRegister"
-                result = _controller.IsReadEnabled
+                result = _selectedRegister IsNot Nothing AndAlso _controller.IsReadEnabled
             Case Else
                 result = False
         End Select
