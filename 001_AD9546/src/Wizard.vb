@@ -181,11 +181,11 @@ Public Class Wizard
         ' strings are scaled by 10 to the larger count, so they become integers with the same
         ' ratio; e.g. "10.5" and "2.25" scale by 100 to 1050 and 225.
         If ((_refstr(ref).Length - _refstr(ref).IndexOf(_sep)) > (_dpllbase.Length - _dpllbase.IndexOf(_sep))) Then
-            _f = Convert.ToDouble(_refstr(ref)) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep)))
-            _l = Convert.ToDouble(_dpllbase) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep)))
+            _f = Math.Round(Convert.ToDouble(_refstr(ref)) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep))))
+            _l = Math.Round(Convert.ToDouble(_dpllbase) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep))))
         Else
-            _f = Convert.ToDouble(_refstr(ref)) * (10 ^ (_dpllbase.Length - 1 - _dpllbase.IndexOf(_sep)))
-            _l = Convert.ToDouble(_dpllbase) * (10 ^ (_dpllbase.Length - 1 - _dpllbase.IndexOf(_sep)))
+            _f = Math.Round(Convert.ToDouble(_refstr(ref)) * (10 ^ (_dpllbase.Length - 1 - _dpllbase.IndexOf(_sep))))
+            _l = Math.Round(Convert.ToDouble(_dpllbase) * (10 ^ (_dpllbase.Length - 1 - _dpllbase.IndexOf(_sep))))
         End If
         _scaled(0) = _f
         _scaled(1) = _l
@@ -201,11 +201,11 @@ Public Class Wizard
         Dim _l As Numerics.BigInteger
         Dim _sep = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         If ((_refstr(ref).Length - _refstr(ref).IndexOf(_sep)) > (_sinstr.Length - _sinstr.IndexOf(_sep))) Then
-            _f = Convert.ToDouble(_refstr(ref)) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep)))
-            _l = Convert.ToDouble(_sinstr) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep)))
+            _f = Math.Round(Convert.ToDouble(_refstr(ref)) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep))))
+            _l = Math.Round(Convert.ToDouble(_sinstr) * (10 ^ (_refstr(ref).Length - 1 - _refstr(ref).IndexOf(_sep))))
         Else
-            _f = Convert.ToDouble(_refstr(ref)) * (10 ^ (_sinstr.Length - 1 - _sinstr.IndexOf(_sep)))
-            _l = Convert.ToDouble(_sinstr) * (10 ^ (_sinstr.Length - 1 - _sinstr.IndexOf(_sep)))
+            _f = Math.Round(Convert.ToDouble(_refstr(ref)) * (10 ^ (_sinstr.Length - 1 - _sinstr.IndexOf(_sep))))
+            _l = Math.Round(Convert.ToDouble(_sinstr) * (10 ^ (_sinstr.Length - 1 - _sinstr.IndexOf(_sep))))
         End If
         _scaled(0) = _f
         _scaled(1) = _l
@@ -657,8 +657,6 @@ Public Class Wizard
             _priorjunk = Primes(_input_target_dpfd(1))
 
             For Each pll In plls
-                _outputmaxnow = 1
-                _modlist = {}
                 Dim _input_target As Double = _dpllstr(pll)
                 _mfrac = integerize(ref, pll)
                 Dim _in_primes_pll As Numerics.BigInteger() = Primes(_mfrac(0))
@@ -953,9 +951,9 @@ Public Class Wizard
             If _enabled_ref(i) = True Then
                 ReDim Preserve _reflist_used(_reflist_used.Length)
                 _reflist_used(_reflist_used.Length - 1) = i
-                ' Upper bound on R that keeps ref/R at or above the DPLL PFD minimum; e.g. 10 MHz
-                ' gives 5000.
-                _rlim(i, 1) = Math.Floor(_ref(i) / _dpfdlim(0))
+                ' Upper bound on R that keeps ref·N_in/(D_in·R) at or above the DPLL PFD minimum;
+                ' e.g. 10 MHz gives 5000.
+                _rlim(i, 1) = Math.Floor(_ref_double(i) / _dpfdlim(0))
                 ' Only PLLs 0 and 1 are collected per reference.
                 For n = 0 To 1
                     Dim _pllist_temp_u() As UShort = _pllArray(i)
@@ -963,7 +961,7 @@ Public Class Wizard
                         Dim _pll = n
                         ReDim Preserve _pllist_temp_u(_pllist_temp_u.Length)
                         _pllist_temp_u(_pllist_temp_u.Length - 1) = _pll
-                        If Not Array.Find(_plllist_used, Function(s) s.Equals(_pll)) Then
+                        If Array.IndexOf(_plllist_used, CUShort(_pll)) < 0 Then
                             ReDim Preserve _plllist_used(_plllist_used.Length)
                             _plllist_used(_plllist_used.Length - 1) = _pll
                         End If

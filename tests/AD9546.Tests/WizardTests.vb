@@ -111,4 +111,14 @@ Public Class WizardTests
         field.LoadBufferedValue()
         Assert.Equal(45, Value("divide"))
     End Sub
+
+    ''' <summary>Calculate: the planner scales a reference and a DPLL frequency to integers of the same
+    ''' ratio, from which it builds R, N, FRAC and MOD.</summary>
+    <Fact>
+    Public Sub ThePlannerScalesDecimalFrequenciesToExactIntegers()
+        Dim planner As New AD9546.Wizard
+        planner._refstr(0) = "2.01"   ' 2.01 * 100 is 200.99999999999997 in floating point
+        planner._dpllstr(0) = "1"
+        Assert.Equal({New Numerics.BigInteger(201), New Numerics.BigInteger(100)}, CType(planner.integerize(0, 0), Numerics.BigInteger()))
+    End Sub
 End Class
