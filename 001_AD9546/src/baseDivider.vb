@@ -449,7 +449,7 @@ Public Class baseDividerFrac : Inherits baseDivider
         If e.Key = Key.Enter Then
             Dim val = _nval
             Try
-                val = extractValue()
+                val = Math.Abs(Math.Round(Convert.ToDecimal(nEntry.Text.Trim(_symbol))))
                 ' Out-of-range entries are clamped rather than rejected. Example with range 1-256:
                 ' 300 becomes 256 and 0 becomes 1.
                 If _divminimum > val Or val > _divmaximum Then
@@ -463,7 +463,7 @@ Public Class baseDividerFrac : Inherits baseDivider
             Catch ex As NullReferenceException
             Catch ex As IndexOutOfRangeException
                 ' Only IndexOutOfRangeException reaches this refresh. The two Catch blocks above
-                ' are empty, so they leave val at its last value, which is _nval if extractValue
+                ' are empty, so they leave val at its last value, which is _nval if the parse
                 ' threw.
                 entryInput(val, nEntry, _nval, "")
             End Try
