@@ -159,7 +159,7 @@ Public Class baseLevel
     End Function
     Protected Overridable Sub power_to_bitfield(ByVal [bool] As Boolean)
         If _powerbf.Length > 0 Then
-            DevCommWrapper.SetBitfield(_powerbf(0), Hex(Convert.ToInt16((Not _pdActiveLogic))))
+            DevCommWrapper.SetBitfield(_powerbf(0), Hex(Convert.ToInt16(([bool] Xor _pdActiveLogic))))
         End If
     End Sub
     'This sub is called from the loaded control on the MainWindow. It is necessary to 
