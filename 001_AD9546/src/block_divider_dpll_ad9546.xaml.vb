@@ -63,8 +63,8 @@ Partial Public Class block_divider_dpll_ad9546
     Protected Overrides Sub Update_Visibility()
         MyBase.Update_Visibility()
 
-        ' The zero-delay row is shown only in mode 1.
-        If (Mode = 1) Then
+        ' The zero-delay row is shown only in mode 1 while expanded.
+        If (Mode = 1 And _expanded) Then
             zdGrid.Visibility = Visibility.Visible
         Else
             zdGrid.Visibility = Visibility.Hidden
