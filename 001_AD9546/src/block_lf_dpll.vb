@@ -242,7 +242,8 @@ Class block_lf_dpll
         ' manual mode re-reads the bandwidth.
         If _selectionbf.Contains(name) Then
             bitfield_to_selection()
-            entryInput(bitfield_to_bw())
+            _bwVal = bitfield_to_bw()
+            entryInput(_bwVal)
             error_check()
             Update_fill()
             Update_nets_freq()
@@ -250,7 +251,8 @@ Class block_lf_dpll
 
         If _refbf.Contains(name) Then
             bitfield_to_selection()
-            entryInput(bitfield_to_bw())
+            _bwVal = bitfield_to_bw()
+            entryInput(_bwVal)
             error_check()
             Update_fill()
             Update_nets_freq()
@@ -258,7 +260,8 @@ Class block_lf_dpll
 
         If _manselbf.Contains(name) Then
             bitfield_to_selection()
-            entryInput(bitfield_to_bw())
+            _bwVal = bitfield_to_bw()
+            entryInput(_bwVal)
             error_check()
             Update_fill()
             Update_nets_freq()
@@ -392,7 +395,7 @@ Class block_lf_dpll
     'private CLICK
     Private Sub divVal_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles block.MouseLeftButtonDown, line_horizontal.MouseLeftButtonDown, line_angle.MouseLeftButtonDown
 
-        _expanded = True
+        _compressed = False
         Update_Visibility()
 
     End Sub
@@ -423,10 +426,15 @@ Class block_lf_dpll
 
             Catch ex3 As IndexOutOfRangeException
 
+            Catch ex4 As OverflowException
+
             End Try
 
             ' There is no range check before writing; the limits only affect the error state.
-            bw_to_bitfield(val)
+            Try
+                bw_to_bitfield(val)
+            Catch ex5 As OverflowException
+            End Try
 
             ' Making the box non-focusable ends the edit. LostFocus makes it focusable again and
             ' shows the value read back from the device.
