@@ -259,8 +259,8 @@ Partial Public Class block_mux_refin
     'over ride the click mux as whole frequency controls the mux daddy stream
     Protected Overrides Sub _mux_click()
         ' Steps through the inputs in turn, e.g. with four inputs 3 wraps to 0.
-        _index = (_index + 1) Mod (_net_io_lindex + 1)
         If _mansel.IsChecked = True Then
+            _index = (_index + 1) Mod (_net_io_lindex + 1)
             ref_to_bitfield()
             ' With no hardware connected the selection bitfield is also written with the new
             ' index.
