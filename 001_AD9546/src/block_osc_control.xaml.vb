@@ -48,7 +48,7 @@ Partial Public Class block_osc_control
 
     Public Overrides Sub Frequency(ByVal _fin As Double, ByVal index As UShort)
         _frequency(index) = _fin
-        error_check()
+        error_check(CShort(index))
 
         Update_nets_freq()
 
