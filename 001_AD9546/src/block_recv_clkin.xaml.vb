@@ -53,8 +53,10 @@ Partial Public Class block_recv_clkin
     End Function
 
     Protected Overrides Sub power_to_bitfield(ByVal [bool] As Boolean, Optional ByVal _i% = 0)
-        ' Index 1 is written inverted, matching the read side.
+        ' Index 1 is always written inverted, and index 0 when _pdActiveLogic is set, matching the read side.
         If _i = 1 Then
+            [bool] = Not [bool]
+        ElseIf _pdActiveLogic Then
             [bool] = Not [bool]
         End If
         ' True is written as "1" and False as "0"; a missing bitfield at this index is skipped.
