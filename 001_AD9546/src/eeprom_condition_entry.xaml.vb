@@ -89,15 +89,17 @@ Partial Public Class eeprom_condition_entry
     Overridable Function extractValue() As Object
         Dim val As UInt32 = Me._current_val
         Try
-            Dim parsedval As Integer = Convert.ToInt32(Me.Text)
-            val = parsedval
-            If (Me._cond_start > val) Or (val > Me._cond_stop) Then
-                If val < Me._cond_start Then
+            Dim parsedval As Long = Convert.ToInt64(Me.Text)
+            If (Me._cond_start > parsedval) Or (parsedval > Me._cond_stop) Then
+                If parsedval < Me._cond_start Then
                     val = Me._cond_start
                 Else
                     val = Me._cond_stop
                 End If
+            Else
+                val = parsedval
             End If
+        Catch ex As OverflowException
         Catch ex As FormatException
         Catch ex As NullReferenceException
         Catch ex As IndexOutOfRangeException
