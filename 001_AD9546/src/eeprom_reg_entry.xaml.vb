@@ -91,6 +91,8 @@ Partial Public Class eeprom_reg_entry
         Catch ex As FormatException
         Catch ex As NullReferenceException
         Catch ex As IndexOutOfRangeException
+        Catch ex As OverflowException
+        Catch ex As ArgumentOutOfRangeException
         End Try
 
         Return val
