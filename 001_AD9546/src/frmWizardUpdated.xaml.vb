@@ -211,6 +211,7 @@ Partial Public Class frmWizardUpdated
         Dim myFile As String = localFileDir & _
                           System.IO.Path.DirectorySeparatorChar & _
                           configLocalName & "." & configExt
+        If Not File.Exists(myFile) Then Return True
         Return ParseJsonFile(myFile)
     End Function
 
@@ -231,13 +232,9 @@ Partial Public Class frmWizardUpdated
 
     Public Sub WriteWizConfigJson(ByRef writer As JsonWriter)
 
-        ' Exceptions from wizTop are swallowed, so the file is still written and the save reports
-        ' success.
-        Try
-            wizTop.ExportJson(writer)
-        Catch ex As Exception
-
-        End Try
+        ' Exceptions from wizTop are passed on, so no file is written and the save reports
+        ' failure.
+        wizTop.ExportJson(writer)
 
     End Sub
 
@@ -309,7 +306,7 @@ Partial Public Class frmWizardUpdated
     End Sub
 
     ''' <summary>
-    ''' A missing local file also shows this message, because ParseJsonFile returns False for it.
+    ''' A missing local file is skipped without this message; other load failures show it.
     ''' </summary>
     Private Sub frmWizardUpdated_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
