@@ -24,7 +24,9 @@ Public Partial Class BackusPlayground
                     Me.Display.Text = errstring.ToString()
                 End If
             Catch ex As FormatException
+                Me.Display.Text = "Error: " + ex.Message
             Catch ex As NullReferenceException
+                Me.Display.Text = "Error: " + ex.Message
             End Try
         End If
     End Sub
