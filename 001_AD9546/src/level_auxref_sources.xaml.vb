@@ -18,8 +18,8 @@ Partial Public Class level_auxref_sources
         RenderView()
         Me.DataContext = Me
         For Each src In New level_source_auxref() {auxref0, auxref1, auxref2, auxref3}
-            ' Reference slots the device lacks are left out, so later loops touch only existing
-            ' ones.
+            ' Reference slots the device lacks are left out, so later loops over Sources touch
+            ' only existing ones.
             If src.AuxRefIndex < Globals.NumAuxRefs Then
                 Sources.Add(src)
             End If
@@ -44,7 +44,7 @@ Partial Public Class level_auxref_sources
             Sources(i).SetManager(Manager.AuxRefs(i))
             Summaries(i).SetManager(Manager.AuxRefs(i))
         Next
-        For Each src In Sources
+        For Each src In New level_source_auxref() {auxref0, auxref1, auxref2, auxref3}
             If src.AuxRefIndex >= Globals.NumAuxRefs Then
                 src.Visibility = System.Windows.Visibility.Collapsed
             End If
