@@ -75,9 +75,6 @@ Public Class level_ChannelExpander
         For Each item In {_expand}
             item.Fill = tempfill
         Next
-        For Each item In {_collapsed}
-            item.Background = tempfill
-        Next
 
         setBorderColor(Brushes.DarkTurquoise)
         setOutlineColor(Brushes.Black)
