@@ -73,9 +73,6 @@ Public Class level_SysClkExpander
         For Each item In {_expand}
             item.Fill = tempfill
         Next
-        For Each item In {_collapsed}
-            item.Background = tempfill
-        Next
 
         setBorderColor(Brushes.DarkTurquoise)
         setOutlineColor(Brushes.Black)
