@@ -293,7 +293,7 @@ Public Class level_wizFeature
     'event handling
     '
 
-    Protected Sub collapsed_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles _collapsed.MouseLeftButtonDown, _info.MouseLeftButtonDown
+    Protected Sub collapsed_MouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles _collapsed.PreviewMouseLeftButtonDown, _info.MouseLeftButtonDown
         ' The state and visibility are updated before raising, so listeners see this box already
         ' expanded.
         _expanded = True
