@@ -85,7 +85,7 @@ Public Class net_control
         Try
             pwr = (GetBitfieldValueBuffer(_powerbf(_i)) <> 0)
         Catch ex As IndexOutOfRangeException
-            pwr = _power
+            Return _power
         End Try
 
         If _pdActiveLogic Then
