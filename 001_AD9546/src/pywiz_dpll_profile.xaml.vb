@@ -227,7 +227,7 @@ Partial Public Class pywiz_dpll_profile
         empty_item = New PyWizComboBoxItem()
         Dim sources As DortaTor.Memory.BitFields.EnumUISettings
         ' It is collapsed so it cannot be picked from the dropdown, but selected so the box starts
-        ' on it. The same object also heads the internal and external feedback lists below.
+        ' on it. The internal and external feedback lists below each start with a matching item.
         empty_item.Visibility = Windows.Visibility.Collapsed
         empty_item.IsSelected = True
         empty_item.Content = "Select an Enabled Source"
@@ -266,6 +266,10 @@ Partial Public Class pywiz_dpll_profile
         Me.NotifyPropertyChanged("InputSourcesList")
         '' get the list of feedback options to load into the feedback source list
         sources = _apiRef.channel(Channel).profile(Index).zero_delay_path_internal.BitField.UISettings
+        empty_item = New PyWizComboBoxItem()
+        empty_item.Visibility = Windows.Visibility.Collapsed
+        empty_item.IsSelected = True
+        empty_item.Content = "Select an Enabled Source"
         items = New ObjectModel.ObservableCollection(Of PyWizComboBoxItem)({empty_item})
         For Each uiItem As DortaTor.Memory.BitFields.EnumUISettingsItem In sources.Items
             item = New PyWizComboBoxItem()
@@ -295,6 +299,10 @@ Partial Public Class pywiz_dpll_profile
         Me.NotifyPropertyChanged("InternalFeedbackSourcesList")
 
         sources = _apiRef.channel(Channel).profile(Index).zero_delay_path_external.BitField.UISettings
+        empty_item = New PyWizComboBoxItem()
+        empty_item.Visibility = Windows.Visibility.Collapsed
+        empty_item.IsSelected = True
+        empty_item.Content = "Select an Enabled Source"
         items = New ObjectModel.ObservableCollection(Of PyWizComboBoxItem)({empty_item})
 
         For Each namePair In _chipManager.Channels(Channel).Dpll.Profiles(0)._extFbNameDict
