@@ -59,6 +59,7 @@ Partial Public Class pywiz_modulator
         Else
             DeviationWrapper.Visibility = Visibility.Collapsed
         End If
+        MyBase.InitOutputParams()
     End Sub
 
     Dim input_freq As New pyWizInputParam(wizObj, "Temp", "0")
