@@ -151,9 +151,9 @@ Partial Public Class pywiz_reference_secondary
         Set(ByVal value As Boolean)
             input_enable.Value = _bool2intDict(value)
             UpdateWizInputParam(input_enable)
-            ' Re-read what the wizard accepted, so the event and the demodulator follow the stored
-            ' flag rather than the requested one.
-            value = _int2boolDict(input_enable.BufferedValue)
+            ' Re-read through the getter, which also folds in the base enable, so the event and
+            ' the demodulator follow the stored flag rather than the requested one.
+            value = Enable
 
             If value Then
                 ' Raised on every assignment that ends enabled, including the self-assignment in
