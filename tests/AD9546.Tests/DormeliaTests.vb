@@ -123,6 +123,8 @@ Public Class DormeliaTests
 
         Assert.Equal(&H80, CInt(reg.Data))
         Assert.Equal(&H8A, CInt(DORMELIA.Evaluation.Common.RegisterExtensions.GetDefaultData(reg)))
+        ' The register map's view of a register already off its default says so from the start.
+        Assert.False(New Memory.ViewModels.DORMELIARegisterViewModel(reg).IsDataDefault)
     End Sub
 
 End Class

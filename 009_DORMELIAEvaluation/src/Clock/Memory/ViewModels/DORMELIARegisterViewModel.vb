@@ -27,16 +27,16 @@ Public Class DORMELIARegisterViewModel
         AddHandler register.DataChanged, AddressOf _WrappedRegister_DataChanged
         ' Store the initial data as default data
         _defaultData = WrappedRegister.GetDefaultData
-        ' Starts as True without comparing; the first real comparison happens on the next
-        ' DataChanged.
-        _isDataDefault = True
+        ' Starts from a comparison of the current data with the default; later comparisons happen
+        ' on each DataChanged.
+        _isDataDefault = Data.Equals(_defaultData)
     End Sub
 
     Public Sub New(ByVal register As Register, ByVal eventAggregator As IEventAggregator)
         MyBase.New(register, eventAggregator)
         AddHandler register.DataChanged, AddressOf _WrappedRegister_DataChanged
         _defaultData = register.GetDefaultData
-        _isDataDefault = True
+        _isDataDefault = Data.Equals(_defaultData)
     End Sub
 
     Public ReadOnly Property DefaultData As BitVector
