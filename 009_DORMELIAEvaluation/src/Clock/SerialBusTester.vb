@@ -437,16 +437,17 @@ Namespace Clock
                     End If
 
                     ' Mirror the configuration nibbles
-                    Dim spiConfig As New BitVector(_cvm.GetRegister(0).Data)
+                    Dim spiConfig As New BitVector(_HscSpiConfigRegister.Data)
 
                     ' The lower nibble is made the bit reverse of the upper one, so the byte reads the
                     ' same MSB-first or LSB-first. For example, an upper nibble of 0001 gives 0x18,
                     ' which is 00011000 in both bit orders.
                     spiConfig(3, 0) = spiConfig(7, 4).Reverse()
 
-                    ' This write goes to address 0, whichever register the constructor found for
-                    ' the HSC SPI bitfields.
-                    _cvm.Controller.WriteRegister(New Register("spiconfig", 0, spiConfig))
+                    ' This write goes to the register the constructor found for the HSC SPI
+                    ' bitfields.
+                    _HscSpiConfigRegister.Data = spiConfig
+                    _cvm.Controller.WriteRegister(_HscSpiConfigRegister)
                 End If
 
             Catch ex As Exception
