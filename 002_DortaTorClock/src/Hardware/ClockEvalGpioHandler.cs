@@ -37,8 +37,8 @@ namespace DortaTor.Clock.Hardware
             XNamespace xNamespace = "DortaTor/Hardware/Protocols/Gpio/XGpioMapper.xsd";
             // Only XGpioMapper elements in the given XML namespace are used; if there is no
             // PinMappers element, this throws.
-            PinMapperList.AddRange(new List<IPinMapper>(from e in _evalBoard.HardwareInfo.PinMappersElement.Elements(xNamespace + "XGpioMapper").AsEnumerable()
-                                                        select new XGpioMapper(e, Ports as IEnumerable<IPort>)));
+            PinMapperList.AddRange(new List<IPinMapper>(from e in _evalBoard.HardwareInfo.PinMappersElement.Elements(xNamespace + "XGpioMapper")
+                                                        select new XGpioMapper(e, Ports)));
         }
 
         public override BitVector Read(IPort port)

@@ -63,12 +63,12 @@ namespace Clock.Components.ViewModels
         /// <param name="memoryMapStream"></param>
         /// <param name="groupViewFactory"></param>
         /// <param name="statusRegisterAddresses"></param>
-        /// <param name="IoUpdateBitField"></param>
+        /// <param name="ioUpdateFieldName"></param>
         protected ClockViewModel(string productID, 
             Stream memoryMapStream, 
             IViewFactory groupViewFactory, 
             IEnumerable<int> statusRegisterAddresses,
-            string IoUpdateBitField)
+            string ioUpdateFieldName)
         {
             // Create new product from the identifier
             var cpf = new ClockProductFamily();
@@ -96,7 +96,7 @@ namespace Clock.Components.ViewModels
             var syncPinGroup = GpioProtocol.PinGroups.FirstOrDefault(pg => pg.ID.Equals("SYNCB"));
 
             // Create the clock controller
-            _controller = new StandardClockController(_GetBitFieldOrNull(IoUpdateBitField),
+            _controller = new StandardClockController(_GetBitFieldOrNull(ioUpdateFieldName),
                 resetPinGroup,
                 syncPinGroup,
                 GpioProtocol.CreatePortController());
@@ -384,7 +384,6 @@ namespace Clock.Components.ViewModels
         private IEnumerable<Register> _GetStatusRegisters(IEnumerable<int> addresses)
         {
             var statusRegisters = new List<Register>();
-            var allRegisters = MemoryMap.RegisterMap.MapItems;
 
             foreach (int address in addresses)
             {

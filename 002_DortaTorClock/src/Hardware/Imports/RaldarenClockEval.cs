@@ -262,7 +262,7 @@ namespace DortaTor.Clock.Hardware.Imports
             var speed = _GetUsbSpeed(handle);
 
             // Negative driver results, which are error codes, map to UsbSpeed value 0.
-            return speed >= 0 ? (UsbSpeed)speed : (UsbSpeed)0;
+            return speed >= 0 ? (UsbSpeed)speed : UsbSpeed.Original;
         }
 
         public static bool IsConnected(DllHandle handle)

@@ -142,7 +142,7 @@ namespace DortaTor.Hardware.Protocols.Gpio
         /// </summary>
         public BitVector Read(IPort port)
         {
-            return (_handler != null)?_handler.Read(port): ((IDataField<BitVector>)port).Data;
+            return (_handler != null)?_handler.Read(port): port.Data;
         }
 
         public void Write(IPort port)
@@ -156,7 +156,7 @@ namespace DortaTor.Hardware.Protocols.Gpio
         /// </summary>
         public BitVector GetDirection(IPort port)
         {
-            return (_handler != null)?_handler.GetDirection(port): ((IPinField)port).Direction;
+            return (_handler != null)?_handler.GetDirection(port): port.Direction;
         }
 
         public void SetDirection(IPort port)

@@ -40,21 +40,21 @@ namespace DortaTor.Hardware.Protocols.Gpio
         /// </summary>
         public XGpioMapper(XElement element, IEnumerable<IPort> ports)
         {
-            XElement refElements = element.Element(_namespace + "HardwareRef");
-            XElement mapElements = element.Element(_namespace + "GpioMaps");
+            XElement hardwareRefElement = element.Element(_namespace + "HardwareRef");
+            XElement gpioMapsElement = element.Element(_namespace + "GpioMaps");
 
             // Throws a NullReferenceException when the HardwareRef element is missing, because
             // only GpioMaps is treated as optional.
             HardwareRef = new HardwareReference(
-                refElements.ReadString("FamilyID"),
-                refElements.ReadString("HardwareID")
+                hardwareRefElement.ReadString("FamilyID"),
+                hardwareRefElement.ReadString("HardwareID")
                 );
 
             // Without a GpioMaps element the list is empty, and MapPins then returns no pin groups
             // at all.
-            if (mapElements != null)
+            if (gpioMapsElement != null)
                 _maps = new List<_GpioMap>(
-                   from e in mapElements.Elements(_namespace + "GpioMap")
+                   from e in gpioMapsElement.Elements(_namespace + "GpioMap")
                    select new _GpioMap(e, ports)
                    );
             else

@@ -56,7 +56,7 @@ namespace DortaTor.Hardware.Protocols.I2C
             // followed by one data byte.
             long transactionLength = 3;
             BitVector instructionBytes = _BuildInstruction(false, address);
-            BitVector Databytes = _BuildData(data);
+            BitVector dataBits = _BuildData(data);
             byte[] bits = new byte[transactionLength];
             byte[] bytes = new byte[transactionLength];
 
@@ -65,7 +65,7 @@ namespace DortaTor.Hardware.Protocols.I2C
             bits = instructionBytes.ToBytes();
             bytes[0] = bits[1];
             bytes[1] = bits[0];
-            bits = Databytes.ToBytes();
+            bits = dataBits.ToBytes();
             bytes[2] = bits[0];
 
             // With no handler attached the write is silently dropped.
@@ -143,10 +143,10 @@ namespace DortaTor.Hardware.Protocols.I2C
         private BitVector _BuildInstruction(bool isRead, int address)
         {
             int length_bits = _INSTRUCTION_LENGTH;
-            BitVector newVectors = new BitVector(length_bits);
-            BitVector.Section addressBit = BitVector.CreateSection(length_bits - 1, 0);
-            newVectors[addressBit] = address;
-            return _FormatVector(newVectors);
+            BitVector instruction = new BitVector(length_bits);
+            BitVector.Section addressSection = BitVector.CreateSection(length_bits - 1, 0);
+            instruction[addressSection] = address;
+            return _FormatVector(instruction);
         }
 
         private BitVector _BuildData(params byte [] data)

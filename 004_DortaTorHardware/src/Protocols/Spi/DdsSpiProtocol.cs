@@ -76,15 +76,15 @@ namespace DortaTor.Hardware.Protocols.Spi
         private BitVector _BuildInstruction(bool isRead, int address)
         {
             int length_bits = _settings.InstructionLength;
-            BitVector newVectors = new BitVector(length_bits);
+            BitVector instruction = new BitVector(length_bits);
             // The top bit is the read flag. Bits length-3 to 0 hold the address, so bit length-2
             // is left at 0. For example, with a 16-bit instruction, bit 15 is the read flag and
             // bits 13..0 hold the address.
             BitVector.Section readBit = BitVector.CreateSection(length_bits - 1);
-            BitVector.Section addressBit = BitVector.CreateSection(length_bits - 3, 0);
-            newVectors[readBit] = isRead;
-            newVectors[addressBit] = address;
-            return _FormatVector(newVectors);
+            BitVector.Section addressSection = BitVector.CreateSection(length_bits - 3, 0);
+            instruction[readBit] = isRead;
+            instruction[addressSection] = address;
+            return _FormatVector(instruction);
         }
 
         private BitVector _BuildData(byte [] data)

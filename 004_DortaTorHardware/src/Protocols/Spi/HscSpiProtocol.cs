@@ -79,19 +79,19 @@ namespace DortaTor.Hardware.Protocols.Spi
 			if(!m_settings.IsStandardized)
 			{
                 // L1 and L0 should be equal to the data byte length - 1
-				var nData = Common.BitVector.CreateSection(instLength - 2, instLength - 3);
+				var lengthBits = Common.BitVector.CreateSection(instLength - 2, instLength - 3);
                 // The two length bits hold at most 3, so a longer transfer is still encoded as 3.
-                inst[nData] = Math.Min(dataLength - 1, 3);
+                inst[lengthBits] = Math.Min(dataLength - 1, 3);
 
                 // The remaining bits hold the address
-                var maBits = Common.BitVector.CreateSection(instLength - 4, 0);
-                inst[maBits] = address;
+                var addressBits = Common.BitVector.CreateSection(instLength - 4, 0);
+                inst[addressBits] = address;
             }
             else
             {
                 // All bits after the read/write bit hold the address
-                var maBits = Common.BitVector.CreateSection(instLength - 2, 0);
-                inst[maBits] = address;
+                var addressBits = Common.BitVector.CreateSection(instLength - 2, 0);
+                inst[addressBits] = address;
             }
 
 

@@ -106,10 +106,10 @@ namespace DortaTor.Memory.Wpf.Generators.Field
             if (ViewModel.UISettings.ToolTip.Trim() != string.Empty)
             {
                 // Create an expression, expand it, and get the root element
-                var ydb = new YodaDocExpression(ViewModel.UISettings.ToolTip);
+                var expression = new YodaDocExpression(ViewModel.UISettings.ToolTip);
                 // If Evaluate returns anything other than an XElement, root is null and the
                 // TextBlock stays empty.
-                var root = ydb.Evaluate() as XElement;
+                var root = expression.Evaluate() as XElement;
 
                 // Make a parent TextBlock element
                 var contentRoot = new XElement(defaultNamespace + "TextBlock");
@@ -122,12 +122,12 @@ namespace DortaTor.Memory.Wpf.Generators.Field
                     _addNameSpace(elem, defaultNamespace);
 
                 // Wrap the parsed content in the field's ToolTip property element.
-                XElement ttElement = new XElement(XName.Get(fieldElement.Name + ".ToolTip"));
+                XElement toolTipElement = new XElement(XName.Get(fieldElement.Name + ".ToolTip"));
 
                 // The property element name keeps the field element's own namespace, making
                 // StackPanel.ToolTip resolve in the presentation namespace.
-                ttElement.Add(contentRoot);
-                fieldElement.Add(ttElement);
+                toolTipElement.Add(contentRoot);
+                fieldElement.Add(toolTipElement);
             }
         }
 

@@ -205,11 +205,11 @@ Namespace Clock.ViewModels
         End Function
 
         Private Sub _RegisterViewModel_DataChanged(ByVal sender As Object, ByVal e As System.EventArgs)
-            Dim rvme = _GetRegisterViewModel(sender)
-            _ResolveUpdatedRegister(rvme)
+            Dim rvm = _GetRegisterViewModel(sender)
+            _ResolveUpdatedRegister(rvm)
             ' Both lists are re-evaluated on every data change, because one edit can affect either
             ' list.
-            _ResolveNonDefaultRegister(rvme)
+            _ResolveNonDefaultRegister(rvm)
         End Sub
 
         Private Sub _Controller_RegisterRead(ByVal sender As Object, ByVal e As Global.Clock.Components.RegisterEventArgs) Handles _Controller.RegisterRead

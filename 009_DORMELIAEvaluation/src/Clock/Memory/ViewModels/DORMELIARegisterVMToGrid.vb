@@ -215,7 +215,6 @@ Public Class DORMELIARegisterVMToGrid
     End Sub
 
     Private Sub AddCell(ByVal g As Grid, ByVal bf As BitField, ByVal col As Integer, ByVal row As Integer)
-        Dim maxCol As Integer = g.ColumnDefinitions.Count - 1
         Dim cell As Grid = CreateCell(bf)
         g.Children.Add(cell)
 
@@ -225,7 +224,6 @@ Public Class DORMELIARegisterVMToGrid
     End Sub
 
     Private Sub AddCell(ByVal g As Grid, ByVal slice As BitSlice, ByVal col As Integer, ByVal row As Integer)
-        Dim maxCol As Integer = g.ColumnDefinitions.Count - 1
         Dim cell As Grid = CreateCell(slice)
         g.Children.Add(cell)
 
@@ -234,7 +232,7 @@ Public Class DORMELIARegisterVMToGrid
         Grid.SetColumnSpan(cell, slice.Length)
     End Sub
 
-    Private Function CreateCell(ByVal Data As BitField) As UIElement
+    Private Function CreateCell(ByVal field As BitField) As UIElement
         Dim cellGrid As New Grid
 
         Dim b As New Border
@@ -244,7 +242,7 @@ Public Class DORMELIARegisterVMToGrid
         b.Margin = New Thickness(1.0)
 
         tb.HorizontalAlignment = Windows.HorizontalAlignment.Stretch
-        tb.Text = Data.Documentation.DisplayName
+        tb.Text = field.Documentation.DisplayName
         tb.TextWrapping = TextWrapping.Wrap
         tb.TextAlignment = TextAlignment.Center
         tb.Padding = New Thickness(2.0)
@@ -264,8 +262,8 @@ Public Class DORMELIARegisterVMToGrid
         Dim ttTb As New TextBlock
 
         ' CType throws InvalidCastException if the source aggregate is not a BitField.
-        Dim Data = CType(slice.SourceBinding.Aggregate, BitField)
-        Dim displayName = Data.Documentation.DisplayName & " "
+        Dim field = CType(slice.SourceBinding.Aggregate, BitField)
+        Dim displayName = field.Documentation.DisplayName & " "
 
         ' Single-bit slices show only the name. Wider slices add the field's own source range, for
         ' example "Name <7:4>", which can differ from the register bit positions.
@@ -283,8 +281,8 @@ Public Class DORMELIARegisterVMToGrid
         tb.Padding = New Thickness(2.0)
 
         'Set Tooltip
-        If Data.Documentation.ExternalDescription <> "" Then
-            ttTb.Text = Data.Documentation.ExternalDescription
+        If field.Documentation.ExternalDescription <> "" Then
+            ttTb.Text = field.Documentation.ExternalDescription
             ttTb.TextWrapping = TextWrapping.Wrap
             ttTb.TextAlignment = TextAlignment.Left
             ' The fixed maximum width lets long descriptions wrap instead of forming one wide
