@@ -98,7 +98,7 @@ Public Class ApllManager
     Public Sub SetFreqLimits()
         ' Both limits are in Hz, scaled by Hz_to_MHz: 1 Hz and 500 MHz.
         FreqMin = 1 * Hz_to_MHz
-        FreqMax = 500 * 10 ^ 6 * Hz_to_MHz
+        FreqMax = 500 * MHz_to_Hz * Hz_to_MHz
     End Sub
 
     Protected Sub CalcVcoFrequency()

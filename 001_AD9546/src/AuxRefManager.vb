@@ -8,7 +8,7 @@ Imports DortaTor.Memory.BitFields
 Public Class AuxRefManager
     Inherits RefCommonManager
 
-    Dim value As UInt16 = 48
+    Dim controlFunctionCode As UInt16 = 48
     Dim MpinsMgmt As MpinGroupManager
     ''' <summary>
     ''' Maps Index 0 to 3 to a control function code. Any other index throws in the constructor.
@@ -38,7 +38,7 @@ Public Class AuxRefManager
         _selectedpin = i
         ' IsPinEnabled and SetPinEnable compare against this code, so it must match Index
         ' before any pin is changed.
-        value = controlFunctionValue(Index)
+        controlFunctionCode = controlFunctionValue(Index)
     End Sub
 
     Private Sub CalcEnable()
@@ -66,13 +66,13 @@ Public Class AuxRefManager
     End Sub
 
     Function IsPinEnabled(ByRef pin As MpinManager)
-        Return pin.OutputEnable = 0 And pin.ControlFunction = value
+        Return pin.OutputEnable = 0 And pin.ControlFunction = controlFunctionCode
     End Function
 
     Sub SetPinEnable(ByRef pin As MpinManager, state As Boolean)
         If state = True Then
             pin.OutputEnable = 0
-            pin.ControlFunction = value
+            pin.ControlFunction = controlFunctionCode
         ElseIf IsPinEnabled(pin) Then
             pin.ControlFunction = 0
         End If

@@ -181,7 +181,7 @@ Public Class BitFieldContainer
         Get
             If _exists Then
                 Dim temp As BigInteger
-                Dim btVctr As BitVector = _bitfield.Data
+                Dim bits As BitVector = _bitfield.Data
                 If _bitfield.UISettings.IsSigned Then
                     'before trying to sign something make sure we aren't being lied to!
                     If (_bitfield.Length Mod 4) <> 0 Then
@@ -190,14 +190,14 @@ Public Class BitFieldContainer
                             ' bits with ones carries the sign into the top digit. For example, a
                             ' 6-bit field 0x3F pads to 8 bits as 0xFF and parses as -1.
                             Dim nLength As UInt16 = (4 * Math.Ceiling(_bitfield.Length / 4)) 'get pad length
-                            btVctr = BitVector.Parse(_bitfield.Data.ToString, 16, nLength) 'pad
-                            btVctr(nLength - 1, _bitfield.Length) = 15 'set sign bits
+                            bits = BitVector.Parse(_bitfield.Data.ToString, 16, nLength) 'pad
+                            bits(nLength - 1, _bitfield.Length) = 15 'set sign bits
                         End If
                     End If
-                    temp = BigInteger.Parse(btVctr.ToString, Globalization.NumberStyles.AllowHexSpecifier)
+                    temp = BigInteger.Parse(bits.ToString, Globalization.NumberStyles.AllowHexSpecifier)
                 Else
                     'pad the bitvector to keep a 0 in front otherwise it will be negative
-                    temp = BigInteger.Parse("0" + btVctr.ToString, Globalization.NumberStyles.AllowHexSpecifier)
+                    temp = BigInteger.Parse("0" + bits.ToString, Globalization.NumberStyles.AllowHexSpecifier)
                 End If
                 Return temp.ToString 'needed to get byte value
             Else

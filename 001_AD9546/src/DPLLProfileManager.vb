@@ -437,11 +437,11 @@ Public Class DpllProfileManager
             Return _lbwStr
         End Get
         Set(ByVal value As String)
-            Dim divide As Double = ExtractDivideValue(value)
+            Dim newBandwidth As Double = ExtractDivideValue(value)
             ' Scales the entered hertz back to the bit field's unit, so "50" becomes 50000000
             ' before clamping.
-            divide *= bandwidthToHzScale
-            If divide <> LBW Then UpdateDivideValue(divide, apiRef.bandwidth)
+            newBandwidth *= bandwidthToHzScale
+            If newBandwidth <> LBW Then UpdateDivideValue(newBandwidth, apiRef.bandwidth)
         End Set
     End Property
 #End Region
@@ -723,15 +723,15 @@ Public Class DpllProfileManager
     Protected Sub CalcLoopMode()
         If LoopMode = LoopModeType.ExtZd Then
             ZeroDelayModeMuxSelection = ZDMuxType.External
-            RaiseEvent TagFeedbackMuxUpdated(0)
+            RaiseEvent TagFeedbackMuxUpdated(FeedbackTagMuxPath.ExtZd)
         Else
             ZeroDelayModeMuxSelection = ZDMuxType.Internal
             If (LoopMode Mod 2) = 0 Then
                 HitlessMuxSelection = ModeMuxType.Pbo
-                RaiseEvent TagFeedbackMuxUpdated(0)
+                RaiseEvent TagFeedbackMuxUpdated(FeedbackTagMuxPath.Pbo)
             Else
                 HitlessMuxSelection = ModeMuxType.IntZd
-                RaiseEvent TagFeedbackMuxUpdated(1)
+                RaiseEvent TagFeedbackMuxUpdated(FeedbackTagMuxPath.IntZd)
             End If
             RaiseEvent HitlessMuxUpdated(HitlessMuxSelection)
         End If

@@ -96,7 +96,7 @@ Public Class DUTComm
 
   Public Function VerifyCommunication() As Boolean
     Dim BitValues() As Byte = {&H01, &HAA, &H55}
-    Dim bv8reg As New BitVector(8)
+    Dim savedTestValue As New BitVector(8)
     Dim WriteReadTestReg As New Register("Test Register", _TestRegAddr, New BitVector(8, 0))
 
     Dim retVal As Boolean = True
@@ -104,7 +104,7 @@ Public Class DUTComm
       ' The test register's current value is read first and written back after the patterns,
       ' whether or not the test passed.
       _cvm.Controller.ReadRegister(WriteReadTestReg)
-      bv8reg = WriteReadTestReg.Data
+      savedTestValue = WriteReadTestReg.Data
 
       ' Stops at the first pattern that does not read back.
       For Each bytVal In BitValues
@@ -114,7 +114,7 @@ Public Class DUTComm
         End If
       Next
 
-      WriteReadTestReg.Data = bv8reg
+      WriteReadTestReg.Data = savedTestValue
       _cvm.Controller.WriteRegister(WriteReadTestReg)
       If _cvm.Controller.HasIOUpdate Then
         _cvm.Controller.PerformIOUpdate()

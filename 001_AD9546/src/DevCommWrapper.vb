@@ -257,16 +257,16 @@ Public Class DevCommWrapper
             End If
 
             Dim r As DortaTor.Common.IRegister
-            Dim dv As DortaTor.Common.BitVector
+            Dim defaultData As DortaTor.Common.BitVector
             Dim j = 0
 
             For i As Long = 0 To viewModel.RegisterMap.AllRegisters.Count - 1
                 r = viewModel.RegisterMap.AllRegisters.ElementAt(CInt(i))
                 'grab the default value from the register
-                dv = DORMELIA.Evaluation.Common.RegisterExtensions.GetDefaultData(ClockViewModel.GetRegister(r.Address))
+                defaultData = DORMELIA.Evaluation.Common.RegisterExtensions.GetDefaultData(ClockViewModel.GetRegister(r.Address))
                 ' The key register is kept even when it holds its default, so every saved map
                 ' carries the key value.
-                If r.Data <> dv Or r.Address = KeyRegisterAddress Then
+                If r.Data <> defaultData Or r.Address = KeyRegisterAddress Then
                     'Register does not hold its default value
 
                     ReDim Preserve ThisRegisterMap.Registers(j)

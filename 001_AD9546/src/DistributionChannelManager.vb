@@ -105,26 +105,26 @@ Public Class DistributionChannelManager
         End Set
     End Property
     Protected Sub CalcDivide()
-        Dim m_Divider As Double = IntegerDivideBitfieldValue
+        Dim divider As Double = IntegerDivideBitfieldValue
         ' A zero integer divider is shown and used as /1 and forces the channel disabled. This
         ' keeps CalcOutputFrequency from dividing by zero. The half bit counts only when the
         ' integer part is nonzero.
-        If m_Divider = 0 Then
-            m_Divider = 1
+        If divider = 0 Then
+            divider = 1
             ForceDisable = True
         Else
             ForceDisable = False
             ' For example, a divider field of 12 with the half bit set gives /12.5.
-            If HalfDivideBitfieldValue <> 0US Then m_Divider += 0.5
+            If HalfDivideBitfieldValue <> 0US Then divider += 0.5
         End If
-        DivideValue = m_Divider
+        DivideValue = divider
         ' The backing string is set directly rather than through Divide, so refreshing the display
         ' never writes the registers again.
-        _divStr = (FormatEmbeddedDivide(m_Divider))
+        _divStr = (FormatEmbeddedDivide(divider))
         NotifyPropertyChanged("Divide")
         NotifyPropertyChanged("DivideUntagged")
         ' TotalDivide must be current before CalcOutputFrequency, which reads it.
-        TotalDivide = m_Divider
+        TotalDivide = divider
         CalcOutputFrequency()
     End Sub
     Public Event DriverEnableUpdated(state As Boolean)
@@ -384,15 +384,15 @@ Public Class DistributionChannelManager
     End Sub
 
     Public Sub UpdateDivideValue(ByVal divide As Double, ByVal ref As BitFieldContainer)
-        Dim DividerS As DortaTor.Memory.BitFields.RangeUISettings = ref.BitField.UISettings
+        Dim rangeSettings As DortaTor.Memory.BitFields.RangeUISettings = ref.BitField.UISettings
         ' The value is clamped to the field's display range, and then the display offset is
         ' removed before writing. For example, with an offset of 1, a shown 10 is stored as 9.
         Dim d As ULong = CULng(divide)
         ' do bounds check 
-        d = CULng(Math.Max(d, DividerS.DisplayMinimum))
-        d = CULng(Math.Min(d, DividerS.DisplayMaximum))
+        d = CULng(Math.Max(d, rangeSettings.DisplayMinimum))
+        d = CULng(Math.Min(d, rangeSettings.DisplayMaximum))
         ' make sure to remove any offset just in case 
-        d = CULng(d - DividerS.DisplayOffset)
+        d = CULng(d - rangeSettings.DisplayOffset)
         ref.SetBitFieldValue(Hex(d))
     End Sub
     Protected Function ExtractDivideValue(user_in As String) As Double
@@ -437,13 +437,13 @@ Public Class DistributionChannelManager
     ''' register update.
     ''' </summary>
     Protected Sub CalcDividerUpdate(ByVal value As Double)
-        Dim temp As ULong = CULng(value * 2.0)
+        Dim halfSteps As ULong = CULng(value * 2.0)
         Dim half_divide As UShort = 0
-        If temp Mod 2 <> 0 Then
+        If halfSteps Mod 2 <> 0 Then
             half_divide = 1
         End If
-        temp = temp \ 2
-        UpdateDivideValue(temp, divRef.divide)
+        halfSteps = halfSteps \ 2
+        UpdateDivideValue(halfSteps, divRef.divide)
         divRef.half_divide.SetBitFieldValue(Hex(half_divide))
     End Sub
 
@@ -509,19 +509,19 @@ Public Class DistributionChannelManager
 
 #Region "Bitfield events"
     Private Sub PowerDownBitfield(reg As DortaTor.Memory.Register)
-        Dim m_pd As UShort = CUShort(channelRef.pd_reg.BitField.Data)
+        Dim pd As UShort = CUShort(channelRef.pd_reg.BitField.Data)
         ' ForceUpdate reapplies the value even when the cached field already matches.
-        If Not (PowerDownBitfieldValue = m_pd) Or ForceUpdate Then
-            PowerDownBitfieldValue = m_pd
+        If Not (PowerDownBitfieldValue = pd) Or ForceUpdate Then
+            PowerDownBitfieldValue = pd
             ' The channel is enabled only while its power-down field is 0.
-            Enabled = (m_pd = 0)
+            Enabled = (pd = 0)
             NotifyPropertyChanged("Enabled")
         End If
     End Sub
     Private Sub DriverPowerDownBitfield(reg As DortaTor.Memory.Register)
-        Dim m_pd As UShort = CUShort(divRef.dist_ctrl_drv_a_pd.BitField.Data)
-        If Not (DriverPowerDownBitfieldValue = m_pd) Or ForceUpdate Then
-            DriverPowerDownBitfieldValue = m_pd
+        Dim pd As UShort = CUShort(divRef.dist_ctrl_drv_a_pd.BitField.Data)
+        If Not (DriverPowerDownBitfieldValue = pd) Or ForceUpdate Then
+            DriverPowerDownBitfieldValue = pd
             NotifyPropertyChanged("DriverEnable")
             RaiseEvent DriverEnableUpdated(DriverEnable)
             CalcModulatorEnable()
@@ -546,30 +546,30 @@ Public Class DistributionChannelManager
     End Sub
 
     Private Sub ModulatorEnableBitfield(reg As DortaTor.Memory.Register)
-        Dim m_en As UShort = CUShort(modEn.BitField.Data)
-        If Not (ModulatorEnableBitfieldValue = m_en) Or ForceUpdate Then
-            ModulatorEnableBitfieldValue = m_en
+        Dim en As UShort = CUShort(modEn.BitField.Data)
+        If Not (ModulatorEnableBitfieldValue = en) Or ForceUpdate Then
+            ModulatorEnableBitfieldValue = en
             CalcModulatorEnable()
         End If
     End Sub
     Private Sub ModulatorCountBitfield(reg As DortaTor.Memory.Register)
-        Dim m_count As UInteger = CUInt(modCount.BitField.Data)
-        If Not (ModulatorCountBitfieldValue = m_count) Or ForceUpdate Then
-            ModulatorCountBitfieldValue = m_count
+        Dim count As UInteger = CUInt(modCount.BitField.Data)
+        If Not (ModulatorCountBitfieldValue = count) Or ForceUpdate Then
+            ModulatorCountBitfieldValue = count
             ' The count is stored before CalcModulatorFrequency, which divides by it, and before
             ' the string is refreshed for the notification.
-            ModulatorCountValue = m_count
+            ModulatorCountValue = count
             CalcModulatorCountError()
-            _countStr = FormatEmbeddedDivide(m_count)
+            _countStr = FormatEmbeddedDivide(count)
             CalcModulatorFrequency()
             NotifyPropertyChanged("ModulatorCount")
-            RaiseEvent ModulatorCountUpdated(m_count)
+            RaiseEvent ModulatorCountUpdated(count)
         End If
     End Sub
     Private Sub ModulatorDeviationBitfield(reg As DortaTor.Memory.Register)
-        Dim m_dev As UInteger = CUInt(genRef.mod_step.BitField.Data)
-        If Not (ModulatorDeviationBitfieldValue = m_dev) Or ForceUpdate Then
-            ModulatorDeviationBitfieldValue = CUShort(m_dev)
+        Dim dev As UInteger = CUInt(genRef.mod_step.BitField.Data)
+        If Not (ModulatorDeviationBitfieldValue = dev) Or ForceUpdate Then
+            ModulatorDeviationBitfieldValue = CUShort(dev)
             CalcModulatorDeviationError()
         End If
     End Sub

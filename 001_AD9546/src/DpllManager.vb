@@ -23,7 +23,7 @@ Public Class DpllManager : Inherits BaseManager
     ''' Maps a one-hot value to a 1-based index into Profiles, with 0 meaning none. Example: 8 maps
     ''' to 4, the fourth entry, labelled "Profile 3 Active".
     ''' </summary>
-    Protected _profileIndexs As Dictionary(Of UShort, UShort) = New Dictionary(Of UShort, UShort) From {
+    Protected _profileIndexes As Dictionary(Of UShort, UShort) = New Dictionary(Of UShort, UShort) From {
         {0, 0},
         {1, 1},
         {2, 2},
@@ -311,7 +311,7 @@ Public Class DpllManager : Inherits BaseManager
                 ActiveProfileDisplay = ""
             End If
 
-            If Not _profileIndexs.TryGetValue(ActiveProfileBitfieldValue, profileIndex) Then
+            If Not _profileIndexes.TryGetValue(ActiveProfileBitfieldValue, profileIndex) Then
                 profileIndex = 0
             End If
 
@@ -319,7 +319,7 @@ Public Class DpllManager : Inherits BaseManager
             NotifyPropertyChanged("ActiveProfileDisplay")
         End If
 
-        ' j starts at 1 to match the 1-based indexes from _profileIndexs. At most one profile ends
+        ' j starts at 1 to match the 1-based indexes from _profileIndexes. At most one profile ends
         ' up with isActive set.
         Dim j As Integer = 1
         For Each profile In Profiles
@@ -387,9 +387,9 @@ Public Class DpllManager : Inherits BaseManager
         Set(ByVal value As String)
             ' The entry is clamped and written to the ftw register. _ftwStr is only refreshed
             ' later, when FreerunTuningWordBitfield sees the register change.
-            Dim divide As Double = ExtractDivideValue(value)
-            If divide <> FreerunTuningWord Then
-                UpdateDivideValue(divide, apiRef.ftw)
+            Dim tuningWord As Double = ExtractDivideValue(value)
+            If tuningWord <> FreerunTuningWord Then
+                UpdateDivideValue(tuningWord, apiRef.ftw)
             End If
         End Set
     End Property

@@ -26,17 +26,17 @@ Public Class EnumItemsViewModel
         If Not e.IsEnum Then
             Throw New ArgumentException("Argument must be an ENUM type!", "e")
         End If
-        Dim tAL As New List(Of EnumItem)
+        Dim enumItems As New List(Of EnumItem)
         ' The cast works only for enums backed by Integer. Any other underlying type throws
         ' InvalidCastException.
-        Dim tvalues() As Integer = DirectCast([Enum].GetValues(e), Integer())
-        For Each v As Integer In tvalues
+        Dim values() As Integer = DirectCast([Enum].GetValues(e), Integer())
+        For Each v As Integer In values
             ' Aliased members share a value, so they appear as repeated entries under the same
             ' name.
-            Dim tname As String = [Enum].GetName(e, v)
-            tAL.Add(New EnumItem(tname, v))
+            Dim name As String = [Enum].GetName(e, v)
+            enumItems.Add(New EnumItem(name, v))
         Next
-        _items = CollectionViewSource.GetDefaultView(tAL)
+        _items = CollectionViewSource.GetDefaultView(enumItems)
 
     End Sub
     Public ReadOnly Property Items As ICollectionView

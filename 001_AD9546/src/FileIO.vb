@@ -117,7 +117,7 @@ Public Class FileIO
                                 ThisSTPStructure.FileDescription = header_name_temp
                             End If
                         Case "REGISTERS"
-                            Dim yindex As Integer
+                            Dim rowIndex As Integer
                             With ThisSTPStructure.RegisterMap
                                 ' Skips the column title row, which SaveSTPFile writes with
                                 ' "Register" in it; any other row containing that word is skipped
@@ -126,14 +126,14 @@ Public Class FileIO
                                 If Not InStr(UCase(filecontents(i)), "REGISTER") > 0 Then
                                     ReDim Preserve .Registers(UBound(.Registers) + 1)
                                     toks = Split(filecontents(i), ",")
-                                    yindex = UBound(.Registers) - 1
-                                    .Registers(yindex).RegisterNumberHex = Trim(Replace(toks(0), "0x", ""))
+                                    rowIndex = UBound(.Registers) - 1
+                                    .Registers(rowIndex).RegisterNumberHex = Trim(Replace(toks(0), "0x", ""))
                                     ' Only tabs are removed from the value fields, while the
                                     ' register number is also trimmed of spaces. This matches the
                                     ' tab-separated rows SaveSTPFile writes.
-                                    .Registers(yindex).ValueHex = Replace(Replace(toks(1), "0x", ""), vbTab, "")
+                                    .Registers(rowIndex).ValueHex = Replace(Replace(toks(1), "0x", ""), vbTab, "")
 
-                                    .Registers(yindex).ValueDec = Replace(toks(2), vbTab, "")
+                                    .Registers(rowIndex).ValueDec = Replace(toks(2), vbTab, "")
 
                                 End If
                             End With
@@ -475,44 +475,44 @@ Public Class FileIO
                 filecontents &= "----------------------" & vbCrLf
 
                 ' Covers channels 0 and 1; each array below is indexed by channel.
-                For xv As UShort = 0 To 1
-                    filecontents &= "-- Channel " & xv.ToString & " --" & vbCrLf
+                For channel As UShort = 0 To 1
+                    filecontents &= "-- Channel " & channel.ToString & " --" & vbCrLf
                     filecontents &= " - Dpll -" & vbCrLf
                     filecontents &= "   Ref A" & vbCrLf
-                    filecontents &= "    N " & xv.ToString & "a: " & FormatNumber(MainWindow.mw.dfba_i(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Frac " & xv.ToString & "a: " & FormatNumber(MainWindow.mw.dfba_f(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Mod " & xv.ToString & "a: " & FormatNumber(MainWindow.mw.dfba_m(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    LBW " & xv.ToString & "a: " & FormatNumber(MainWindow.mw.dbwa(xv), 1, TriState.False, , ) & vbCrLf
+                    filecontents &= "    N " & channel.ToString & "a: " & FormatNumber(MainWindow.mw.dfba_i(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Frac " & channel.ToString & "a: " & FormatNumber(MainWindow.mw.dfba_f(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Mod " & channel.ToString & "a: " & FormatNumber(MainWindow.mw.dfba_m(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    LBW " & channel.ToString & "a: " & FormatNumber(MainWindow.mw.dbwa(channel), 1, TriState.False, , ) & vbCrLf
                     filecontents &= "   Ref B" & vbCrLf
-                    filecontents &= "    N " & xv.ToString & "b: " & FormatNumber(MainWindow.mw.dfbb_i(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Frac " & xv.ToString & "b: " & FormatNumber(MainWindow.mw.dfbb_f(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Mod " & xv.ToString & "b: " & FormatNumber(MainWindow.mw.dfbb_m(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    LBW " & xv.ToString & "b: " & FormatNumber(MainWindow.mw.dbwb(xv), 1, TriState.False, , ) & vbCrLf
+                    filecontents &= "    N " & channel.ToString & "b: " & FormatNumber(MainWindow.mw.dfbb_i(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Frac " & channel.ToString & "b: " & FormatNumber(MainWindow.mw.dfbb_f(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Mod " & channel.ToString & "b: " & FormatNumber(MainWindow.mw.dfbb_m(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    LBW " & channel.ToString & "b: " & FormatNumber(MainWindow.mw.dbwb(channel), 1, TriState.False, , ) & vbCrLf
                     filecontents &= "   Ref C" & vbCrLf
-                    filecontents &= "    N " & xv.ToString & "c: " & FormatNumber(MainWindow.mw.dfbc_i(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Frac " & xv.ToString & "c: " & FormatNumber(MainWindow.mw.dfbc_f(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Mod " & xv.ToString & "c: " & FormatNumber(MainWindow.mw.dfbc_m(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    LBW " & xv.ToString & "c: " & FormatNumber(MainWindow.mw.dbwc(xv), 1, TriState.False, , ) & vbCrLf
+                    filecontents &= "    N " & channel.ToString & "c: " & FormatNumber(MainWindow.mw.dfbc_i(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Frac " & channel.ToString & "c: " & FormatNumber(MainWindow.mw.dfbc_f(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Mod " & channel.ToString & "c: " & FormatNumber(MainWindow.mw.dfbc_m(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    LBW " & channel.ToString & "c: " & FormatNumber(MainWindow.mw.dbwc(channel), 1, TriState.False, , ) & vbCrLf
                     filecontents &= "   Ref D" & vbCrLf
-                    filecontents &= "    N " & xv.ToString & "d: " & FormatNumber(MainWindow.mw.dfbd_i(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Frac " & xv.ToString & "d: " & FormatNumber(MainWindow.mw.dfbd_f(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Mod " & xv.ToString & "d: " & FormatNumber(MainWindow.mw.dfbd_m(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    LBW " & xv.ToString & "d: " & FormatNumber(MainWindow.mw.dbwd(xv), 1, TriState.False, , ) & vbCrLf
+                    filecontents &= "    N " & channel.ToString & "d: " & FormatNumber(MainWindow.mw.dfbd_i(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Frac " & channel.ToString & "d: " & FormatNumber(MainWindow.mw.dfbd_f(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Mod " & channel.ToString & "d: " & FormatNumber(MainWindow.mw.dfbd_m(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    LBW " & channel.ToString & "d: " & FormatNumber(MainWindow.mw.dbwd(channel), 1, TriState.False, , ) & vbCrLf
                     filecontents &= "   DCO" & vbCrLf
-                    filecontents &= "    Int " & xv.ToString & ": " & FormatNumber(MainWindow.mw.sdm_i(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    FTW " & xv.ToString & ": " & FormatNumber(MainWindow.mw.sdm_f(xv), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Int " & channel.ToString & ": " & FormatNumber(MainWindow.mw.sdm_i(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    FTW " & channel.ToString & ": " & FormatNumber(MainWindow.mw.sdm_f(channel), 0, TriState.False, , ) & vbCrLf
 
                     filecontents &= " - Apll -" & vbCrLf
                     ' Frequencies use six decimals in MHz, counts no decimals and loop bandwidths
                     ' one, all without digit grouping.
-                    filecontents &= "    Apfd " & xv.ToString & " Freq: " & FormatNumber(MainWindow.mw.fapfd(xv), 6, TriState.False, , ) & " MHz" & vbCrLf
-                    filecontents &= "    M " & xv.ToString & ": " & FormatNumber(MainWindow.mw.m(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    VCO " & xv.ToString & " Freq: " & FormatNumber(MainWindow.mw.fvco(xv), 6, TriState.False, , ) & " MHz" & vbCrLf
-                    filecontents &= "    P " & xv.ToString & ": " & FormatNumber(MainWindow.mw.p(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Qa " & xv.ToString & ": " & FormatNumber(MainWindow.mw.qa(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Out " & xv.ToString & "A Freq: " & FormatNumber(MainWindow.mw.fouta(xv), 6, TriState.False, , ) & " MHz" & vbCrLf
-                    filecontents &= "    Qb " & xv.ToString & ": " & FormatNumber(MainWindow.mw.qb(xv), 0, TriState.False, , ) & vbCrLf
-                    filecontents &= "    Out " & xv.ToString & "B Freq: " & FormatNumber(MainWindow.mw.foutb(xv), 6, TriState.False, , ) & " MHz" & vbCrLf
+                    filecontents &= "    Apfd " & channel.ToString & " Freq: " & FormatNumber(MainWindow.mw.fapfd(channel), 6, TriState.False, , ) & " MHz" & vbCrLf
+                    filecontents &= "    M " & channel.ToString & ": " & FormatNumber(MainWindow.mw.m(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    VCO " & channel.ToString & " Freq: " & FormatNumber(MainWindow.mw.fvco(channel), 6, TriState.False, , ) & " MHz" & vbCrLf
+                    filecontents &= "    P " & channel.ToString & ": " & FormatNumber(MainWindow.mw.p(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Qa " & channel.ToString & ": " & FormatNumber(MainWindow.mw.qa(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Out " & channel.ToString & "A Freq: " & FormatNumber(MainWindow.mw.fouta(channel), 6, TriState.False, , ) & " MHz" & vbCrLf
+                    filecontents &= "    Qb " & channel.ToString & ": " & FormatNumber(MainWindow.mw.qb(channel), 0, TriState.False, , ) & vbCrLf
+                    filecontents &= "    Out " & channel.ToString & "B Freq: " & FormatNumber(MainWindow.mw.foutb(channel), 6, TriState.False, , ) & " MHz" & vbCrLf
                     filecontents &= "---------------" & vbCrLf
                 Next
                 filecontents &= "</detailed setup information>" & vbCrLf
@@ -531,7 +531,7 @@ Public Class FileIO
                     ' Writing stops at the key register 3FFF unless its value is F9;
                     ' that row and all later rows are left out. The compare ignores case. A
                     ' register with no number string throws here, and the save returns False.
-                    If .RegisterMap.Registers(z).RegisterNumberHex.ToUpper = "3FFF".ToUpper And .RegisterMap.Registers(z).ValueHex.ToUpper <> "F9".ToUpper Then
+                    If .RegisterMap.Registers(z).RegisterNumberHex.ToUpper = "3FFF" And .RegisterMap.Registers(z).ValueHex.ToUpper <> "F9" Then
                         Exit For
                     End If
                     ' Row format is "0x<reg>,<tab><tab>0x<value>,<tab><tab><dec>". The parser

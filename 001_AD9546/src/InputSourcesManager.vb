@@ -38,15 +38,15 @@ Public Class InputSourcesManager
         Next
 
         For i As Integer = 0 To 3
-            Dim newRefPr As refsContainer = apiRef.refs(CUShort(i))
+            Dim refContainer As refsContainer = apiRef.refs(CUShort(i))
             ' Even indices get primary managers and odd ones secondary, so Refs alternates A, AA,
             ' B, BB style.
             If ((i Mod 2) = 0) Then
-                Refs.Add(New RefPrimaryManager(newRefPr, refConfigs(i)))
+                Refs.Add(New RefPrimaryManager(refContainer, refConfigs(i)))
             Else
                 ' Adding this to a List(Of RefPrimaryManager) requires RefSecondaryManager to
                 ' derive from RefPrimaryManager.
-                Refs.Add(New RefSecondaryManager(newRefPr, refConfigs(i)))
+                Refs.Add(New RefSecondaryManager(refContainer, refConfigs(i)))
             End If
             Children.Add(Refs.Last)
         Next
@@ -61,8 +61,8 @@ Public Class InputSourcesManager
             ' Aux refs take chip refs from 4 upward with a zero-based aux index, e.g. NumAuxRefs =
             ' 2 gives refs 4 and 5 as aux 0 and 1.
             For i = 4 To (3 + Globals.NumAuxRefs)
-                Dim newRefCm As refsContainer = apiRef.refs(CUShort(i))
-                AuxRefs.Add(New AuxRefManager(newRefCm, CUShort(i - 4), mpins, refConfigs(i)))
+                Dim auxRefContainer As refsContainer = apiRef.refs(CUShort(i))
+                AuxRefs.Add(New AuxRefManager(auxRefContainer, CUShort(i - 4), mpins, refConfigs(i)))
                 Children.Add(AuxRefs.Last)
             Next
         End If

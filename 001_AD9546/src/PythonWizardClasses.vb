@@ -135,10 +135,10 @@ Private _methodName As String
 
     End Sub
 
-    Public Function Update(ByVal tmpStr As String) As Object
-        ' True when tmpStr differs from the buffered value, or always while OverWritesInput is
+    Public Function Update(ByVal newValue As String) As Object
+        ' True when newValue differs from the buffered value, or always while OverWritesInput is
         ' set. Both operands are evaluated because Or does not short-circuit.
-        Return (_buffered <> tmpStr) Or _overWriteValue
+        Return (_buffered <> newValue) Or _overWriteValue
     End Function
 
     Public ReadOnly Property Save() As Boolean

@@ -61,8 +61,8 @@ Public Class RegisterDataValidationViewModel
         Dim binPattern As String = "^[0-1]*$"
         ' Every enum value needs an entry here, because ValidateData looks up the current format
         ' and would throw KeyNotFoundException otherwise.
-        _DataFormatInfo.Add(RegisterDataTextFormat.Hex, New RegisterDataFormatInfo("hexadecimal", 16, hexPattern))
-        _DataFormatInfo.Add(RegisterDataTextFormat.Bin, New RegisterDataFormatInfo("binary", 2, binPattern))
+        _DataFormatInfo.Add(RegisterDataTextFormat.Hex, New RegisterDataFormatInfo("hexadecimal", RegisterDataTextFormat.Hex, hexPattern))
+        _DataFormatInfo.Add(RegisterDataTextFormat.Bin, New RegisterDataFormatInfo("binary", RegisterDataTextFormat.Bin, binPattern))
         ' set wrapped register
         _wrappedRegister = register
         ' set data format

@@ -22,11 +22,11 @@ Public Class ScreenManager
         Dim rect As Rect = win.RestoreBounds
         ' The live Left/Top/Width/Height are used only when the window is Normal and both its
         ' width and height differ from RestoreBounds. Otherwise RestoreBounds is used.
-        Dim isRestoreBounds As Boolean = _
+        Dim useLiveBounds As Boolean = _
             win.WindowState = WindowState.Normal And _
             win.Width <> win.RestoreBounds.Width And _
             win.Height <> win.RestoreBounds.Height
-        If isRestoreBounds Then
+        If useLiveBounds Then
             rect = New Rect(win.Left, win.Top, win.Width, win.Height)
         End If
         ' CInt rounds to the nearest integer, with halves going to even, so 10.5 becomes 10.
@@ -39,11 +39,6 @@ Public Class ScreenManager
 
     Public Shared Sub MoveToScreen( _
             ByVal win As Window, ByVal scr As System.Windows.Forms.Screen)
-        Dim currentState As WindowState = win.WindowState
-        Dim windowWidth As Double = win.Width
-        Dim windowHeight As Double = win.Height
-        Dim restoreWidth As Double = win.RestoreBounds.Width
-        Dim restoreHeight As Double = win.RestoreBounds.Height
         Dim currentScreen As System.Windows.Forms.Screen = _
             ScreenManager.GetScreen(win)
         ' Offset from the current screen's top-left corner. For example, a window at X 1970 on a

@@ -202,17 +202,17 @@ Public Class SystemClockManager
         ' this is a bit hacky.  Should add these to the divider controls...
         rangeSettings = ref.BitField.UISettings
 
-        Dim hex_divide As UInt64
+        Dim registerCode As UInt64
 
         ' Range Check, rounding
-        hex_divide = divide
-        hex_divide = Math.Max(hex_divide, rangeSettings.DisplayMinimum)
-        hex_divide = Math.Min(hex_divide, rangeSettings.DisplayMaximum)
+        registerCode = divide
+        registerCode = Math.Max(registerCode, rangeSettings.DisplayMinimum)
+        registerCode = Math.Min(registerCode, rangeSettings.DisplayMaximum)
         ' The clamped display value is shifted by DisplayOffset to get the raw register code.
-        hex_divide = hex_divide - rangeSettings.DisplayOffset
+        registerCode = registerCode - rangeSettings.DisplayOffset
 
         ' Convert to hex
-        ref.SetBitFieldValue(Hex(hex_divide))
+        ref.SetBitFieldValue(Hex(registerCode))
     End Sub
     Sub UpdateExpDivideValue(ByVal divide As Double, ByVal ref As BitFieldContainer)
 
@@ -222,15 +222,15 @@ Public Class SystemClockManager
         ' this is a bit hacky.  Should add these to the divider controls...
         rangeSettings = ref.BitField.UISettings
 
-        Dim hex_divide As UInt64 = divide
+        Dim remaining As UInt64 = divide
         Dim exp_divide As UInt16 = 0
 
         ' Computes the ceiling of log2(divide) by halving with round-up, because the register
         ' holds a power-of-two exponent. Example: 5 -> 3 -> 2 -> 1 gives exp_divide 3 (/8); 4
         ' gives 2 (/4); 0 or 1 give 0.
-        While hex_divide > 1
+        While remaining > 1
             exp_divide += 1
-            hex_divide = (hex_divide + 1) >> 1
+            remaining = (remaining + 1) >> 1
         End While
 
         ' Range Check, rounding

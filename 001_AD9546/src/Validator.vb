@@ -114,7 +114,7 @@ Module Validator
             End If
             _units = "kHz"
         Else
-            _mult = 1000000
+            _mult = MHz_to_Hz
             If _dec = 0 Then
                 _dec = 6
             End If

@@ -38,7 +38,7 @@ Public Class hierarchyContainer
         If _index <> "" Then
             writer.WritePropertyName("_index")
             ' _index is stored as a string, and loadFromJson reads it back through ToString.
-            writer.WriteValue($"{_index}")
+            writer.WriteValue(_index)
         End If
         For Each bitfield In _BitFields.Values.Where(Function(bf) Not bf.IsReadOnly)
             bitfield.JsonStr(writer, includeDefaults)
@@ -79,7 +79,7 @@ Public Class hierarchyContainer
         writer.WriteStartObject()
         If _index <> "" Then
             writer.WritePropertyName("_index")
-            writer.WriteValue($"{_index}")
+            writer.WriteValue(_index)
         End If
         For Each bitfield In _BitFields.Values.Where(Function(bf) bf.IsReadOnly)
             bitfield.JsonStr(writer, includeDefaults)
@@ -124,21 +124,21 @@ Public Class hierarchyContainer
                     End If
                 ElseIf p.Value.Type = JTokenType.Array Then
                     If _Arrays.ContainsKey(p.Key) Then
-                        Dim availableOptions = _Arrays.Item(p.Key)
-                        For Each arrayItem In p.Value
+                        Dim elements = _Arrays.Item(p.Key)
+                        For Each token In p.Value
                             ' Every array item must be a JSON object, or this assignment throws.
-                            Dim arrayJsonItem As JObject = arrayItem
-                            If arrayJsonItem.ContainsKey("_index") Then
-                                ' _index is used as the element's position in availableOptions. A
+                            Dim entry As JObject = token
+                            If entry.ContainsKey("_index") Then
+                                ' _index is used as the element's position in elements. A
                                 ' non-numeric value or one outside the array throws.
-                                index = Convert.ToUInt16(arrayJsonItem.Item("_index").ToString())
+                                index = Convert.ToUInt16(entry.Item("_index").ToString())
                             Else
                                 ' An item without _index loads into element 0, so several
                                 ' unindexed items all land on element 0.
                                 index = 0
                             End If
                             ' use index if in json
-                            Dim itemUnknownFields = availableOptions(index).loadFromJson(arrayItem)
+                            Dim itemUnknownFields = elements(index).loadFromJson(token)
                             unknownFields.AddRange(itemUnknownFields)
                         Next
                     End If
@@ -175,15 +175,15 @@ Public Class hierarchyContainer
                     End If
                 ElseIf p.Value.Type = JTokenType.Array Then
                     If _Arrays.ContainsKey(p.Key) Then
-                        Dim availableOptions = _Arrays.Item(p.Key)
-                        For Each arrayJsonItem In p.Value
-                            Dim arrayItem As JObject = arrayJsonItem
-                            If arrayItem.ContainsKey("_index") Then
-                                index = Convert.ToUInt16(arrayItem.Item("_index").ToString())
+                        Dim elements = _Arrays.Item(p.Key)
+                        For Each token In p.Value
+                            Dim entry As JObject = token
+                            If entry.ContainsKey("_index") Then
+                                index = Convert.ToUInt16(entry.Item("_index").ToString())
                             Else
                                 index = 0
                             End If
-                            Dim itemUnknownFields = availableOptions(index).GetUnknownJson(arrayJsonItem)
+                            Dim itemUnknownFields = elements(index).GetUnknownJson(token)
                             unknownFields.AddRange(itemUnknownFields)
                         Next
                     End If
