@@ -16,7 +16,7 @@ Public Class block_enum
         selector.DataContext = _vm
         _ViewModelEventManager = New ViewModelEvent(DevCommWrapper.GetClockViewModel())
         _ViewModelEventManager.BitFieldEventsEnabled = False
-        tempbfs = {_sourceBf.UniqueName}
+        linkedBitfieldNames = {_sourceBf.UniqueName}
 
         Dim list As New List(Of Register)
         ' A field may span several registers, so collect the register behind each slice to track

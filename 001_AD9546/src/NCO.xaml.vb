@@ -80,20 +80,20 @@ Public Class block_divider_dpll_dds_nco
     ''' denominator gives Infinity, not an exception.
     ''' </summary>
     Public Overrides Function bitfield_to_divide()
-        Dim k As Double = fEntry.bitfield_to_divide 'ftw field value
-        Dim m As Double = 2 ^ 48
+        Dim ftw As Double = fEntry.bitfield_to_divide 'ftw field value
+        Dim modulus As Double = 2 ^ 48
         If MainWindow._useHistory Then
             ' When _useHistory is set and the feedback divider field is nonzero, that field replaces the
             ' FTW as the denominator.
             If DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1)) <> 0 Then 'check if NCO Feedback Divider is not 0
 
-                Dim n As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1))
-                Return m / n
+                Dim feedbackDivide As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1))
+                Return modulus / feedbackDivide
             Else
-                Return m / k
+                Return modulus / ftw
             End If
         Else
-            Return m / k
+            Return modulus / ftw
         End If
     End Function
 

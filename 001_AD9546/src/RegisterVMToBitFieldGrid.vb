@@ -56,15 +56,15 @@ Public Class RegisterVMToBitFieldGrid
         Next
         BitMax = g.ColumnDefinitions.Count - 1
         'Add Bit Labels Row
-        For t1 As Integer = 0 To BitMax
-            ' Column t1 shows bit BitMax - t1, so for an 8-bit register column 0 is "Bit 7".
-            Dim idx As Integer = BitMax - t1
+        For col As Integer = 0 To BitMax
+            ' Column col shows bit BitMax - col, so for an 8-bit register column 0 is "Bit 7".
+            Dim idx As Integer = BitMax - col
             Dim tb As New TextBlock()
             tb.Text = "Bit " & idx
             tb.TextAlignment = TextAlignment.Center
             g.Children.Add(tb)
             Grid.SetRow(tb, 0)
-            Grid.SetColumn(tb, t1)
+            Grid.SetColumn(tb, col)
         Next
 
         ' Every slice goes on this single row, so overlapping slices draw over each other here.
@@ -86,7 +86,7 @@ Public Class RegisterVMToBitFieldGrid
         Dim masterList As New List(Of BitSlice)
         Dim rowList As New List(Of List(Of BitSlice))
         Dim BitMax As Integer
-        Dim tList As List(Of BitSlice)
+        Dim rowSlices As List(Of BitSlice)
         For Each bs In reg.Slices
             masterList.Add(bs)
         Next
@@ -95,21 +95,21 @@ Public Class RegisterVMToBitFieldGrid
         ' with the row or the row already holds reg.Length bits, and that slice then opens the
         ' next row.
         Do While masterList.Count > 0
-            tList = New List(Of BitSlice)
-            Dim cnt As Integer = 0
+            rowSlices = New List(Of BitSlice)
+            Dim rowBits As Integer = 0
             For i As Integer = 0 To masterList.Count - 1
                 ' Always index 0, because each taken slice is removed and the next candidate moves
                 ' to the head.
-                Dim tBS As BitSlice = masterList(0)
-                If (cnt < reg.Length) And Not _SliceLocationUsed(tBS, tList) Then
-                    tList.Add(tBS)
-                    cnt += tBS.Length
-                    masterList.Remove(tBS)
+                Dim candidate As BitSlice = masterList(0)
+                If (rowBits < reg.Length) And Not _SliceLocationUsed(candidate, rowSlices) Then
+                    rowSlices.Add(candidate)
+                    rowBits += candidate.Length
+                    masterList.Remove(candidate)
                 Else
                     Exit For
                 End If
             Next
-            If tList.Count <> 0 Then rowList.Add(tList)
+            If rowSlices.Count <> 0 Then rowList.Add(rowSlices)
         Loop
 
         g.RowDefinitions.Add(New RowDefinition)
@@ -118,14 +118,14 @@ Public Class RegisterVMToBitFieldGrid
         Next
         BitMax = g.ColumnDefinitions.Count - 1
         'Add Bit Labels Row
-        For t1 As Integer = 0 To BitMax
-            Dim idx As Integer = BitMax - t1
+        For col As Integer = 0 To BitMax
+            Dim idx As Integer = BitMax - col
             Dim tb As New TextBlock()
             tb.Text = "Bit " & idx
             tb.TextAlignment = TextAlignment.Center
             g.Children.Add(tb)
             Grid.SetRow(tb, 0)
-            Grid.SetColumn(tb, t1)
+            Grid.SetColumn(tb, col)
         Next
         ' Data rows start at grid row 1 because row 0 holds the bit labels.
         For tRow As Integer = 1 To rowList.Count
@@ -176,14 +176,14 @@ Public Class RegisterVMToBitFieldGrid
         g.RowDefinitions.Add(New RowDefinition)
         Dim row As Integer = g.RowDefinitions.Count - 1
 
-        For t1 As Integer = 0 To BitMax
+        For col As Integer = 0 To BitMax
 
             Dim b As New Border
             b.BorderBrush = Brushes.Black
             b.Background = Brushes.WhiteSmoke
             ' Only the last column draws a right edge. The others leave it off so neighbouring
             ' borders share one line instead of doubling.
-            If t1 = BitMax Then
+            If col = BitMax Then
                 b.BorderThickness = New Thickness(1)
 
             Else
@@ -191,14 +191,13 @@ Public Class RegisterVMToBitFieldGrid
             End If
 
             g.Children.Add(b)
-            Grid.SetColumn(b, t1)
+            Grid.SetColumn(b, col)
             Grid.SetRow(b, row)
         Next
     End Sub
 
 
     Private Sub AddCell(g As Grid, bf As BitField, col As Integer, row As Integer)
-        Dim BitMax As Integer = g.ColumnDefinitions.Count - 1
         Dim c As Grid = CreateCell(bf)
 
         g.Children.Add(c)
@@ -209,7 +208,6 @@ Public Class RegisterVMToBitFieldGrid
     End Sub
 
     Private Sub AddCell(g As Grid, slice As BitSlice, col As Integer, row As Integer)
-        Dim BitMax As Integer = g.ColumnDefinitions.Count - 1
         Dim c As Grid = CreateCell(slice)
 
         g.Children.Add(c)
@@ -242,8 +240,8 @@ Public Class RegisterVMToBitFieldGrid
         Dim cell As New Grid
         Dim border As New Border
         Dim txt As New TextBlock
-        Dim tt As New ToolTip
-        Dim tttxt As New TextBlock
+        Dim toolTip As New ToolTip
+        Dim toolTipText As New TextBlock
         ' Throws if the slice's source aggregate is not a BitField.
         Dim bf As BitField = DirectCast(slice.SourceBinding.Aggregate, BitField)
         Dim text As String = bf.Documentation.DisplayName & " "
@@ -263,12 +261,12 @@ Public Class RegisterVMToBitFieldGrid
         ' The tooltip is added only when a description exists, and it is capped at 450 wide so
         ' long text wraps.
         If bf.Documentation.ExternalDescription <> "" Then
-            tttxt.Text = bf.Documentation.ExternalDescription
-            tttxt.TextWrapping = TextWrapping.Wrap
-            tttxt.TextAlignment = TextAlignment.Left
-            tt.MaxWidth = 450
-            tt.Content = tttxt
-            txt.ToolTip = tt
+            toolTipText.Text = bf.Documentation.ExternalDescription
+            toolTipText.TextWrapping = TextWrapping.Wrap
+            toolTipText.TextAlignment = TextAlignment.Left
+            toolTip.MaxWidth = 450
+            toolTip.Content = toolTipText
+            txt.ToolTip = toolTip
         End If
         border.Background = SystemColors.ControlLightBrush
         border.Margin = New Thickness(1)

@@ -45,10 +45,10 @@ Public Class SummaryDist
         ' Creates 3 - Channel outputs. Channel 0 gives A, B and C, and channel 1 gives "Out1A:"
         ' and "Out1B:". Above 2 the loop body never runs.
         For i = 0 To 2 - Channel
-            Dim dist As New SummaryOutput
-            dist.SourceName = "Out" & Channel.ToString & CharList(i) & ":"
-            _outputs.Add(dist)
-            Me.Container.Children.Add(dist)
+            Dim outputRow As New SummaryOutput
+            outputRow.SourceName = "Out" & Channel.ToString & CharList(i) & ":"
+            _outputs.Add(outputRow)
+            Me.Container.Children.Add(outputRow)
         Next
     End Sub
     Private _Channel As UInt16 = 0

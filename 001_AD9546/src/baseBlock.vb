@@ -282,7 +282,7 @@ Public Class baseBlock
 #Region "bitfield listeners"
     Dim ClkViewModel As Clock.Components.ViewModels.ClockViewModel
     Protected WithEvents _ViewModelEventManager As ViewModelEvent
-    Protected tempbfs() As String = New String() {}
+    Protected linkedBitfieldNames() As String = New String() {}
     ''' <summary>
     ''' Called from the MainWindow to show the hardware values on start-up. With update True the
     ''' existing event manager is reused.
@@ -301,18 +301,18 @@ Public Class baseBlock
         linkBitfields(New String()() {_powerbf})
     End Sub
     ''' <summary>
-    ''' Flattens every name into tempbfs and collects the registers behind their slices, so that a
-    ''' register update reaches bitfield_changed_operations for the linked names.
+    ''' Flattens every name into linkedBitfieldNames and collects the registers behind their slices,
+    ''' so that a register update reaches bitfield_changed_operations for the linked names.
     ''' </summary>
-    Protected Sub linkBitfields(ByVal strarry As Array)
+    Protected Sub linkBitfields(ByVal nameGroups As Array)
         _ViewModelEventManager.BitFieldEventsEnabled = False
         Dim names As New List(Of String)
-        For Each s() As String In strarry
+        For Each s() As String In nameGroups
             names.AddRange(s)
         Next
-        tempbfs = names.ToArray
+        linkedBitfieldNames = names.ToArray
         Dim bfregs As New List(Of Register)
-        For Each n As String In tempbfs
+        For Each n As String In linkedBitfieldNames
             For Each bs As BitSlice In ClkViewModel.GetBitField(n).Slices
                 bfregs.Add(CType(bs.TargetBinding.Aggregate, Register))
             Next
@@ -331,7 +331,7 @@ Public Class baseBlock
     Private Sub _ViewModelEventManager_Register_Updated(ByVal reg As Register) Handles _ViewModelEventManager.Register_Updated
         For Each bs As BitSlice In reg.Slices
             Dim bfn As BitField = CType(bs.SourceBinding.Aggregate, BitField)
-            If tempbfs.Contains(bfn.Name) Then
+            If linkedBitfieldNames.Contains(bfn.Name) Then
                 bitfield_changed_operations(bfn.Name)
             End If
         Next

@@ -62,21 +62,21 @@ Public Class baseBuffer
         rt2.CenterY = cy
         chan_no.RenderTransform = rt2
 
-        Dim ptl As New RotateTransform
+        Dim positiveLabelRotation As New RotateTransform
         cx = 10
         cy = 28.9
-        ptl.Angle = -_angle
-        ptl.CenterX = cx
-        ptl.CenterY = cy
-        lblp.RenderTransform = ptl
+        positiveLabelRotation.Angle = -_angle
+        positiveLabelRotation.CenterX = cx
+        positiveLabelRotation.CenterY = cy
+        lblp.RenderTransform = positiveLabelRotation
 
-        Dim ptr As New RotateTransform
+        Dim negativeLabelRotation As New RotateTransform
         cx = 10
         cy = 12
-        ptr.Angle = -_angle
-        ptr.CenterX = cx
-        ptr.CenterY = cy
-        lbln.RenderTransform = ptr
+        negativeLabelRotation.Angle = -_angle
+        negativeLabelRotation.CenterX = cx
+        negativeLabelRotation.CenterY = cy
+        lbln.RenderTransform = negativeLabelRotation
     End Sub
     Public Overrides Sub Update_fill()
         MyBase.Update_fill()

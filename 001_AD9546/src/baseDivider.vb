@@ -62,8 +62,7 @@ Public Class baseDivider : Inherits baseDoubler
     End Function
 
     Protected Overrides Sub associateBitfields()
-        Dim fields As Array = {_powerbf, _dividebfs}
-        linkBitfields(fields)
+        linkBitfields({_powerbf, _dividebfs})
     End Sub
 
     ''' <summary>
@@ -227,11 +226,11 @@ Public Class baseDividerFrac : Inherits baseDivider
         divEntry.IsReadOnly = True
         divEntry.Focusable = False
         divEntry.ToolTip = "Click to Expand"
-        Dim Height As Double = 22
+        Dim entryHeight As Double = 22
 
         nEntry.BorderThickness = New Thickness(0, 0, 0, 0)
         nEntry.FontSize = 14
-        nEntry.Height = Height
+        nEntry.Height = entryHeight
         nEntry.Background = Brushes.Transparent
         nEntry.BorderBrush = Brushes.DeepSkyBlue
         nEntry.HorizontalAlignment = Windows.HorizontalAlignment.Center
@@ -245,7 +244,7 @@ Public Class baseDividerFrac : Inherits baseDivider
 
         fEntry.BorderThickness = New Thickness(0, 0, 0, 0)
         fEntry.FontSize = 14
-        fEntry.Height = Height
+        fEntry.Height = entryHeight
         fEntry.Background = Brushes.Transparent
         fEntry.BorderBrush = Brushes.DeepSkyBlue
         fEntry.HorizontalAlignment = Windows.HorizontalAlignment.Center
@@ -258,7 +257,7 @@ Public Class baseDividerFrac : Inherits baseDivider
 
         mEntry.BorderThickness = New Thickness(0, 0, 0, 0)
         mEntry.FontSize = 14
-        mEntry.Height = Height
+        mEntry.Height = entryHeight
         mEntry.Background = Brushes.Transparent
         mEntry.BorderBrush = Brushes.DeepSkyBlue
         mEntry.HorizontalAlignment = Windows.HorizontalAlignment.Center

@@ -51,19 +51,19 @@ Public Class baseDividerFractional
         divEntry.IsReadOnly = True
         divEntry.Focusable = False
 
-        Dim ge_ent_h As Double = 22.0
+        Dim entryHeight As Double = 22.0
 
         nEntry.HorizontalAlignment = HorizontalAlignment.Center
         nEntry.VerticalAlignment = VerticalAlignment.Center
         nEntry._transparent = True
-        nEntry._height = ge_ent_h
+        nEntry._height = entryHeight
         nEntry._symbol = Chr(0)
         ' Open limits until the _fminimum and _fmaximum setters pass this block's range down to
         ' the entries.
         nEntry._fminimum = Double.NegativeInfinity
         nEntry._fmaximum = Double.PositiveInfinity
 
-        fEntry._height = ge_ent_h
+        fEntry._height = entryHeight
         fEntry.HorizontalAlignment = HorizontalAlignment.Center
         fEntry.VerticalAlignment = VerticalAlignment.Center
         fEntry._transparent = True
@@ -71,7 +71,7 @@ Public Class baseDividerFractional
         fEntry._fminimum = Double.NegativeInfinity
         fEntry._fmaximum = Double.PositiveInfinity
 
-        mEntry._height = ge_ent_h
+        mEntry._height = entryHeight
         mEntry.HorizontalAlignment = HorizontalAlignment.Center
         mEntry.VerticalAlignment = VerticalAlignment.Center
         mEntry._transparent = True

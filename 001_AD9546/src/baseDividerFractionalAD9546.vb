@@ -80,7 +80,7 @@ Public Class baseDividerFractionalAD9546
 
         Dim sp2 As New StackPanel
         ' Fixed height shared by all four embedded entries.
-        Dim dh As Double = 22
+        Dim entryHeight As Double = 22
 
         'manage all the dividers
         For Each d As block_divider_embedded In _divEmbedded.Values
@@ -88,8 +88,8 @@ Public Class baseDividerFractionalAD9546
             d.VerticalAlignment = System.Windows.VerticalAlignment.Center
             d._transparent = True
 
-            d._height = dh
-            d.Height = dh
+            d._height = entryHeight
+            d.Height = entryHeight
             d.Width = d._width
             d._symbol = Nothing
 

@@ -42,39 +42,39 @@ Public Class baseDividerPreUpDownBypass
         _ViewModelEventManager.BitFieldEventsEnabled = 0
 
         'side loads
-        Dim _div2 As Double = 1
-        Dim _divRem As Double = 0
+        Dim auxDivide As Double = 1
+        Dim highLowDivide As Double = 0
 
         'factorise into divide by 1-6 and divide remainder
-        For _d1 As Double = 1 To 6
+        For candidate As Double = 1 To 6
             ' The loop keeps the largest d from 1 to 6 that divides val with a quotient under 33.
             ' For example, 60 gives d=6 with remainder 10, while 200 finds no factor.
-            If val Mod _d1 = 0 And val / _d1 < 33 Then
-                _div2 = _d1
-                _divRem = val / _d1
+            If val Mod candidate = 0 And val / candidate < 33 Then
+                auxDivide = candidate
+                highLowDivide = val / candidate
             End If
         Next
 
 
         ' high = floor((rem − 2·offset)/2) and low = ceil of the same, so an odd remainder is
         ' split unevenly. With offset 0, a remainder of 7 gives 3 and 4.
-        If _divRem <> 0 Then
+        If highLowDivide <> 0 Then
             'divide by 1/2 case
-            If _divRem = 1 Then
+            If highLowDivide = 1 Then
                 DevCommWrapper.SetBitfield(_dividebfs(0), Hex(1)) 'bypass
             Else
                 'divide by 3-32 case
                 DevCommWrapper.SetBitfield(_dividebfs(0), Hex(0)) 'No bypass
 
                 'high
-                DevCommWrapper.SetBitfield(_dividebfs(1), Hex(Math.Floor((_divRem - (2 * Convert.ToDouble(_divideoffset))) / 2)))
+                DevCommWrapper.SetBitfield(_dividebfs(1), Hex(Math.Floor((highLowDivide - (2 * Convert.ToDouble(_divideoffset))) / 2)))
 
                 'low
-                DevCommWrapper.SetBitfield(_dividebfs(2), Hex(Math.Ceiling((_divRem - (2 * Convert.ToDouble(_divideoffset))) / 2)))
+                DevCommWrapper.SetBitfield(_dividebfs(2), Hex(Math.Ceiling((highLowDivide - (2 * Convert.ToDouble(_divideoffset))) / 2)))
             End If
 
             'prepre divider
-            DevCommWrapper.SetBitfield(_dividebfs(3), Hex(_div2 - Convert.ToDouble(_divideoffset)))
+            DevCommWrapper.SetBitfield(_dividebfs(3), Hex(auxDivide - Convert.ToDouble(_divideoffset)))
         Else
             ' No factor was found, so the registers are left unchanged and the entry goes back to
             ' the ratio they hold.

@@ -195,30 +195,30 @@ Public Class baseLevel
     Protected Overridable Sub associateBitfields()
         linkBitfields(New String()() {_powerbf})
     End Sub
-    Private tempbfs() As String = New String() {}
+    Private linkedBitfieldNames() As String = New String() {}
     ''' <summary>
-    ''' Flattens every name into tempbfs and collects one register per slice. Duplicate names are
-    ''' kept, and a register appears once for each slice on it.
+    ''' Flattens every name into linkedBitfieldNames and collects one register per slice. Duplicate
+    ''' names are kept, and a register appears once for each slice on it.
     ''' </summary>
-    Protected Sub linkBitfields(ByVal strarry As Array)
+    Protected Sub linkBitfields(ByVal nameGroups As Array)
         'temporarily disable the events which were responsible for the call to here
         _ViewModelEventManager.BitFieldEventsEnabled = False
         'Set a temporary array of bitfield names, which will be referenced for tracking events
-        tempbfs = New String() {}   'the proper method is to use linq to check for duplicates. See FrmMain.
+        linkedBitfieldNames = New String() {}   'the proper method is to use linq to check for duplicates. See FrmMain.
         Dim bfptr As UShort = 0
-        For Each s() As String In strarry
+        For Each s() As String In nameGroups
             ' An empty name group leaves the length unchanged, since ReDim to Length - 1 is valid.
-            ReDim Preserve tempbfs(0 To tempbfs.Length + s.Length - 1)
+            ReDim Preserve linkedBitfieldNames(0 To linkedBitfieldNames.Length + s.Length - 1)
             For Each item As String In s
-                tempbfs(bfptr) = item
+                linkedBitfieldNames(bfptr) = item
                 bfptr += CUShort(1)
             Next
         Next
         'obtain pointers to the bit fields
-        Dim bfs(0 To tempbfs.Length - 1) As BitField
+        Dim bfs(0 To linkedBitfieldNames.Length - 1) As BitField
         Dim bfregs(-1) As Register
-        For bfc = 0 To (tempbfs.Length - 1)
-            bfs(bfc) = ClkViewModel.GetBitField(tempbfs(bfc))
+        For bfc = 0 To (linkedBitfieldNames.Length - 1)
+            bfs(bfc) = ClkViewModel.GetBitField(linkedBitfieldNames(bfc))
             For Each bs As DortaTor.Memory.BitSlice In bfs(bfc).Slices
                 Dim reg As Register = CType(bs.TargetBinding.Aggregate, Register)
                 Dim c As Integer = bfregs.Length
@@ -232,7 +232,8 @@ Public Class baseLevel
         _ViewModelEventManager.RegisterUpdatedEventsEnabled = True
     End Sub
     ''' <summary>
-    ''' Only register events stop. tempbfs is kept, so _AfterReset still refreshes these bitfields.
+    ''' Only register events stop. linkedBitfieldNames is kept, so _AfterReset still refreshes these
+    ''' bitfields.
     ''' </summary>
     Public Sub disassociateBitfields()
         _ViewModelEventManager.RegisterUpdatedEventsEnabled = False
@@ -250,13 +251,12 @@ Public Class baseLevel
     Private Sub _ViewModelEventManager_Register_Updated(ByVal reg As DortaTor.Memory.Register) Handles _ViewModelEventManager.Register_Updated
         '_updated returns one register for all bitfields on that register that have changed since the last write
         'each individual bitfield within the register will need to be parsed and compared to the control array
-        Dim bfs As List(Of BitSlice) = reg.Slices
 
         ' A register can hold slices of bitfields not linked here, and those are ignored. A linked
         ' bitfield with several slices on the register is handled once per slice.
-        For Each bs As BitSlice In bfs
+        For Each bs As BitSlice In reg.Slices
             Dim bfn As BitField = CType(bs.SourceBinding.Aggregate, BitField)
-            If tempbfs.Contains(bfn.Name) Then
+            If linkedBitfieldNames.Contains(bfn.Name) Then
                 bitfield_changed_operations(bfn.Name)
             End If
         Next
@@ -266,7 +266,7 @@ Public Class baseLevel
     ''' </summary>
     Public Sub _AfterReset() Handles dcw.AfterReset
         'for any register changed during soft and hard resets, call the bitfield_changed_oepration
-        For Each bfn As String In tempbfs
+        For Each bfn As String In linkedBitfieldNames
             bitfield_changed_operations(bfn)
         Next
     End Sub

@@ -69,13 +69,6 @@ Public Class basePfd
     End Sub
     Protected Overrides Sub Update_size()
         MyBase.Update_size()
-        Dim SecondLinePosition As New Thickness
-        SecondLinePosition.Right = -_ctrlw
-        SecondLinePosition.Top = -23
-        SecondLinePosition.Top = +13
-        SecondLinePosition.Right = -_ctrlw
-        SecondLinePosition.Top = -23
-        SecondLinePosition.Top = +12
     End Sub
     Public Overrides Property _fmaximum As Double
         Get

@@ -79,7 +79,7 @@ Public Class block_auxnco
 
     Public Sub ConfigContentsLabels()
         'just blueprinting for now
-        Dim labelbfs As New List(Of Label)
+        Dim labels As New List(Of Label)
         Dim grpbxs As New List(Of GroupBox)
         For Each mtbx In inputs
             Dim nlabel As New Label
@@ -90,7 +90,7 @@ Public Class block_auxnco
             nlabel.HorizontalAlignment = Windows.HorizontalAlignment.Right
             nlabel.HorizontalContentAlignment = Windows.HorizontalAlignment.Right
             nlabel.Margin = New Thickness(1)
-            labelbfs.Add(nlabel)
+            labels.Add(nlabel)
         Next
         ' Star widths 1 and 2 give the labels one third of the row and the text boxes two thirds.
         For index = 0 To 1
@@ -98,16 +98,16 @@ Public Class block_auxnco
             ncol.Width = New GridLength(1 + index, GridUnitType.Star)
             container.ColumnDefinitions.Add(ncol)
         Next
-        ' Both loops walk inputs in the same order, so labelbfs(index) is the label for the text
+        ' Both loops walk inputs in the same order, so labels(index) is the label for the text
         ' box placed in the same row.
         For index = 0 To inputs.Values.Count - 1
             Dim mtbx As TextBox = inputs.Values(index)
             container.RowDefinitions.Add(New RowDefinition)
             Grid.SetRow(mtbx, index)
-            Grid.SetRow(labelbfs(index), index)
-            Grid.SetColumn(labelbfs(index), 0)
+            Grid.SetRow(labels(index), index)
+            Grid.SetColumn(labels(index), 0)
             Grid.SetColumn(mtbx, 1)
-            container.Children.Add(labelbfs(index))
+            container.Children.Add(labels(index))
             container.Children.Add(mtbx)
         Next
     End Sub

@@ -24,17 +24,17 @@ Public Class block_buffer_out_ad9546
         RenderView(MainCanvas)
     End Sub
     Protected Overrides Sub Update_tooltip()
-        Dim _P As String = ("Click to toggle receiver power state." & vbCr)
+        Dim toolTipText As String = ("Click to toggle receiver power state." & vbCr)
         ' The Ctrl hint appears only under the same HasFeedbackTags condition that _togglepower
         ' checks.
         If HasFeedbackTags() Then
-            _P &= ("Ctrl + Click to toggle Modulator Enable" & vbCr)
+            toolTipText &= ("Ctrl + Click to toggle Modulator Enable" & vbCr)
         End If
-        _P += (displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0))
+        toolTipText += (displaystringunits(_fmin, 0) + " - " + displaystringunits(_fmaxLimit, 0))
         ' Assigning ToolTip through Object is late bound, which works only because this file does
         ' not turn Option Strict on.
         For Each b As Object In {block, chan_no}
-            b.ToolTip = _P
+            b.ToolTip = toolTipText
         Next
     End Sub
     Protected Overrides Sub _togglepower()

@@ -121,8 +121,7 @@ Class block_display_in_auxnco
     Protected Overrides Sub associateBitfields()
 
         ' Both names form a single group for linkBitfields.
-        Dim arg As Array = {freqBfs.ToArray}
-        linkBitfields(arg)
+        linkBitfields({freqBfs.ToArray})
     End Sub
 
     Protected Overrides Sub bitfield_changed_operations(ByVal name As String)

@@ -162,9 +162,7 @@ Partial Public Class block_display_in_auxnco_tags
     Protected Overrides Sub associateBitfields()
 
         ' The tag bitfield names are passed to linkBitfields as a single group.
-        Dim bfArray As Array = New String()() {Me.tagBfs.ToArray}
-
-        Me.linkBitfields(bfArray)
+        Me.linkBitfields(New String()() {Me.tagBfs.ToArray})
     End Sub
     Protected Overrides Sub bitfield_changed_operations(name As String)
         If Me.tagBfs.Contains(name) Then

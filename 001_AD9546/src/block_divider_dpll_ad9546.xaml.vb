@@ -124,8 +124,7 @@ Partial Public Class block_divider_dpll_ad9546
     End Sub
 
     Protected Overrides Sub associateBitfields()
-        Dim arg As Array = {_powerbf, _dividebfs, _modebf}
-        linkBitfields(arg)
+        linkBitfields({_powerbf, _dividebfs, _modebf})
     End Sub
 
     Protected Overrides Sub bitfield_changed_operations(ByVal name As String)

@@ -89,11 +89,9 @@ Public Class block_divider_dpll_n
 
 
     Protected Overrides Sub associateBitfields()
-        Dim _bitfieldcollections As Array
         ' Only linked collections reach bitfield_changed_operations, so all five must be filled
         ' before this runs.
-        _bitfieldcollections = {_powerbf, _dividebfs, _selectionbf, _refbf, _manselbf}
-        linkBitfields(_bitfieldcollections)
+        linkBitfields({_powerbf, _dividebfs, _selectionbf, _refbf, _manselbf})
     End Sub
 
     Protected Overrides Sub bitfield_changed_operations(ByVal name As String)

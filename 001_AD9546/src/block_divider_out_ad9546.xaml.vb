@@ -33,7 +33,7 @@ Partial Public Class block_divider_out_ad9546
         ' WPF rejects.
         ConfigContentsLabels()
 
-        Dim _h As Double = 22
+        Dim entryHeight As Double = 22
 
         For Each _div In _divEmbedded.Values
 
@@ -41,8 +41,8 @@ Partial Public Class block_divider_out_ad9546
             _div.VerticalAlignment = VerticalAlignment.Center
 
             _div._transparent = True
-            _div._height = _h
-            _div.Height = _h
+            _div._height = entryHeight
+            _div.Height = entryHeight
             ' Unbounded limits keep the embedded dividers' own range checks from tripping. Error
             ' state is pushed down from this block in Update_fill.
             _div._fminimum = Double.NegativeInfinity

@@ -21,14 +21,14 @@ Public Class block_divider_post_decimator
     ''' give 3 * 1 = 3.
     ''' </summary>
     Public Overrides Function bitfield_to_divide() As Object
-        Dim div0val As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(0))           ' AuxDAC divide
-        Dim div1val As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1))           ' SysClk divide
+        Dim auxDacDivide As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(0))      ' AuxDAC divide
+        Dim sysClkDivide As Double = DevCommWrapper.GetBitfieldValueBuffer(_dividebfs(1))      ' SysClk divide
         If _divoffset = True Then
-            div0val += 1
-            div1val += 1
+            auxDacDivide += 1
+            sysClkDivide += 1
         End If
 
-        Return div0val * div1val
+        Return auxDacDivide * sysClkDivide
     End Function
 
     ''' <summary>
@@ -36,16 +36,16 @@ Public Class block_divider_post_decimator
     ''' </summary>
     Public Overrides Sub divide_to_bitfield(ByVal val As Double)
 
-        Dim div0val As Double = val                                             ' AuxDAC divide
-        Dim div1val As Double = 1                                               ' SysClk divide
+        Dim auxDacDivide As Double = val                                        ' AuxDAC divide
+        Dim sysClkDivide As Double = 1                                          ' SysClk divide
 
         If _divoffset = True Then
-            div0val -= 1
-            div1val -= 1
+            auxDacDivide -= 1
+            sysClkDivide -= 1
         End If
 
-        DevCommWrapper.SetBitfield(_dividebfs(0), Hex(div0val))
-        DevCommWrapper.SetBitfield(_dividebfs(1), Hex(div1val))
+        DevCommWrapper.SetBitfield(_dividebfs(0), Hex(auxDacDivide))
+        DevCommWrapper.SetBitfield(_dividebfs(1), Hex(sysClkDivide))
     End Sub
 
 End Class

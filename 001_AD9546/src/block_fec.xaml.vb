@@ -43,19 +43,19 @@ Public Class block_fec
     End Sub
 
     Sub update_factors()
-        Dim _num() As Numerics.BigInteger = {}
-        Dim _den() As Numerics.BigInteger = {}
+        Dim numeratorPrimes() As Numerics.BigInteger = {}
+        Dim denominatorPrimes() As Numerics.BigInteger = {}
         If Not cb_fec.Items.IsEmpty Then
             For Each step_fec As String In cb_fec.Items
                 Dim _token() As String = step_fec.Split("/")
                 ' Factors of every step are pooled so one cancel call reduces the whole chain at
                 ' once. Each item is "num/den" as built in btn_add_Click.
-                _num = (_num.Concat(_wiz.Primes(Convert.ToDecimal(_token(0))))).ToArray
-                _den = (_den.Concat(_wiz.Primes(Convert.ToDecimal(_token(1))))).ToArray
+                numeratorPrimes = (numeratorPrimes.Concat(_wiz.Primes(Convert.ToDecimal(_token(0))))).ToArray
+                denominatorPrimes = (denominatorPrimes.Concat(_wiz.Primes(Convert.ToDecimal(_token(1))))).ToArray
             Next
         End If
 
-        Dim _ratio() As Numerics.BigInteger = _wiz.cancel(_num, _den)
+        Dim _ratio() As Numerics.BigInteger = _wiz.cancel(numeratorPrimes, denominatorPrimes)
         _n = _ratio(0)
         _d = _ratio(1)
 

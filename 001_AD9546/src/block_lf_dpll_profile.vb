@@ -235,8 +235,7 @@ Partial Public Class block_lf_dpll_profile
 
     Protected Overrides Sub associateBitfields()
 
-        Dim bfArray As String()() = {Me._powerbf, _dividerRef._dividebfs, _bwbfs}
-        linkBitfields(bfArray)
+        linkBitfields({Me._powerbf, _dividerRef._dividebfs, _bwbfs})
     End Sub
 
     'Update values based on bitfield change 

@@ -25,7 +25,7 @@ Partial Public Class block_mux_refin
     ''' <summary>
     ''' Loop mode saved when manual select is checked and used again when it is unchecked.
     ''' </summary>
-    Private _prevval As UShort = 0
+    Private _savedLoopMode As UShort = 0
     Public Sub New()
 
         ' This call is required by the designer.
@@ -278,7 +278,7 @@ Partial Public Class block_mux_refin
     Private Sub _mansel_Checked(sender As Object, e As System.Windows.RoutedEventArgs) Handles _mansel.Checked
         ' The bitfield name uses the main window index, e.g. 1 gives dpll1_loop_mode; the old mode
         ' is kept before 2 is forced.
-        _prevval = DevCommWrapper.GetBitfieldValueBuffer("dpll" + CStr(MainWindow.mw._index) + "_loop_mode")
+        _savedLoopMode = DevCommWrapper.GetBitfieldValueBuffer("dpll" + CStr(MainWindow.mw._index) + "_loop_mode")
         DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(2))
         For i As Integer = 0 To _net_io_lindex
             _wipers(i).Cursor = Cursors.Hand
@@ -294,10 +294,10 @@ Partial Public Class block_mux_refin
 
     Private Sub _mansel_Unchecked(sender As Object, e As System.Windows.RoutedEventArgs) Handles _mansel.Unchecked
         'revert to the "saved bitfield" or current bitfield value
-        If _prevval > 1 Then
+        If _savedLoopMode > 1 Then
             DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(0))
         Else
-            DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(Convert.ToInt16(_prevval)))
+            DevCommWrapper.SetBitfield("dpll" + CStr(MainWindow.mw._index) + "_loop_mode", Hex(Convert.ToInt16(_savedLoopMode)))
         End If
 
         ' Without manual select the index follows the selection bitfield again.

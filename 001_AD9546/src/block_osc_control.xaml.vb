@@ -229,8 +229,7 @@ Partial Public Class block_osc_control
 
     Protected Overrides Sub associateBitfields()
 
-        Dim _bitfield As Array = {_powerbf, _calbf}
-        linkBitfields(_bitfield)
+        linkBitfields({_powerbf, _calbf})
     End Sub
 
     Protected Overrides Sub bitfield_changed_operations(name As String)

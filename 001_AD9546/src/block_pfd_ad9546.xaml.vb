@@ -70,7 +70,7 @@ Public Class block_pfd_ad9546
     ''' Loop mode 0 with any tag mode other than 0 counts as an invalid combination.
     ''' </summary>
     Protected Function IsModeInError() As Boolean
-        If LoopMode = 0 Then
+        If LoopMode = DpllProfileManager.LoopModeType.Pbo Then
             If TagMode = 0 Then
                 Return False
             Else
@@ -82,8 +82,7 @@ Public Class block_pfd_ad9546
 
     Protected Overrides Sub associateBitfields()
         'exploits the structure of bitfieldshifted to design a list of lists of bitfields to iterate over
-        Dim bfs As Array = New String()() {_powerbf, modeBfs.ToArray}
-        linkBitfields(bfs)
+        linkBitfields(New String()() {_powerbf, modeBfs.ToArray})
     End Sub
 
     Protected Overrides Sub bitfield_changed_operations(name As String)

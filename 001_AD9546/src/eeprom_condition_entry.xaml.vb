@@ -44,7 +44,7 @@ Partial Public Class eeprom_condition_entry
     Protected fgstroke As SolidColorBrush = New SolidColorBrush()
     Protected _fillstart As Point = New Point(0.5, 0)
     Protected _fillend As Point = New Point(0.5, 1)
-    Private tempbfs(-1) As String
+    Private linkedBitfieldNames(-1) As String
 #End Region
 
     Public Sub New()
@@ -171,35 +171,34 @@ Partial Public Class eeprom_condition_entry
     Protected Overridable Sub associateBitfields()
         ' Wrapped as an array of arrays so linkBitfields can flatten several name groups supplied
         ' by overrides.
-        Dim tempbf As Array = {Me._conditionbf}
-        Me.linkBitfields(tempbf)
+        Me.linkBitfields({Me._conditionbf})
     End Sub
 
-    Protected Sub linkBitfields(ByVal strarry As Array)
+    Protected Sub linkBitfields(ByVal nameGroups As Array)
         ' Refresh is driven only by register updates, which are re-enabled once the monitored list
         ' is rebuilt.
         Me._ViewModelEventManager.BitFieldEventsEnabled = False
 
         ' Clears the previous link so relinking replaces the list rather than appending to it.
-        ReDim Me.tempbfs(-1)
+        ReDim Me.linkedBitfieldNames(-1)
 
         Dim total As UShort = 0
         Dim tbf As String()
-        For Each tbf In strarry
+        For Each tbf In nameGroups
             ' Grows by each group's size while total carries the write index across groups; groups
             ' of 2 and 3 give five names.
-            ReDim Preserve Me.tempbfs(0 To (Me.tempbfs.Length + tbf.Length) - 1)
+            ReDim Preserve Me.linkedBitfieldNames(0 To (Me.linkedBitfieldNames.Length + tbf.Length) - 1)
             Dim bfname As String
             For Each bfname In tbf
-                Me.tempbfs(total) = bfname
+                Me.linkedBitfieldNames(total) = bfname
                 total += 1
             Next
         Next
 
-        Dim bf(0 To Me.tempbfs.Length - 1) As BitField
+        Dim bf(0 To Me.linkedBitfieldNames.Length - 1) As BitField
         Dim regs(-1) As Register
-        For i As Integer = 0 To Me.tempbfs.Length - 1
-            bf(i) = Me.ClkViewModel.GetBitField(Me.tempbfs(i))
+        For i As Integer = 0 To Me.linkedBitfieldNames.Length - 1
+            bf(i) = Me.ClkViewModel.GetBitField(Me.linkedBitfieldNames(i))
 
             'Monitor register
             Dim slice As BitSlice
@@ -221,8 +220,8 @@ Partial Public Class eeprom_condition_entry
     End Sub
 
     Protected Overridable Sub bitfield_changed_operations(ByVal name As String)
-        ' tempbfs may hold extra fields from overrides, but only the condition fields drive this
-        ' display.
+        ' linkedBitfieldNames may hold extra fields from overrides, but only the condition fields
+        ' drive this display.
         If Me._conditionbf.Contains(name) Then
             Me.entryInput(Me.bitfield_to_condition())
         End If
@@ -231,11 +230,10 @@ Partial Public Class eeprom_condition_entry
     Private Sub _ViewModelEventManager_Register_Updated(
                             ByVal reg As DortaTor.Memory.Register
                         ) Handles _ViewModelEventManager.Register_Updated
-        Dim sliceObs As List(Of BitSlice) = reg.Slices
-        For Each slice As BitSlice In sliceObs
+        For Each slice As BitSlice In reg.Slices
             Dim bitfield As BitField = slice.SourceBinding.Aggregate
 
-            If Me.tempbfs.Contains(bitfield.Name) Then
+            If Me.linkedBitfieldNames.Contains(bitfield.Name) Then
                 Me.bitfield_changed_operations(bitfield.Name)
             End If
         Next

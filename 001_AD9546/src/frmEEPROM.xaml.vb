@@ -72,68 +72,68 @@ Public Class frmEEPROM
         Dim addr_hi As UShort = 0, addr_lo As UShort = 0
         Dim reg_val As UInt16 = 0
 
-        Dim edtb As eeprom_tb
+        Dim entry As eeprom_tb
 
         For i As Integer = 0 To vScratch.Length() - 1
 
-            edtb = New eeprom_tb
+            entry = New eeprom_tb
             arr = vScratch.EntryGet(i)
             reg_val = arr(0)
             ' Values from &H80 up are opcodes. Below that, word 0 is a length and words 1 and 2
             ' are the start address, low byte first. Example: lo &H88, hi &H14 gives &H1488.
             If (reg_val >= &H80) Then
-                edtb._type = 1 'op_code
+                entry._type = 1 'op_code
                 If reg_val = &H80 Then
-                    edtb._opcode = "IO Update"
+                    entry._opcode = "IO Update"
                 ElseIf reg_val = &H90 Then
-                    edtb._opcode = "Calibrate all PLLs"
+                    entry._opcode = "Calibrate all PLLs"
                 ElseIf reg_val = &H91 Then
-                    edtb._opcode = "Calibrate SYSCLK"
+                    entry._opcode = "Calibrate SYSCLK"
                 ElseIf reg_val = &H92 Then
-                    edtb._opcode = "Calibrate all APLLs"
+                    entry._opcode = "Calibrate all APLLs"
                 ElseIf reg_val = &H93 Then
-                    edtb._opcode = "Calibrate APLL0"
+                    entry._opcode = "Calibrate APLL0"
                 ElseIf reg_val = &H94 Then
-                    edtb._opcode = "Calibrate APLL1"
+                    entry._opcode = "Calibrate APLL1"
                 ElseIf reg_val = &H98 Then
-                    edtb._opcode = "Free run all Channels"
+                    entry._opcode = "Free run all Channels"
                 ElseIf reg_val = &H99 Then
-                    edtb._opcode = "Free run Channel 0"
+                    entry._opcode = "Free run Channel 0"
                 ElseIf reg_val = &H9A Then
-                    edtb._opcode = "Free run Channel 1"
+                    entry._opcode = "Free run Channel 1"
                 ElseIf reg_val = &HA0 Then
-                    edtb._opcode = "Sync all Channels"
+                    entry._opcode = "Sync all Channels"
                 ElseIf reg_val = &HA1 Then
-                    edtb._opcode = "Sync Channel 0"
+                    entry._opcode = "Sync Channel 0"
                 ElseIf reg_val = &HA2 Then
-                    edtb._opcode = "Sync Channel 1"
+                    entry._opcode = "Sync Channel 1"
                 ElseIf reg_val = &HB0 Then
-                    edtb._opcode = "Clear all Conditions"
+                    entry._opcode = "Clear all Conditions"
                 ElseIf (reg_val > &HB0) And (reg_val < &HC0) Then
-                    edtb._opcode = "Conditional Tag " + (reg_val - &HB0).ToString()
+                    entry._opcode = "Conditional Tag " + (reg_val - &HB0).ToString()
                 ElseIf reg_val = &HFE Then
-                    edtb._opcode = "Pause Programming Sequence"
-                    edtb._val = reg_val
-                    scratchpad.Items.Add(edtb)
-                    edtb._update_text()
+                    entry._opcode = "Pause Programming Sequence"
+                    entry._val = reg_val
+                    scratchpad.Items.Add(entry)
+                    entry._update_text()
                     Continue For
                 ElseIf reg_val = &HFF Then
-                    edtb._opcode = "End Programming Sequence"
-                    edtb._val = reg_val
-                    scratchpad.Items.Add(edtb)
-                    edtb._update_text()
+                    entry._opcode = "End Programming Sequence"
+                    entry._val = reg_val
+                    scratchpad.Items.Add(entry)
+                    entry._update_text()
                     Continue For
                 End If
             Else
-                edtb._length = reg_val
+                entry._length = reg_val
                 addr_lo = arr(1)
                 addr_hi = arr(2)
-                edtb._reg_start = addr_hi * 256 + addr_lo
+                entry._reg_start = addr_hi * 256 + addr_lo
             End If
-            edtb._val = reg_val
-            scratchpad.Items.Add(edtb)
+            entry._val = reg_val
+            scratchpad.Items.Add(entry)
 
-            edtb._update_text()
+            entry._update_text()
         Next
 
     End Sub
@@ -141,77 +141,77 @@ Public Class frmEEPROM
     'Create tb object based on current UI parameters
     'RegStartMSByte also available...
     Private Function tb_generate() As eeprom_tb
-        Dim edtb As New eeprom_tb
+        Dim entry As New eeprom_tb
 
         If (rb_data.IsChecked) Then
             ' Length is stop minus start, so start = stop gives 0. Example: &H100 to &H103 gives
             ' 3.
-            edtb._length = reg_stop._current_val - reg_start._current_val
-            edtb._reg_start = reg_start._current_val
-            edtb._reg_stop = reg_stop._current_val
-            edtb._update_text()
+            entry._length = reg_stop._current_val - reg_start._current_val
+            entry._reg_start = reg_start._current_val
+            entry._reg_stop = reg_stop._current_val
+            entry._update_text()
         ElseIf (rb_opcode.IsChecked) Then
-            edtb._type = 1
+            entry._type = 1
 
             Dim op_opts As UInt16() = {&H80, &H90, &H91, &H92, &H93, &H94, _
                                        &H98, &H99, &H9A, _
                                        &HA0, &HA1, &HA2, _
                                        &HFE, &HFF}
-            edtb._val = CInt(op_opts(Opcodes.SelectedIndex))
-            edtb._update_opcode(edtb._val)
+            entry._val = CInt(op_opts(Opcodes.SelectedIndex))
+            entry._update_opcode(entry._val)
         ElseIf (rb_cond.IsChecked) Then
-            edtb._type = 1
+            entry._type = 1
 
             ' Item "Set Condition 1" (index 0) gives &HB1, index 14 gives &HBF.
-            edtb._val = &HB1 + condition.SelectedIndex
-            edtb._update_opcode(edtb._val)
+            entry._val = &HB1 + condition.SelectedIndex
+            entry._update_opcode(entry._val)
         End If
 
-        edtb._update_text()
-        Return edtb
+        entry._update_text()
+        Return entry
     End Function
 
     Private Sub btn_instr_add_above_Click(sender As Object, e As RoutedEventArgs) Handles btn_instr_add_above.Click
         Dim index As Integer = scratchpad.SelectedIndex
-        Dim edtb As New eeprom_tb
+        Dim entry As New eeprom_tb
 
         ' With no selection, the entry goes to the top.
         If (index = -1) Then
             index = 0
         End If
 
-        edtb = tb_generate()
+        entry = tb_generate()
 
         ' The list and vScratch are changed at the same index so they stay in step with each
         ' other.
-        scratchpad.Items.Insert(index, edtb)
+        scratchpad.Items.Insert(index, entry)
 
-        If (edtb._type = 1) Then
-            vScratch.EntryInsert(index, edtb._val)
+        If (entry._type = 1) Then
+            vScratch.EntryInsert(index, entry._val)
         Else
             ' Same three-word layout that read_scratchpad decodes: length, start low byte, start
             ' high byte.
-            vScratch.EntryInsert(index, edtb._length, edtb.RegStartLSByte(), edtb.RegStartMSByte())
+            vScratch.EntryInsert(index, entry._length, entry.RegStartLSByte(), entry.RegStartMSByte())
         End If
     End Sub
 
     Private Sub btn_instr_add_below_Click(sender As Object, e As RoutedEventArgs) Handles btn_instr_add_below.Click
         Dim index As Integer = scratchpad.SelectedIndex
-        Dim edtb As New eeprom_tb
+        Dim entry As New eeprom_tb
         ' With no selection, the entry is appended at the end.
         If (index = -1) Then
             index = scratchpad.Items.Count
         Else
             index = index + 1
         End If
-        edtb = tb_generate()
+        entry = tb_generate()
 
-        scratchpad.Items.Insert(index, edtb)
+        scratchpad.Items.Insert(index, entry)
 
-        If (edtb._type = 1) Then
-            vScratch.EntryInsert(index, edtb._val)
+        If (entry._type = 1) Then
+            vScratch.EntryInsert(index, entry._val)
         Else
-            vScratch.EntryInsert(index, edtb._length, edtb.RegStartLSByte(), edtb.RegStartMSByte())
+            vScratch.EntryInsert(index, entry._length, entry.RegStartLSByte(), entry.RegStartMSByte())
         End If
     End Sub
 
@@ -305,8 +305,8 @@ Public Class frmEEPROM
     ''' scratchpad.Items only. Returns -1 when it cannot build the sequence, 0 otherwise.
     ''' </summary>
     Private Function parse_scratchpad()
-        Dim restr(4) As Boolean 'Reg Settings
-        Dim opstr(5) As Boolean 'opcode settings
+        Dim calRegWritten(4) As Boolean 'Reg Settings
+        Dim calOpcodeUsed(5) As Boolean 'opcode settings
         Dim reftrig_start As Boolean = False
         Dim dp_reftrig_start_index() As Integer = {-1, -1}
         ' 500 means no calibration opcode was seen; any real list index is lower.
@@ -324,7 +324,7 @@ Public Class frmEEPROM
                 'Check for Cal Refs Op
                 If ed._val = &H90 Then
                     'REFFAST/REFSLOW
-                    opstr(0) = true
+                    calOpcodeUsed(0) = true
 
                     Dim index As Integer = scratchpad.Items.IndexOf(ed)
                     If index < op_trig_index Then
@@ -335,8 +335,9 @@ Public Class frmEEPROM
                     If index < op_trig_index Then
                         op_trig_index = index
                     End If
-                    ' The low nibble picks the flag: &H92 sets opstr(2) and &H95 sets opstr(5).
-                    opstr(ed._val And &HF) = true
+                    ' The low nibble picks the flag: &H92 sets calOpcodeUsed(2) and &H95 sets
+                    ' calOpcodeUsed(5).
+                    calOpcodeUsed(ed._val And &HF) = true
                 End If
             Else
                 length_cnt += 3
@@ -348,15 +349,15 @@ Public Class frmEEPROM
                     reftrig_start = True
                 ElseIf (ed._reg_start >= &HFFF) Then
                     If ed._reg_start = &HFFF Then
-                        restr(0) = True
+                        calRegWritten(0) = True
                     ElseIf ed._reg_start = &H1488 Then
-                        restr(1) = True
+                        calRegWritten(1) = True
                     ElseIf ed._reg_start = &H1588 Then
-                        restr(2) = True
+                        calRegWritten(2) = True
                     ElseIf ed._reg_start = &H1688 Then
-                        restr(3) = True
+                        calRegWritten(3) = True
                     ElseIf ed._reg_start = &H1788 Then
-                        restr(4) = True
+                        calRegWritten(4) = True
                     End If
                 End If
             End If
@@ -367,19 +368,19 @@ Public Class frmEEPROM
         ' writes. Otherwise &H92 to &H95 each require their matching &H1488, &H1588, &H1688 or
         ' &H1788 write.
         If Not reftrig_start Then res_needed = True
-        If Not restr(0) Then
+        If Not calRegWritten(0) Then
             res_needed = True
-        ElseIf (opstr(0) Or opstr(1)) Then
-            For i = 0 To restr.Length - 1
-                If (restr(i) = False) Then
+        ElseIf (calOpcodeUsed(0) Or calOpcodeUsed(1)) Then
+            For i = 0 To calRegWritten.Length - 1
+                If (calRegWritten(i) = False) Then
                     res_needed = True
                 End If
             Next
         Else
-            If (opstr(2)) Then res_needed = res_needed Or Not restr(1)
-            If (opstr(3)) Then res_needed = res_needed Or Not restr(2)
-            If (opstr(4)) Then res_needed = res_needed Or Not restr(3)
-            If (opstr(5)) Then res_needed = res_needed Or Not restr(4)
+            If (calOpcodeUsed(2)) Then res_needed = res_needed Or Not calRegWritten(1)
+            If (calOpcodeUsed(3)) Then res_needed = res_needed Or Not calRegWritten(2)
+            If (calOpcodeUsed(4)) Then res_needed = res_needed Or Not calRegWritten(3)
+            If (calOpcodeUsed(5)) Then res_needed = res_needed Or Not calRegWritten(4)
         End If
 
         If (res_needed) Then
@@ -405,35 +406,35 @@ Public Class frmEEPROM
                             op_trig_index = op_trig_index - 1
                         End If
 
-                        Dim edtb As eeprom_tb = Nothing
+                        Dim entry As eeprom_tb = Nothing
 
                         For Each di As eeprom_tb In scratchpad.Items
                             If (di._reg_start = &H800) Then
-                                edtb = di
+                                entry = di
                                 Exit For
                             End If
                         Next
 
-                        If (IsNothing(edtb)) Then
+                        If (IsNothing(entry)) Then
                             If (length_cnt > 80) Then
                                 MsgBox("Unfortunately, the Bandgap settings could not added to the EEPROM scratchpad automatically." & vbNewLine & _
                                        "Please contact Fabrikam Semiconductor directly for help resolving this issue at:" & vbNewLine & _
                                        "http://support.fabrikam.example/community/clock_and_timing", MsgBoxStyle.OkCancel + MsgBoxStyle.Information, "EEPROM Scratchpad Warning")
                             Else
-                                edtb = New eeprom_tb
-                                edtb._reg_start = &HB00
-                                edtb._length = 1
-                                edtb._update_text()
-                                scratchpad.Items.Insert(0, edtb)
+                                entry = New eeprom_tb
+                                entry._reg_start = &HB00
+                                entry._length = 1
+                                entry._update_text()
+                                scratchpad.Items.Insert(0, entry)
                                 ' Inserting at index 0 pushes the insertion point down by one.
                                 op_trig_index += 1
                             End If
                         Else
-                            scratchpad.Items.Remove(edtb)
-                            edtb._reg_start = &HB00
-                            edtb._length = 1
-                            edtb._update_text()
-                            scratchpad.Items.Insert(0, edtb)
+                            scratchpad.Items.Remove(entry)
+                            entry._reg_start = &HB00
+                            entry._length = 1
+                            entry._update_text()
+                            scratchpad.Items.Insert(0, entry)
                         End If
 
                     Else
@@ -443,11 +444,11 @@ Public Class frmEEPROM
                         Return -1
                     End If
                 Else
-                    Dim edtb As New eeprom_tb
-                    edtb._reg_start = &HB00
-                    edtb._length = 1
-                    edtb._update_text()
-                    scratchpad.Items.Insert(0, edtb)
+                    Dim entry As New eeprom_tb
+                    entry._reg_start = &HB00
+                    entry._length = 1
+                    entry._update_text()
+                    scratchpad.Items.Insert(0, entry)
                     op_trig_index += 1
                 End If
 
@@ -456,22 +457,22 @@ Public Class frmEEPROM
                 ' The block therefore ends with IO Update just before the first calibration
                 ' opcode.
                 For i = 0 To 5
-                    Dim edtb As New eeprom_tb
+                    Dim entry As New eeprom_tb
                     If (i = 0) Then
-                        edtb._type = 1
-                        edtb._val = &H80
-                        edtb._update_opcode(&H80)
+                        entry._type = 1
+                        entry._val = &H80
+                        entry._update_opcode(&H80)
                     ElseIf (i = 5) Then
-                        edtb._reg_start = &HFFF
-                        edtb._reg_stop = &HFFF
+                        entry._reg_start = &HFFF
+                        entry._reg_stop = &HFFF
                     Else
                         ' Worked values: i = 1 gives start &H1788 and stop &H1988, and i = 4 gives
                         ' start &H1488 and stop &H1C88.
-                        edtb._reg_start = &H1888 - (i << 8)
-                        edtb._reg_stop = &H1888 + (i << 8)
+                        entry._reg_start = &H1888 - (i << 8)
+                        entry._reg_stop = &H1888 + (i << 8)
                     End If
-                    edtb._update_text()
-                    scratchpad.Items.Insert(op_trig_index, edtb)
+                    entry._update_text()
+                    scratchpad.Items.Insert(op_trig_index, entry)
                 Next
             End If
         End If

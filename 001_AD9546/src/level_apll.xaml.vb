@@ -56,52 +56,52 @@ Public Class level_apll
         ' Channel must be set before this call because it selects which VCO limits apply.
         Dim fmin As Double = limits.min.apll.vco(Channel)
         Dim fmax As Double = limits.max.apll.vco(Channel)
-        Dim b As List(Of baseBlock) = New List(Of baseBlock) From {osc}
-        For Each bb As baseBlock In b
-            For Each hh As net_generic In bb._linkedgnets
-                hh._fminimum = fmin
-                hh._fmaximum = fmax
+        Dim blocks As List(Of baseBlock) = New List(Of baseBlock) From {osc}
+        For Each block As baseBlock In blocks
+            For Each net As net_generic In block._linkedgnets
+                net._fminimum = fmin
+                net._fmaximum = fmax
             Next
         Next
         ' p and m are added after the osc loop, so only osc's nets get the VCO range, while p and
         ' m get it as block limits.
-        b.Add(p)
-        b.Add(m)
-        For Each bb As baseBlock In b
-            bb._fminimum = fmin
-            bb._fmaximum = fmax
+        blocks.Add(p)
+        blocks.Add(m)
+        For Each block As baseBlock In blocks
+            block._fminimum = fmin
+            block._fmaximum = fmax
         Next
         osc_freq._fminimum = fmin
         osc_freq._fmaximum = fmax
 
         fmin = limits.min.dist.fin
         fmax = limits.max.dist.fin
-        b = New List(Of baseBlock) From {p}
-        For Each bb As baseBlock In b
-            For Each hh As net_generic In bb._linkedgnets
-                hh._fminimum = fmin
-                hh._fmaximum = fmax
+        blocks = New List(Of baseBlock) From {p}
+        For Each block As baseBlock In blocks
+            For Each net As net_generic In block._linkedgnets
+                net._fminimum = fmin
+                net._fmaximum = fmax
             Next
         Next
 
         fmin = limits.min.apll.pfd
         fmax = limits.max.apll.pfd
-        b = New List(Of baseBlock) From {pfd, lf}
-        For Each c As baseBlock In b
-            c._fminimum = fmin
-            c._fmaximum = fmax
+        blocks = New List(Of baseBlock) From {pfd, lf}
+        For Each block As baseBlock In blocks
+            block._fminimum = fmin
+            block._fmaximum = fmax
         Next
         ' m joins only now, so the m block keeps the VCO limits set above while its linked nets
         ' and hops take the PFD range of its divided-down output.
-        b.Add(m)
-        For Each bb As baseBlock In b
-            For Each hh As net_generic In bb._linkedgnets
-                hh._fminimum = fmin
-                hh._fmaximum = fmax
+        blocks.Add(m)
+        For Each block As baseBlock In blocks
+            For Each net As net_generic In block._linkedgnets
+                net._fminimum = fmin
+                net._fmaximum = fmax
             Next
-            For Each hh As net_hop In bb._linked_hops
-                hh._fminimum = fmin
-                hh._fmaximum = fmax
+            For Each net As net_hop In block._linked_hops
+                net._fminimum = fmin
+                net._fmaximum = fmax
             Next
         Next
         For Each nd As net_display In {pfd_freq0, pfd_freq1}
@@ -110,11 +110,11 @@ Public Class level_apll
         Next
         fmin = limits.min.control
         fmax = limits.max.control
-        ' b still holds pfd, lf and m, so their control nets take the control range.
-        For Each bb As baseBlock In b
-            For Each hh As net_control In bb._linkedcontrolnets
-                hh._fminimum = fmin
-                hh._fmaximum = fmax
+        ' blocks still holds pfd, lf and m, so their control nets take the control range.
+        For Each block As baseBlock In blocks
+            For Each net As net_control In block._linkedcontrolnets
+                net._fminimum = fmin
+                net._fmaximum = fmax
             Next
         Next
         control._fminimum = fmin

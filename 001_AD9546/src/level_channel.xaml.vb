@@ -41,8 +41,8 @@ Class level_channel
         MyBase.SetFrequencyLimits(limits)
         ' dist resolves through the Channel property, so only the current channel's distribution
         ' block receives the limits.
-        For Each init As baseLevel In {Me.apll, Me.dpll, Me.dist}
-            init.SetFrequencyLimits(limits)
+        For Each level As baseLevel In {Me.apll, Me.dpll, Me.dist}
+            level.SetFrequencyLimits(limits)
         Next
     End Sub
 #End Region

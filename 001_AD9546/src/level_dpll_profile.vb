@@ -39,71 +39,71 @@ Public Class level_dpll_profile
         DataContext = Me
 
         ' Assign the references
-        For Each tmp In {refa, refaa, refb, refbb}
-            Me._source_refs.Add(tmp)
+        For Each sourceLevel In {refa, refaa, refb, refbb}
+            Me._source_refs.Add(sourceLevel)
             ' The divider output feeds the source mux at the reference's own Index, and the
             ' embedded tag feeds the tag mux at that same slot. Slots come from Index, not list
             ' position, so skipped inputs do not shift later ones.
-            tmp.source.channel_divider._linkedcnets.Add(Me.mux_source.net_io(tmp.Index))
-            tmp.input.embedded._linkedcnets.Add(Me.mux_tag_source.net_io(tmp.Index))
-            Me._source_inputs.Add(tmp)
+            sourceLevel.source.channel_divider._linkedcnets.Add(Me.mux_source.net_io(sourceLevel.Index))
+            sourceLevel.input.embedded._linkedcnets.Add(Me.mux_tag_source.net_io(sourceLevel.Index))
+            Me._source_inputs.Add(sourceLevel)
         Next
 
         ' Assign the auxrefs
-        For Each tmp In {auxref0, auxref1, auxref2, auxref3}
+        For Each sourceLevel In {auxref0, auxref1, auxref2, auxref3}
             ' Auxrefs past the device count are neither linked nor listed, so they get no
             ' frequency limits or selection updates.
-            If tmp.AuxRefIndex < Globals.NumAuxRefs Then
-                Me._source_auxrefs.Add(tmp)
-                tmp.source.channel_divider._linkedcnets.Add(Me.mux_source.net_io(tmp.Index))
-                tmp.input.embedded._linkedcnets.Add(Me.mux_tag_source.net_io(tmp.Index))
-                Me._source_inputs.Add(tmp)
+            If sourceLevel.AuxRefIndex < Globals.NumAuxRefs Then
+                Me._source_auxrefs.Add(sourceLevel)
+                sourceLevel.source.channel_divider._linkedcnets.Add(Me.mux_source.net_io(sourceLevel.Index))
+                sourceLevel.input.embedded._linkedcnets.Add(Me.mux_tag_source.net_io(sourceLevel.Index))
+                Me._source_inputs.Add(sourceLevel)
             End If
         Next
 
         ' Assign AuxNCO
         If Globals.HasAuxNcos Then
-            For Each tmp In {auxnco0, auxnco1}
-                Me._source_auxncos.Add(tmp)
+            For Each sourceLevel In {auxnco0, auxnco1}
+                Me._source_auxncos.Add(sourceLevel)
                 ' AuxNCO and IUTS sources link only to the source mux; they have no tag link.
-                tmp.source._linkedcnets.Add(Me.mux_source.net_io(tmp.Index))
-                Me._source_inputs.Add(tmp)
+                sourceLevel.source._linkedcnets.Add(Me.mux_source.net_io(sourceLevel.Index))
+                Me._source_inputs.Add(sourceLevel)
             Next
         End If
 
         ' Assign IUTS
         If Globals.HasDigitizedClocking Then
-            For Each tmp In {iuts0, iuts1}
-                Me._source_iuts.Add(tmp)
-                tmp.source._linkedcnets.Add(Me.mux_source.net_io(tmp.Index))
-                Me._source_inputs.Add(tmp)
+            For Each sourceLevel In {iuts0, iuts1}
+                Me._source_iuts.Add(sourceLevel)
+                sourceLevel.source._linkedcnets.Add(Me.mux_source.net_io(sourceLevel.Index))
+                Me._source_inputs.Add(sourceLevel)
             Next
         End If
 
         ' Assign Cascade
-        For Each tmp In {CascadeIn}
+        For Each sourceLevel In {CascadeIn}
             ' The cascade's mux links depend on the channel and are added in the Channel setter.
-            Me._source_cascade.Add(tmp)
-            Me._source_inputs.Add(tmp)
+            Me._source_cascade.Add(sourceLevel)
+            Me._source_inputs.Add(sourceLevel)
         Next
 
         ' Assign the external references
-        For Each tmp In {ext_refa, ext_refaa, ext_refb, ext_refbb}
-            Me._ext_feedback_refs.Add(tmp)
-            tmp.source.channel_divider._linkedcnets.Add(Me.mux_source_ext_fb.net_io(tmp.Index))
-            tmp.input.embedded._linkedcnets.Add(Me.mux_tag_source_ext_fb.net_io(tmp.Index))
-            Me._ext_feedback.Add(tmp)
+        For Each feedback In {ext_refa, ext_refaa, ext_refb, ext_refbb}
+            Me._ext_feedback_refs.Add(feedback)
+            feedback.source.channel_divider._linkedcnets.Add(Me.mux_source_ext_fb.net_io(feedback.Index))
+            feedback.input.embedded._linkedcnets.Add(Me.mux_tag_source_ext_fb.net_io(feedback.Index))
+            Me._ext_feedback.Add(feedback)
         Next
 
         ' Assign the external auxrefs
-        For Each tmp In {ext_auxref0, ext_auxref1, ext_auxref2, ext_auxref3}
+        For Each feedback In {ext_auxref0, ext_auxref1, ext_auxref2, ext_auxref3}
             ' This uses the same device-count filter as the source auxrefs, so both sides list the
             ' same auxrefs.
-            If tmp.AuxRefIndex < Globals.NumAuxRefs Then
-                Me._ext_feedback_auxrefs.Add(tmp)
-                tmp.source.channel_divider._linkedcnets.Add(Me.mux_source_ext_fb.net_io(tmp.Index))
-                tmp.input.embedded._linkedcnets.Add(Me.mux_tag_source_ext_fb.net_io(tmp.Index))
-                Me._ext_feedback.Add(tmp)
+            If feedback.AuxRefIndex < Globals.NumAuxRefs Then
+                Me._ext_feedback_auxrefs.Add(feedback)
+                feedback.source.channel_divider._linkedcnets.Add(Me.mux_source_ext_fb.net_io(feedback.Index))
+                feedback.input.embedded._linkedcnets.Add(Me.mux_tag_source_ext_fb.net_io(feedback.Index))
+                Me._ext_feedback.Add(feedback)
             End If
         Next
 
@@ -319,18 +319,18 @@ Public Class level_dpll_profile
         tmax = limits.Max.Dpll.Ndiv
 
         'Set support for nd
-        Dim nd_support As New List(Of baseBlock) From {FeedbackMux, mux_mode}
+        Dim blocks As New List(Of baseBlock) From {FeedbackMux, mux_mode}
         ' FeedbackMux gets its generic nets in ConfigureFeedbackMux, which runs when Channel is
         ' set; set Channel before this call so the limits reach those nets.
-        For Each b In nd_support
+        For Each b In blocks
             For Each gn In b._linkedgnets
                 gn._fminimum = tmin
                 gn._fmaximum = tmax
             Next
         Next
 
-        nd_support.Add(Me.n)
-        For Each b In nd_support
+        blocks.Add(Me.n)
+        For Each b In blocks
             b._fminimum = tmin
             b._fmaximum = tmax
         Next
@@ -339,8 +339,8 @@ Public Class level_dpll_profile
         tmin = limits.Min.Control
         tmax = limits.Max.Control
 
-        nd_support = New List(Of baseBlock) From {Me.pfd, Me.lf}
-        For Each b In nd_support
+        blocks = New List(Of baseBlock) From {Me.pfd, Me.lf}
+        For Each b In blocks
             For Each cn In b._linkedcontrolnets
                 cn._fminimum = tmin
                 cn._fmaximum = tmax
@@ -352,17 +352,17 @@ Public Class level_dpll_profile
         tmax = limits.Max.Dpll.Dpd
 
         'Set support for ndpe
-        nd_support.Add(Me.mux_source_ext_fb)
-        nd_support.Add(Me.mux_zd_type)
-        For Each b In nd_support
+        blocks.Add(Me.mux_source_ext_fb)
+        blocks.Add(Me.mux_zd_type)
+        For Each b In blocks
             b._fminimum = tmin
             b._fmaximum = tmax
         Next
 
         ' n joins only now, so its block limits stay at the Ndiv range while its generic nets get
         ' the Dpd range.
-        nd_support.Add(Me.n)
-        For Each b In nd_support
+        blocks.Add(Me.n)
+        For Each b In blocks
             For Each gn In b._linkedgnets
                 gn._fminimum = tmin
                 gn._fmaximum = tmax

@@ -205,28 +205,28 @@ Partial Public Class level_out_ad9546
     ''' <param name="ch"></param>
     ''' <remarks></remarks>
     Public Sub updateBfRefs(ByVal ch As channelContainer)
-        Dim modenr As BitFieldContainer
-        Dim modctr As BitFieldContainer
+        Dim modEnable As BitFieldContainer
+        Dim modCounter As BitFieldContainer
         ' Index 1 selects set b, 2 selects c, and any other value falls back to a.
         If Index = 1 Then
-            modenr = ch.distribution.mod_en_b
-            modctr = ch.distribution.mod_counter_b
+            modEnable = ch.distribution.mod_en_b
+            modCounter = ch.distribution.mod_counter_b
         ElseIf Index = 2 Then
-            modenr = ch.distribution.mod_en_c
-            modctr = ch.distribution.mod_counter_c
+            modEnable = ch.distribution.mod_en_c
+            modCounter = ch.distribution.mod_counter_c
         Else
-            modenr = ch.distribution.mod_en_a
-            modctr = ch.distribution.mod_counter_a
+            modEnable = ch.distribution.mod_en_a
+            modCounter = ch.distribution.mod_counter_a
         End If
 
         ' Each channel uses the even divider entry, so Index 1 uses divider(2); Index must be set
         ' before this call.
         output.carrier._powerbf = {ch.distribution.divider(Index * 2).dist_ctrl_drv_a_pd.UniqueName}
-        output.embedded._powerbf = {modenr.UniqueName}
+        output.embedded._powerbf = {modEnable.UniqueName}
         output.embedded._pdlogic = False
 
         ' buffer0 follows both the driver power-down field and the modulator enable field.
-        buffer0._powerbf = {ch.distribution.divider(Index * 2).dist_ctrl_drv_a_pd.UniqueName, modenr.UniqueName}
+        buffer0._powerbf = {ch.distribution.divider(Index * 2).dist_ctrl_drv_a_pd.UniqueName, modEnable.UniqueName}
         qa._powerbf = {ch.pd_reg.UniqueName}
         qa._pdlogic = True
         qa._dividebfs = {ch.distribution.divider(Index * 2).divide.UniqueName,
@@ -236,28 +236,28 @@ Partial Public Class level_out_ad9546
         qa._qDiv._dividebfs = {ch.distribution.divider(Index * 2).divide.UniqueName,
                                ch.distribution.divider(Index * 2).half_divide.UniqueName}
 
-        modulator._powerbf = {modenr.UniqueName}
-        modulator._dividebfs = {modctr.UniqueName}
-        qa._modCount._powerbf = {modenr.UniqueName}
-        qa._modCount._dividebfs = {modctr.UniqueName}
-        Dim uis As DortaTor.Memory.BitFields.RangeUISettings = modctr.BitField.UISettings
-        qa._modCount._powerbf = {modenr.UniqueName}
-        qa._modCount._dividebfs = {modctr.UniqueName}
+        modulator._powerbf = {modEnable.UniqueName}
+        modulator._dividebfs = {modCounter.UniqueName}
+        qa._modCount._powerbf = {modEnable.UniqueName}
+        qa._modCount._dividebfs = {modCounter.UniqueName}
+        Dim rangeSettings As DortaTor.Memory.BitFields.RangeUISettings = modCounter.BitField.UISettings
+        qa._modCount._powerbf = {modEnable.UniqueName}
+        qa._modCount._dividebfs = {modCounter.UniqueName}
         ' The modulator counter range comes from the counter field's UI settings.
-        qa._modCount._divmin = uis.DisplayMinimum
-        qa._modCount._divmax = uis.DisplayMaximum
+        qa._modCount._divmin = rangeSettings.DisplayMinimum
+        qa._modCount._divmax = rangeSettings.DisplayMaximum
         ' Any nonzero DisplayOffset becomes True.
-        qa._modCount._divideoffset = Convert.ToBoolean(uis.DisplayOffset)
-        ' From here on uis describes the divide field, not the counter.
-        uis = ch.distribution.divider(Index * 2).divide.BitField.UISettings
+        qa._modCount._divideoffset = Convert.ToBoolean(rangeSettings.DisplayOffset)
+        ' From here on rangeSettings describes the divide field, not the counter.
+        rangeSettings = ch.distribution.divider(Index * 2).divide.BitField.UISettings
         qa._divmin = 1
         ' The limit is half a step past the field maximum; for example, 255 gives 255.5.
-        qa._divmax = uis.DisplayMaximum + 0.5
-        qa._divideoffset = Convert.ToBoolean(uis.DisplayOffset)
+        qa._divmax = rangeSettings.DisplayMaximum + 0.5
+        qa._divideoffset = Convert.ToBoolean(rangeSettings.DisplayOffset)
 
         qa._qDiv._divmin = 1
-        qa._qDiv._divmax = uis.DisplayMaximum + 0.5
-        qa._qDiv._divideoffset = Convert.ToBoolean(uis.DisplayOffset)
+        qa._qDiv._divmax = rangeSettings.DisplayMaximum + 0.5
+        qa._qDiv._divideoffset = Convert.ToBoolean(rangeSettings.DisplayOffset)
 
         Me._powerbf = {ch.pd_reg.UniqueName}
         Me._pdlogic = True

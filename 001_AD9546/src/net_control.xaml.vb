@@ -135,22 +135,22 @@ Public Class net_control
     ''' Flattens the name arrays into one list, resolves each name to a BitField and hands the list
     ''' to the event manager. Events are off while the list is replaced and back on afterwards.
     ''' </summary>
-    Protected Sub linkBitfields(ByVal strarry As Array)
+    Protected Sub linkBitfields(ByVal nameGroups As Array)
         ' UShort counter, so more than 65535 names overflows.
-        Dim j As UShort
+        Dim nameCount As UShort
         Dim x As Integer
 
         _ViewModelEventManager.BitFieldEventsEnabled = False
 
         Dim bfnames() As String = {}
-        For Each ar As String() In strarry
+        For Each names As String() In nameGroups
             ' Grows by each array's length. Empty input leaves zero names and an empty bfs array.
-            ReDim Preserve bfnames(0 To bfnames.Length + ar.Length - 1)
-            For Each i As String In ar
-                bfnames(j) = i
-                j += 1
-            Next i
-        Next ar
+            ReDim Preserve bfnames(0 To bfnames.Length + names.Length - 1)
+            For Each name As String In names
+                bfnames(nameCount) = name
+                nameCount += 1
+            Next name
+        Next names
 
         Dim bfs(0 To bfnames.Length - 1) As BitField
         For x = 0 To bfnames.Length - 1

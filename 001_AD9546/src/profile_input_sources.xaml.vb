@@ -52,13 +52,13 @@ Partial Public Class level_input_sources
 
         ' OneTime means visibility is read once when the manager is attached. It does not follow
         ' later changes to HasAuxRefs.
-        Dim auxcollapsexbinding As New Data.Binding("HasAuxRefs") With {.Source = Manager, .Converter = Resources("EnableToCollapsedConverter"), .Mode = Data.BindingMode.OneTime}
+        Dim auxRefsVisibilityBinding As New Data.Binding("HasAuxRefs") With {.Source = Manager, .Converter = Resources("EnableToCollapsedConverter"), .Mode = Data.BindingMode.OneTime}
 
-        Me.AuxRefs.SetBinding(VisibilityProperty, auxcollapsexbinding)
+        Me.AuxRefs.SetBinding(VisibilityProperty, auxRefsVisibilityBinding)
 
-        Dim digicollapsexbinding As New Data.Binding("HasDigitalRefs") With {.Source = Manager, .Converter = Resources("EnableToCollapsedConverter"), .Mode = Data.BindingMode.OneTime}
+        Dim digitalRefsVisibilityBinding As New Data.Binding("HasDigitalRefs") With {.Source = Manager, .Converter = Resources("EnableToCollapsedConverter"), .Mode = Data.BindingMode.OneTime}
 
-        Me.DigitalRefs.SetBinding(VisibilityProperty, digicollapsexbinding)
+        Me.DigitalRefs.SetBinding(VisibilityProperty, digitalRefsVisibilityBinding)
         Me.InitializeChildWindowBehavior()
     End Sub
 
@@ -73,11 +73,11 @@ Partial Public Class level_input_sources
     Public Overrides Property Collapsed As Boolean
         Get
             ' Starts true, so the result is true only when every child is collapsed.
-            Dim x As Boolean = True
+            Dim allCollapsed As Boolean = True
             For Each child As baseLevelExpanderUpdated In Children
-                x = x And child.Collapsed
+                allCollapsed = allCollapsed And child.Collapsed
             Next
-            Return x
+            Return allCollapsed
         End Get
         Set(value As Boolean)
             ' Setting false only clears this level's flag; no child is expanded.

@@ -39,7 +39,6 @@ Public Class RegisterMapWindow
   End Sub
 
   Private Sub RegisterDetialsEx_SizeChanged(sender As Object, e As System.Windows.SizeChangedEventArgs) Handles RegisterDetialsEx.SizeChanged
-    Dim ex As Expander = CType(sender, Expander)
     ' Resizes the window by the expander's height change so the register list keeps its height.
     Me.Height += (e.NewSize.Height - e.PreviousSize.Height)
   End Sub
