@@ -33,7 +33,7 @@ Public Class MainWindow
     Public Shared _useHistory As Boolean = False
     Public Shared NewSetupFileLoaded As Boolean = False
     Protected WithEvents _ViewModelEventManager As ViewModelEvent
-    Dim tempbfs() As String = {}
+    Dim linkedBitfieldNames() As String = {}
     Private _enableBindings As Boolean = False
 
     Protected _lockState As UInt16
@@ -195,7 +195,6 @@ Public Class MainWindow
             ' These names must match userInputLocalName and wizConfigLocalName, which are later
             ' read and written as name plus "." plus configExt.
             Dim fileList() As String = {wizConfigLocalName + ".json", userInputLocalName + ".json"}
-            Dim execDir As String = AppDomain.CurrentDomain.BaseDirectory
             For Each filename In fileList
                 Dim sourceFile = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, filename)
                 Dim destFile = Path.Combine(localFileDir, filename)
@@ -246,7 +245,7 @@ Public Class MainWindow
         _spibfs = {apiBase.serial_port.spi_4wire.UniqueName}
 
         ' _enableBindings is only ever False in this class. None of the initializeBFStates calls
-        ' it guards run, and tempbfs stays empty.
+        ' it guards run, and linkedBitfieldNames stays empty.
         If _enableBindings Then
             Call initializeBFStates()
         End If
@@ -259,15 +258,15 @@ Public Class MainWindow
         ' If it exists, Make Label "EngMode " visbile and lock button usable.
         ' Default Manner is to make Label "EngMode" & button "tlockENG" invisbile.
 
-        Dim strpthD As String = System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
-        Dim ffileD As Boolean = My.Computer.FileSystem.FileExists(Path.Combine(strpthD, "EngMode.txt"))
+        Dim desktopDir As String = System.Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory)
+        Dim engModeOnDesktop As Boolean = My.Computer.FileSystem.FileExists(Path.Combine(desktopDir, "EngMode.txt"))
 
-        Dim strpthC As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
-        Dim ffileC As Boolean = My.Computer.FileSystem.FileExists(Path.Combine(strpthC, "EngMode.txt"))
+        Dim exeDir As String = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
+        Dim engModeBesideExe As Boolean = My.Computer.FileSystem.FileExists(Path.Combine(exeDir, "EngMode.txt"))
 
         Call tlockENGFormat()
 
-        If (ffileD Or ffileC) Then
+        If (engModeOnDesktop Or engModeBesideExe) Then
             EngMode.Visibility = System.Windows.Visibility.Visible
             tlockENG.Visibility = System.Windows.Visibility.Visible
             btn_engineering_mode.Visibility = System.Windows.Visibility.Visible
@@ -362,12 +361,12 @@ Public Class MainWindow
         ' Rows are indexed by ref number 0 to 3, and the columns hold the two pin labels passed to
         ' updatePinLabels. Any ref Index above 3 is out of range.
         Dim pinname(,) As String = {{"46", "47"}, {"cc", "46"}, {"39", "38"}, {"dd", "39"}}
-        Dim bdir() As block_display_in_ref = {refa, refb, refc, refd}
+        Dim refDisplays() As block_display_in_ref = {refa, refb, refc, refd}
         ' pindesc only supplies the count of four reference displays.
         For c As UInt16 = 0 To pindesc.GetLength(0) - 1
             ' The four top-level reference displays follow Ch0 profile 0's source refs by
             ' position.
-            bdir(c).SetFrequencyBinding(top_level.Ch0.dpll.profile0._source_refs(c).input.carrier)
+            refDisplays(c).SetFrequencyBinding(top_level.Ch0.dpll.profile0._source_refs(c).input.carrier)
         Next
         ch0_ld._powerbf = {apiBase.channel(0).pll0_locked.UniqueName}
         ch1_ld._powerbf = {apiBase.channel(1).pll0_locked.UniqueName}
@@ -432,7 +431,6 @@ Public Class MainWindow
                     )
             End If
 
-            Dim DpllBitfields() As String = {apiBase.channel(chancount).dpll.dpll0_active_profile0.UniqueName, apiBase.channel(chancount).dpll.dpll0_active_profile1.UniqueName, apiBase.channel(chancount).dpll.dpll0_active_profile2.UniqueName, apiBase.channel(chancount).dpll.dpll0_active_profile3.UniqueName, apiBase.channel(chancount).dpll.dpll0_active_profile4.UniqueName, apiBase.channel(chancount).dpll.dpll0_active_profile5.UniqueName}
             For Each profilelevel In allChanels(chancount).dpll.profiles
                 ' This is the register-map profile with the same index as the display profile. The
                 ' display profile and the chipMgmt profile are assumed to share one numbering.
@@ -659,8 +657,6 @@ Public Class MainWindow
             If _enableBindings Then
             End If
 
-            Dim moduleEnBf() As String = {apiBase.channel(chancount).distribution.mod_en_a.UniqueName, apiBase.channel(chancount).distribution.mod_en_b.UniqueName, apiBase.channel(chancount).distribution.mod_en_c.UniqueName}
-            Dim moduleCntrBf() As String = {apiBase.channel(chancount).distribution.mod_counter_a.UniqueName, apiBase.channel(chancount).distribution.mod_counter_b.UniqueName, apiBase.channel(chancount).distribution.mod_counter_c.UniqueName}
             For Each output In allChanels(chancount).dist.Outputs
                 output.SetManager(chipMgmt.Channels(chancount).DistChannels(output.Index))
 
@@ -976,15 +972,15 @@ Public Class MainWindow
         writer.WritePropertyName("RegisterMap")
         writer.WriteStartObject()
         ' LBound and UBound are inclusive, so every register up to the stop rule below is visited.
-        For rcounter As Long = LBound(regmap.RegisterMap.Registers) To UBound(regmap.RegisterMap.Registers)
-            Dim rr = regmap.RegisterMap.Registers(rcounter)
+        For index As Long = LBound(regmap.RegisterMap.Registers) To UBound(regmap.RegisterMap.Registers)
+            Dim entry = regmap.RegisterMap.Registers(index)
             ' Output stops at register 3FFF unless its value is F9. When it is F9, 3FFF is written
             ' and later registers follow.
-            If (rr.RegisterNumberHex.ToUpper() = "3FFF".ToUpper And rr.ValueHex.ToUpper() <> "F9".ToUpper) Then
+            If (entry.RegisterNumberHex.ToUpper() = "3FFF" And entry.ValueHex.ToUpper() <> "F9") Then
                 Exit For
             End If
-            writer.WritePropertyName("0x" & rr.RegisterNumberHex.ToUpper().PadLeft(4, "0"c))
-            writer.WriteValue("0x" & rr.ValueHex)
+            writer.WritePropertyName("0x" & entry.RegisterNumberHex.ToUpper().PadLeft(4, "0"c))
+            writer.WriteValue("0x" & entry.ValueHex)
         Next
 
         writer.WriteEndObject()
@@ -1134,7 +1130,6 @@ Public Class MainWindow
                 End If
             Next
         ElseIf obj.Type = JTokenType.Array Then
-            Dim tempList As JArray = obj
             For Each element As JToken In obj
                 loadFromJson(element, name + "_", log)
             Next
@@ -1652,13 +1647,13 @@ Public Class MainWindow
     Private Sub tlockENGFormat()
         ' Toggle "tlockENG" button between Locked and Unlocked for safety.
         ' Locked = False, Unlocked = True
-        Dim Botencontent() = {"UNLOCK", "LOCK"}
-        Dim Botencolor() = {Brushes.Green, Brushes.Red}
+        Dim lockButtonText() = {"UNLOCK", "LOCK"}
+        Dim lockButtonBrush() = {Brushes.Green, Brushes.Red}
         ' Convert.ToInt16 maps True to 1, unlike CShort, which gives -1 and would fall outside the
         ' two-entry arrays below. False selects "UNLOCK" in green and True selects "LOCK" in red.
         _lockState = Convert.ToInt16(DevCommWrapper.Key)
-        tlockENG.Content = Botencontent(_lockState)
-        tlockENG.Foreground = Botencolor(_lockState)
+        tlockENG.Content = lockButtonText(_lockState)
+        tlockENG.Foreground = lockButtonBrush(_lockState)
     End Sub
     Private Sub tlockENG_Click(sender As Object, e As RoutedEventArgs) Handles tlockENG.Click
         DevCommWrapper.Key = Not Convert.ToBoolean(_lockState)
@@ -1901,30 +1896,31 @@ Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Replaces tempbfs with the flattened names, so arrays of 2, 0, 1 and 1 names give four. Every
-    ''' register is collected once per slice, so a register shared by two bitfields appears twice.
+    ''' Replaces linkedBitfieldNames with the flattened names, so arrays of 2, 0, 1 and 1 names give
+    ''' four. Every register is collected once per slice, so a register shared by two bitfields
+    ''' appears twice.
     ''' Bitfield events stay off afterwards, and register events are turned on.
     ''' </summary>
-    Protected Sub linkBitfields(ByVal strarry As Array)
+    Protected Sub linkBitfields(ByVal nameGroups As Array)
         _ViewModelEventManager.BitFieldEventsEnabled = False
-        tempbfs = {}
-        Dim count As UInt16 = 0
-        For Each bfarry As String() In strarry
-            ReDim Preserve tempbfs(tempbfs.Length + bfarry.Length - 1)
-            For Each bf As String In bfarry
-                tempbfs(count) = bf
-                count += 1
+        linkedBitfieldNames = {}
+        Dim nameIndex As UInt16 = 0
+        For Each names As String() In nameGroups
+            ReDim Preserve linkedBitfieldNames(linkedBitfieldNames.Length + names.Length - 1)
+            For Each bf As String In names
+                linkedBitfieldNames(nameIndex) = bf
+                nameIndex += 1
             Next
         Next
-        Dim bfs(tempbfs.Length - 1) As BitField
+        Dim bfs(linkedBitfieldNames.Length - 1) As BitField
         Dim regs() As DortaTor.Memory.Register = {}
-        For i = 0 To tempbfs.Length - 1 Step 1
-            bfs(i) = ClkViewModel.GetBitField(tempbfs(i))
+        For i = 0 To linkedBitfieldNames.Length - 1 Step 1
+            bfs(i) = ClkViewModel.GetBitField(linkedBitfieldNames(i))
             For Each slice In bfs(i).Slices
                 Dim reg As DortaTor.Memory.Register = slice.TargetBinding.Aggregate
-                Dim sl = regs.Length
-                ReDim Preserve regs(sl)
-                regs(sl) = reg
+                Dim slot = regs.Length
+                ReDim Preserve regs(slot)
+                regs(slot) = reg
             Next
         Next
 
@@ -1952,19 +1948,19 @@ Public Class MainWindow
     Private Sub _ViewModelEventManager_Register_Updated(reg As DortaTor.Memory.Register) Handles _ViewModelEventManager.Register_Updated
         For Each bs In reg.Slices
             Dim bf As BitField = bs.SourceBinding.Aggregate
-            ' Only bitfields listed in tempbfs trigger work; others in the same register are
+            ' Only bitfields listed in linkedBitfieldNames trigger work; others in the same register are
             ' ignored.
-            If tempbfs.Contains(bf.Name) Then bitfield_changed_operations(bf.Name)
+            If linkedBitfieldNames.Contains(bf.Name) Then bitfield_changed_operations(bf.Name)
         Next
 
     End Sub
 
     ''' <summary>
     ''' Replays every tracked bitfield after a device reset. Does nothing until linkBitfields has
-    ''' filled tempbfs.
+    ''' filled linkedBitfieldNames.
     ''' </summary>
     Public Shared Sub _AfterReset() Handles dcw.AfterReset
-        For Each bf In mw.tempbfs
+        For Each bf In mw.linkedBitfieldNames
             mw.bitfield_changed_operations(bf)
         Next
     End Sub

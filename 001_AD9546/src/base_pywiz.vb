@@ -180,10 +180,10 @@ Public Class base_pywiz
         ' With Or, both sides are always evaluated, so IsPyDirty queries the model even when
         ' updates are forced. Children are synced whether or not this level is dirty.
         If IsPyDirty() Or TopRef.ForceUpdates Then
-            Dim sbr As pyWizBitfieldParam
+            Dim bitfieldParam As pyWizBitfieldParam
             Dim prm As pyWizInputParam
-            For Each sbr In _output_params.Values
-                UpdateWizBitfieldParam(sbr)
+            For Each bitfieldParam In _output_params.Values
+                UpdateWizBitfieldParam(bitfieldParam)
             Next
             For Each prm In _display_params.Values
                 ReadWizInputParam(prm)
@@ -201,9 +201,9 @@ Public Class base_pywiz
         ' A local error blocks only this level's writes; children are still loaded. Disabling
         ' blocks both, because LoadChildParameters also checks Enable.
         If Not LocalError And Enable Then
-            For Each pair As pyWizBitfieldParam In _output_params.Values
-                If pair.AutoLoad Then
-                    pair.Load()
+            For Each param As pyWizBitfieldParam In _output_params.Values
+                If param.AutoLoad Then
+                    param.Load()
                 End If
             Next
         End If
@@ -324,9 +324,9 @@ Public Class base_pywiz
     End Sub
 
     Protected Function IsPyDirty()
-        Dim IsDirty As String = wizObj + _hierarchyDelimiter + "IsDirty()"
+        Dim isDirtyCall As String = wizObj + _hierarchyDelimiter + "IsDirty()"
         Dim ret_val As String = ""
-        UpdateDisallowError(IsDirty, ret_val)
+        UpdateDisallowError(isDirtyCall, ret_val)
         ' Model output must read "True" or "False" (any case); any other text throws
         ' FormatException.
         Return Convert.ToBoolean(ret_val)
@@ -350,8 +350,8 @@ Public Class base_pywiz
     Protected Function IsChildInError()
         If Not _initialized Then Return False
         Dim ret As Boolean = False
-        For Each cld As base_pywiz In _children.Values
-            ret = ret Or cld.InError
+        For Each child As base_pywiz In _children.Values
+            ret = ret Or child.InError
         Next
         Return ret
     End Function

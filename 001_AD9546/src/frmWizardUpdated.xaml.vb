@@ -18,7 +18,7 @@ Partial Public Class frmWizardUpdated
     Private configExt As String = "json"
     Private configLocalName As String = "wizard_inputs"
 
-    Private dt As DispatcherTimer = New DispatcherTimer
+    Private flashTimer As DispatcherTimer = New DispatcherTimer
 
     Private _vm As ViewModel = New ViewModel
     Private _apiRef As Container
@@ -55,8 +55,8 @@ Partial Public Class frmWizardUpdated
         btnNext.SetBinding(UIElement.IsEnabledProperty, binding2)
 
         ' One-shot timer that turns the flashing Load Results button solid (see btn_calc_Click).
-        AddHandler dt.Tick, AddressOf dispatcherTimer_Tick
-        dt.Interval = New TimeSpan(0, 0, 0, 6)
+        AddHandler flashTimer.Tick, AddressOf dispatcherTimer_Tick
+        flashTimer.Interval = New TimeSpan(0, 0, 0, 6)
 
     End Sub
 
@@ -249,7 +249,7 @@ Partial Public Class frmWizardUpdated
         btn_load.BeginStoryboard(CType(MainWindow.mw.Resources("SolidAnimation_bb"),
                                         System.Windows.Media.Animation.Storyboard))
 
-        dt.Stop()
+        flashTimer.Stop()
 
         System.Windows.Input.CommandManager.InvalidateRequerySuggested()
 
@@ -264,7 +264,7 @@ Partial Public Class frmWizardUpdated
         btn_load.Visibility = Windows.Visibility.Visible
         btn_load.BeginStoryboard(CType(MainWindow.mw.Resources("flashAnimation"), Storyboard))
         btn_load.BeginStoryboard(CType(MainWindow.mw.Resources("flashAnimation_bb"), Storyboard))
-        dt.Start()
+        flashTimer.Start()
 
         My.Settings.Save()
 

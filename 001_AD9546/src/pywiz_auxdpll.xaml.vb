@@ -71,8 +71,6 @@ Public Class pywiz_auxdpll
     End Sub
 
     Protected Overrides Sub InitCollections()
-        Dim temp As New ObservableCollection(Of PyWizComboBoxItem)
-
         MyBase.InitCollections()
     End Sub
 

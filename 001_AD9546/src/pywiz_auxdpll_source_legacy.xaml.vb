@@ -92,14 +92,14 @@ Public Class pywiz_auxdpll_source_legacy
             ' Convert.ToUInt16 throws if the buffered value is not an integer from 0 to 65535. If
             ' no item matches, a new empty item is returned rather than Nothing. If several match,
             ' the last one wins.
-            Dim ind As UInt16 = Convert.ToUInt16(input_source.BufferedValue)
-            Dim bItem As New PyWizComboBoxItem
+            Dim srcIndex As UInt16 = Convert.ToUInt16(input_source.BufferedValue)
+            Dim returnItem As New PyWizComboBoxItem
             For Each item As PyWizComboBoxItem In _sourceItems
-                If item.Index = ind Then
-                    bItem = item
+                If item.Index = srcIndex Then
+                    returnItem = item
                 End If
             Next
-            Return bItem
+            Return returnItem
         End Get
         Set(ByVal value As PyWizComboBoxItem)
             ' value must not be Nothing. Only its Index is stored, as a string.

@@ -77,41 +77,41 @@ Partial Public Class pywiz_aux_references
     Public Overrides Sub LoadOutputParameters()
 
 
-        Dim _bitname As String
-        Dim _temp_oe, _temp_mpin As pyWizBitfieldParam
-        Dim _ctrlval As String
+        Dim paramName As String
+        Dim oeParam, functionParam As pyWizBitfieldParam
+        Dim functionCode As String
             For Each reference In _auxRefs.Values
             ' A disabled reference is skipped, so any pin it held keeps its current settings.
             If Not reference.Enable Then Continue For
             ' Function code for this reference, from its Index 4 to 7: 48, 49, 51 or 52 (the M-pin
             ' functions of aux refs 0 to 3).
-            _ctrlval = (44 + reference.Index() + ((reference.Index() - 4) >> 1)).ToString()
+            functionCode = (44 + reference.Index() + ((reference.Index() - 4) >> 1)).ToString()
             For mpin_ind = 0 To 6
-                _bitname = "OutputEnable" + mpin_ind.ToString()
-                _temp_oe = _output_params(_bitname)
-                _bitname = "Control" + mpin_ind.ToString()
-                _temp_mpin = _output_params(_bitname)
+                paramName = "OutputEnable" + mpin_ind.ToString()
+                oeParam = _output_params(paramName)
+                paramName = "Control" + mpin_ind.ToString()
+                functionParam = _output_params(paramName)
                 If mpin_ind <> reference.Mpin Then
-                    _temp_oe.Sync2Value()
+                    oeParam.Sync2Value()
                     ' A pin that is not output-enabled and still carries this reference's code
                     ' goes back to its default, so moving a reference releases its old pin.
-                    If _temp_oe.BufferedValue = "0" Then
+                    If oeParam.BufferedValue = "0" Then
                         'the output is not active, set it as inactive
-                        _temp_mpin.Sync2Value()
-                        If _temp_mpin.BufferedValue = _ctrlval Then
-                            _temp_mpin.Sync2Default()
-                            _temp_mpin.Load()
+                        functionParam.Sync2Value()
+                        If functionParam.BufferedValue = functionCode Then
+                            functionParam.Sync2Default()
+                            functionParam.Load()
                         End If
                     Else
-                        _temp_oe.BufferedValue = "0"
+                        oeParam.BufferedValue = "0"
                     End If
                 Else
                     ' The output enable is written 0 before the function code, so the chosen pin
                     ' is not output-enabled when it takes the reference function.
-                    _temp_oe.BufferedValue = "0"
-                    _temp_oe.Load()
-                    _temp_mpin.BufferedValue = _ctrlval
-                    _temp_mpin.Load()
+                    oeParam.BufferedValue = "0"
+                    oeParam.Load()
+                    functionParam.BufferedValue = functionCode
+                    functionParam.Load()
                 End If
             Next
         Next
@@ -130,12 +130,12 @@ Partial Public Class pywiz_aux_references
     End Property
 
     Public Sub RefreshAvailableMPins()
-        Dim _temp As List(Of String) = New List(Of String) From {"M0", "M1", "M2", "M3", "M4", "M5", "M6"}
+        Dim freePins As List(Of String) = New List(Of String) From {"M0", "M1", "M2", "M3", "M4", "M5", "M6"}
         For Each reference In _auxRefs
             If Not reference.Value.Enable Then Continue For
-            _temp.Remove(reference.Value.SelectedMPin)
+            freePins.Remove(reference.Value.SelectedMPin)
         Next
-        Me.AvailableMPins = _temp
+        Me.AvailableMPins = freePins
     End Sub
     Private Sub pywiz_aux_references_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles Me.Loaded
         Me.RefreshAvailableMPins()

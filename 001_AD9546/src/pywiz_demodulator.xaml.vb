@@ -30,16 +30,16 @@ Public Class pywiz_demodulator
         Dim param As pyWizBitfieldParam
 
         ' Keeps bit 1 of the index. Indices 0 and 1 give 0, and 2 and 3 give 2.
-        Dim wiz_index As UInt16 = (_index And 2)
+        Dim bandRefIndex As UInt16 = (_index And 2)
 
         ' Index must be set before this runs. The enable bit comes from refs(_index), but the band
-        ' comes from refs(wiz_index). For example, index 3 reads enable from ref 3 and band from
+        ' comes from refs(bandRefIndex). For example, index 3 reads enable from ref 3 and band from
         ' ref 2.
         param = New pyWizBitfieldParam(Me, _apiRef.refs(_index).demod.enable, wizObj, "EnableOutput")
         _output_params.Add(param.Method, param)
         enableParam = param
 
-        param = New pyWizBitfieldParam(Me, _apiRef.refs(wiz_index).demod.demod_bandsel, wizObj, "Band")
+        param = New pyWizBitfieldParam(Me, _apiRef.refs(bandRefIndex).demod.demod_bandsel, wizObj, "Band")
         _output_params.Add(param.Method, param)
         bandParam = param
 

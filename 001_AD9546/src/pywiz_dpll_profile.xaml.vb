@@ -14,9 +14,9 @@ Partial Public Class pywiz_dpll_profile
     ''' to its default. There is no key 2.
     ''' </summary>
     Private _loopModes As Object = New ObjectModel.ObservableCollection(Of KeyValuePair(Of UShort, String))() From {
-        New KeyValuePair(Of UShort, String)(0, "Phase Buildout"),
-        New KeyValuePair(Of UShort, String)(1, "Internal Zero-Delay"),
-        New KeyValuePair(Of UShort, String)(3, "External Zero-Delay")
+        New KeyValuePair(Of UShort, String)(DpllProfileManager.LoopModeType.Pbo, "Phase Buildout"),
+        New KeyValuePair(Of UShort, String)(DpllProfileManager.LoopModeType.IntZd, "Internal Zero-Delay"),
+        New KeyValuePair(Of UShort, String)(DpllProfileManager.LoopModeType.ExtZd, "External Zero-Delay")
     }
     Private _mode As UShort = 0
 
@@ -193,8 +193,6 @@ Partial Public Class pywiz_dpll_profile
     Protected Overrides Sub InitCollections()
 
 
-        Dim channelList() As String = {"A", "B", "C"}
-        Dim channelCount As Integer = 2 - Channel 'this gives you the number of available channels
 
         ' The local variables you populate are only to set other 'state' variables, if you can make the state variables an ObservableCollection
         ' of a specialized class, you could just populate those variables directly instead
@@ -510,14 +508,14 @@ Partial Public Class pywiz_dpll_profile
 #End Region
 
     Private Sub SourceChanged(sender As Object, e As SelectionChangedEventArgs)
-        Dim _comboBoxValue As System.Windows.Controls.ComboBox = CType(sender, ComboBox)
+        Dim comboBox As System.Windows.Controls.ComboBox = CType(sender, ComboBox)
         ' An empty selection is forced back to the placeholder so the Get... casts never see
         ' Nothing.
-        If _comboBoxValue.SelectedIndex = -1 Then
-            _comboBoxValue.SelectedIndex = 0
+        If comboBox.SelectedIndex = -1 Then
+            comboBox.SelectedIndex = 0
         End If
         ' Position 0 is the placeholder, and only a real choice clears the error text.
-        If Not (_comboBoxValue.SelectedIndex = 0) Then
+        If Not (comboBox.SelectedIndex = 0) Then
             ClearUserInputErrorString()
         End If
         Me.CheckConfigurationErrors()
@@ -538,9 +536,9 @@ Partial Public Class pywiz_dpll_profile
     End Sub
 
     Private Sub ProfileSelectionChanged(sender As Object, e As SelectionChangedEventArgs)
-        Dim _comboBoxValue As System.Windows.Controls.ComboBox = CType(sender, ComboBox)
+        Dim comboBox As System.Windows.Controls.ComboBox = CType(sender, ComboBox)
         ' Choosing "First Available" at position 0 leaves any error text in place.
-        If Not (_comboBoxValue.SelectedIndex = 0) Then
+        If Not (comboBox.SelectedIndex = 0) Then
             ClearUserInputErrorString()
         End If
     End Sub

@@ -189,10 +189,10 @@ Public Class pywiz_dpll_profile_display
         ' must have run first.
         Dim settings As EnumUISettings = sourceParam.BitField.UISettings
         ' sources
-        For Each x In TopRef._sourceNameDict
+        For Each namePair In TopRef._sourceNameDict
             For Each item In settings.Items
-                If x.Key = item.Value Then
-                    _sourceItems.Add(x)
+                If namePair.Key = item.Value Then
+                    _sourceItems.Add(namePair)
                 End If
             Next
         Next
@@ -214,10 +214,10 @@ Public Class pywiz_dpll_profile_display
 
         ' external feedback
         settings = feedbackExtParam.BitField.UISettings
-        For Each x In TopRef._extFbNameDict
+        For Each namePair In TopRef._extFbNameDict
             For Each item In settings.Items
-                If x.Key = item.Value Then
-                    _feedbackExtItems.Add(x)
+                If namePair.Key = item.Value Then
+                    _feedbackExtItems.Add(namePair)
                 End If
             Next
         Next

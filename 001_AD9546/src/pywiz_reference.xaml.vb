@@ -130,7 +130,7 @@ Partial Public Class pywiz_reference
         If Enable = False Then
             pdParam.Load()
         Else
-            If ReceiverMode = 0 Then
+            If ReceiverMode = RefPrimaryManager.ReceiverMode.SE Then
                 output_seFormat.Load()
             Else
                 output_diffFormat.Load()
