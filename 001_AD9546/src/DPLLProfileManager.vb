@@ -405,9 +405,6 @@ Public Class DpllProfileManager
         Set(ByVal value As UInt16)
             If value <> IntZeroDelaySource Then
                 apiRef.zero_delay_path_internal.SetBitFieldValue(value)
-                InternalZeroDelaySourceBitfieldValue = apiRef.zero_delay_path_internal.BitField.Data
-                CalcIntZdFeedback()
-                CalcFeedback()
             End If
         End Set
     End Property
@@ -672,12 +669,14 @@ Public Class DpllProfileManager
     End Sub
     Private Sub ExternalZeroDelaySourceBitfield(ByVal reg As Register)
         Dim data As UInt16 = apiRef.zero_delay_path_external.BitField.Data
-        If (ExternalZeroDelaySourceBitfieldValue <> data) Or ForceUpdate Then
+        Dim internalData As UInt16 = apiRef.zero_delay_path_internal.BitField.Data
+        ' The internal zero-delay path shares this register and has no callback in
+        ' ConfigureEventDictionary, so a change to either path is picked up here before the
+        ' feedback readback is rebuilt.
+        If (ExternalZeroDelaySourceBitfieldValue <> data) Or (InternalZeroDelaySourceBitfieldValue <> internalData) Or ForceUpdate Then
             ExternalZeroDelaySourceBitfieldValue = data
             RaiseEvent ExtZeroDelaySourceMuxUpdated(ExtZeroDelaySource)
-            ' The internal zero-delay path has no callback in ConfigureEventDictionary either. Its
-            ' value is picked up here before the feedback readback is rebuilt.
-            InternalZeroDelaySourceBitfieldValue = apiRef.zero_delay_path_internal.BitField.Data
+            InternalZeroDelaySourceBitfieldValue = internalData
             CalcIntZdFeedback()
             CalcFeedback()
         End If
