@@ -175,14 +175,11 @@ Friend Class SerialCommViewModel : Implements INotifyPropertyChanged, IDataError
             ' explicitly on the next line.
             SelectedData = _regDataValidationViewModel.Data
             onPropertyChanged("SelectedData")
-            onPropertyChanged("DataNeedsWrite")
-            ' The new validation view model can differ in IsValid, so commands must re-query
-            ' CanExecute.
-            Me.onCanExecuteChanged()
-        Else
-            onPropertyChanged("DataNeedsWrite")
-            Me.onCanExecuteChanged()
         End If
+        onPropertyChanged("DataNeedsWrite")
+        ' A new validation view model or no register at all can change what the commands allow,
+        ' so they must re-query CanExecute.
+        Me.onCanExecuteChanged()
     End Sub
 
 #Region "Interfaces Implementation"
