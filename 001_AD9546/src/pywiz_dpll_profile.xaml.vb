@@ -190,6 +190,18 @@ Partial Public Class pywiz_dpll_profile
 
     End Sub
 
+    ''' <summary>
+    ''' A list's first item: collapsed so it cannot be picked from the dropdown, but selected so the
+    ''' box starts on it. Each list needs its own, as an item can sit in only one list.
+    ''' </summary>
+    Private Shared Function NewEmptySourceItem() As PyWizComboBoxItem
+        Dim item As New PyWizComboBoxItem()
+        item.Visibility = Windows.Visibility.Collapsed
+        item.IsSelected = True
+        item.Content = "Select an Enabled Source"
+        Return item
+    End Function
+
     Protected Overrides Sub InitCollections()
 
 
@@ -222,13 +234,8 @@ Partial Public Class pywiz_dpll_profile
         Me.NotifyPropertyChanged("TargetProfilesList")
 
         'Initialize list for Source Inputs
-        empty_item = New PyWizComboBoxItem()
         Dim sources As DortaTor.Memory.BitFields.EnumUISettings
-        ' It is collapsed so it cannot be picked from the dropdown, but selected so the box starts
-        ' on it. The internal and external feedback lists below each start with a matching item.
-        empty_item.Visibility = Windows.Visibility.Collapsed
-        empty_item.IsSelected = True
-        empty_item.Content = "Select an Enabled Source"
+        empty_item = NewEmptySourceItem()
         sources = _apiRef.channel(Channel).profile(Index).source_path.BitField.UISettings
         items = New ObjectModel.ObservableCollection(Of PyWizComboBoxItem)({empty_item})
         ' A name is listed only if its key also appears as a value in the source field's UI
@@ -264,10 +271,7 @@ Partial Public Class pywiz_dpll_profile
         Me.NotifyPropertyChanged("InputSourcesList")
         '' get the list of feedback options to load into the feedback source list
         sources = _apiRef.channel(Channel).profile(Index).zero_delay_path_internal.BitField.UISettings
-        empty_item = New PyWizComboBoxItem()
-        empty_item.Visibility = Windows.Visibility.Collapsed
-        empty_item.IsSelected = True
-        empty_item.Content = "Select an Enabled Source"
+        empty_item = NewEmptySourceItem()
         items = New ObjectModel.ObservableCollection(Of PyWizComboBoxItem)({empty_item})
         For Each uiItem As DortaTor.Memory.BitFields.EnumUISettingsItem In sources.Items
             item = New PyWizComboBoxItem()
@@ -297,10 +301,7 @@ Partial Public Class pywiz_dpll_profile
         Me.NotifyPropertyChanged("InternalFeedbackSourcesList")
 
         sources = _apiRef.channel(Channel).profile(Index).zero_delay_path_external.BitField.UISettings
-        empty_item = New PyWizComboBoxItem()
-        empty_item.Visibility = Windows.Visibility.Collapsed
-        empty_item.IsSelected = True
-        empty_item.Content = "Select an Enabled Source"
+        empty_item = NewEmptySourceItem()
         items = New ObjectModel.ObservableCollection(Of PyWizComboBoxItem)({empty_item})
 
         For Each namePair In _chipManager.Channels(Channel).Dpll.Profiles(0)._extFbNameDict
