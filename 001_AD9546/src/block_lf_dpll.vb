@@ -396,7 +396,6 @@ Class block_lf_dpll
     Private Sub divVal_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles block.MouseLeftButtonDown, line_horizontal.MouseLeftButtonDown, line_angle.MouseLeftButtonDown
 
         _compressed = False
-        Update_Visibility()
 
     End Sub
 
