@@ -71,10 +71,10 @@ Public Class ApllManager
         ref.SetBitFieldValue(Hex(divideValue))
     End Sub
     Protected Function ExtractDivideValue(ByVal user_in As String) As Double
-        Dim output As Double = 0.0
+        Dim output As Double = FeedbackDivide
         Try
             ' Leading and trailing '/' are stripped so "/12" parses. The sign is dropped. Text
-            ' that won't parse, or Nothing, leaves the result at 0.
+            ' that won't parse, or Nothing, leaves the current divide, so nothing is written.
             output = Math.Abs(Convert.ToDecimal(user_in.Trim("/"c)))
         Catch ex As FormatException
         Catch ex As NullReferenceException

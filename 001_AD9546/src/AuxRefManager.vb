@@ -28,17 +28,17 @@ Public Class AuxRefManager
 
         MpinsMgmt = mpins
 
+        Index = i
+        _selectedpin = i
+        ' IsPinEnabled and SetPinEnable compare against this code, so it must match Index
+        ' before any pin is read or changed.
+        controlFunctionCode = controlFunctionValue(Index)
+
         For Each pin In MpinsMgmt.Pins
             enabledPins.Add(IsPinEnabled(pin))
             AddHandler pin.OutputEnableUpdated, AddressOf PinChanged
             AddHandler pin.ControlFunctionUpdated, AddressOf PinChanged
         Next
-
-        Index = i
-        _selectedpin = i
-        ' IsPinEnabled and SetPinEnable compare against this code, so it must match Index
-        ' before any pin is changed.
-        controlFunctionCode = controlFunctionValue(Index)
     End Sub
 
     Private Sub CalcEnable()

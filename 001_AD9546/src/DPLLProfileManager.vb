@@ -118,8 +118,8 @@ Public Class DpllProfileManager
     Public Function FormatBandwidth(ByVal value As Double) As String
         Return value.ToString
     End Function
-    Protected Function ExtractDivideValue(ByVal user_in As String) As Double
-        Dim divideValue As Double = 0.0
+    Protected Function ExtractDivideValue(ByVal user_in As String, ByVal current As Double) As Double
+        Dim divideValue As Double = current
         Try
             ' Strips any leading or trailing "/" and the sign, so "/12" and "-12" both give 12.
             divideValue = Convert.ToDouble(Math.Abs(Convert.ToDecimal(user_in.Trim("/"))))
@@ -128,9 +128,8 @@ Public Class DpllProfileManager
         Catch ex As NullReferenceException
 
         End Try
-        ' Text that does not parse, or Nothing, yields 0, which UpdateDivideValue then raises to
-        ' DisplayMinimum. Other exceptions, such as one from an overflowing number, are not caught
-        ' here.
+        ' Text that does not parse, or Nothing, yields current, so the setting keeps its value.
+        ' Other exceptions, such as one from an overflowing number, are not caught here.
         Return divideValue
     End Function
 
@@ -434,7 +433,7 @@ Public Class DpllProfileManager
             Return _lbwStr
         End Get
         Set(ByVal value As String)
-            Dim newBandwidth As Double = ExtractDivideValue(value)
+            Dim newBandwidth As Double = ExtractDivideValue(value, LBW / bandwidthToHzScale)
             ' Scales the entered hertz back to the bit field's unit, so "50" becomes 50000000
             ' before clamping.
             newBandwidth *= bandwidthToHzScale
@@ -451,7 +450,7 @@ Public Class DpllProfileManager
             Return _fracStr
         End Get
         Set(ByVal value As String)
-            Dim divide As Double = ExtractDivideValue(value)
+            Dim divide As Double = ExtractDivideValue(value, FracDivide)
             If divide <> FracDivide Then UpdateDivideValue(divide, apiRef.buildout_frac)
         End Set
     End Property
@@ -462,7 +461,7 @@ Public Class DpllProfileManager
             Return _modStr
         End Get
         Set(ByVal value As String)
-            Dim divide As Double = ExtractDivideValue(value)
+            Dim divide As Double = ExtractDivideValue(value, ModulusDivide)
             If divide <> ModulusDivide Then UpdateDivideValue(divide, apiRef.buildout_mod)
         End Set
     End Property
@@ -473,7 +472,7 @@ Public Class DpllProfileManager
             Return _nPboStr
         End Get
         Set(ByVal value As String)
-            Dim divide As Double = ExtractDivideValue(value)
+            Dim divide As Double = ExtractDivideValue(value, PboFeedbackDivide)
             If divide <> PboFeedbackDivide Then UpdateDivideValue(divide, apiRef.buildout_n)
         End Set
     End Property
@@ -484,7 +483,7 @@ Public Class DpllProfileManager
             Return _nZdStr
         End Get
         Set(ByVal value As String)
-            Dim divide As Double = ExtractDivideValue(value)
+            Dim divide As Double = ExtractDivideValue(value, ZeroDelayFeedbackDivide)
             If divide <> ZeroDelayFeedbackDivide Then UpdateDivideValue(divide, apiRef.zero_delay_n)
         End Set
     End Property

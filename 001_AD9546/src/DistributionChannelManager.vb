@@ -61,10 +61,9 @@ Public Class DistributionChannelManager
             Return _divStr
         End Get
         Set(value As String)
-            ' Text that cannot be parsed comes back as 0. That 0 is then clamped to the field's
-            ' display minimum in UpdateDivideValue. Nothing is written when the parsed value
-            ' equals the current one.
-            Dim d As Double = ExtractDivideValue(value)
+            ' Text that cannot be parsed comes back as the current divide. Nothing is written
+            ' when the parsed value equals the current one.
+            Dim d As Double = ExtractDivideValue(value, DivideValue)
             If (d <> DivideValue) Then
                 CalcDividerUpdate(d)
             End If
@@ -205,7 +204,7 @@ Public Class DistributionChannelManager
             Return _countStr
         End Get
         Set(value As String)
-            Dim d As Double = ExtractDivideValue(value)
+            Dim d As Double = ExtractDivideValue(value, CDbl(ModulatorCount))
             ' This compares against the number parsed back from the displayed count string, not
             ' the raw field.
             If (d <> CDbl(ModulatorCount)) Then
@@ -373,6 +372,7 @@ Public Class DistributionChannelManager
         If HasModulator Then
             EventConnections.Add(modEn, New ViewModelEvent.Register_UpdatedEventHandler(AddressOf ModulatorEnableBitfield))
             EventConnections.Add(modCount, New ViewModelEvent.Register_UpdatedEventHandler(AddressOf ModulatorCountBitfield))
+            EventConnections.Add(genRef.mod_step, New ViewModelEvent.Register_UpdatedEventHandler(AddressOf ModulatorDeviationBitfield))
         End If
     End Sub
 
@@ -395,11 +395,11 @@ Public Class DistributionChannelManager
         d = CULng(d - rangeSettings.DisplayOffset)
         ref.SetBitFieldValue(Hex(d))
     End Sub
-    Protected Function ExtractDivideValue(user_in As String) As Double
-        Dim retVal As Double = 0
+    Protected Function ExtractDivideValue(user_in As String, current As Double) As Double
+        Dim retVal As Double = current
         Try
             ' Slashes are stripped from both ends and the sign is dropped, so "/-4" reads as 4.
-            ' Format and null errors leave the result at 0.
+            ' Format and null errors leave the result at current.
             retVal = Convert.ToDouble(Math.Abs(Convert.ToDecimal(user_in.Trim("/"c))))
         Catch fe As FormatException
         Catch ne As NullReferenceException

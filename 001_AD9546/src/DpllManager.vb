@@ -108,10 +108,11 @@ Public Class DpllManager : Inherits BaseManager
     End Sub
     ''' <summary>
     ''' Leading and trailing '/' are stripped so text like "/16" parses. Text that is not a number,
-    ''' or Nothing, yields 0. A negative entry is taken as its absolute value.
+    ''' or Nothing, yields the current tuning word, so nothing is written. A negative entry is taken
+    ''' as its absolute value.
     ''' </summary>
     Protected Function ExtractDivideValue(user_in As String) As Double
-        Dim divide As Double = 0
+        Dim divide As Double = FreerunTuningWord
 
         Try
             divide = Math.Abs(Convert.ToDecimal(user_in.Trim("/"c)))
@@ -311,12 +312,12 @@ Public Class DpllManager : Inherits BaseManager
                 ActiveProfileDisplay = ""
             End If
 
-            If Not _profileIndexes.TryGetValue(ActiveProfileBitfieldValue, profileIndex) Then
-                profileIndex = 0
-            End If
-
 
             NotifyPropertyChanged("ActiveProfileDisplay")
+        End If
+
+        If Not _profileIndexes.TryGetValue(ActiveProfileBitfieldValue, profileIndex) Then
+            profileIndex = 0
         End If
 
         ' j starts at 1 to match the 1-based indexes from _profileIndexes. At most one profile ends

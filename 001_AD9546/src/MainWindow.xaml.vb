@@ -765,7 +765,7 @@ Public Class MainWindow
             .sysclk.fin = 16.0 * Globals.MHz_to_Default
             .sysclk.xtal = 25.0 * Globals.MHz_to_Default
             .sysclk.vco = 2250.0 * Globals.MHz_to_Default
-            .sysclk.pfd = (.sysclk.vco / 255.0) * Globals.MHz_to_Default
+            .sysclk.pfd = .sysclk.vco / 255.0
 
             ' Every input minimum, the N-divider minimum and the output minimum copy this value.
             .dpll.dpd = Globals.MinFrequency 'Hz
@@ -784,11 +784,11 @@ Public Class MainWindow
                 .band1.balance = 1.0 * Globals.MHz_to_Default
                 .band1.unbalance = 1.0 * Globals.MHz_to_Default
             End With
-            .apll.pfd = (.sysclk.vco / 13.95) * Globals.MHz_to_Default 'Hz
+            .apll.pfd = .sysclk.vco / 13.95 'Hz
             ' There is one entry per APLL VCO. With the maxima below, VCO0 spans 2424–3232 MHz and
             ' VCO1 spans 3232–4040 MHz.
             .apll.vco = {2424.0 * Globals.MHz_to_Default, 3232.0 * Globals.MHz_to_Default} 'Hz
-            .dist.fin = (.sysclk.vco / 3) * Globals.MHz_to_Default
+            .dist.fin = .sysclk.vco / 3
             .dist.fout = Globals.MinFrequency 'Hz
         End With
 
@@ -818,7 +818,7 @@ Public Class MainWindow
             End With
             .apll.pfd = 350.0 * Globals.MHz_to_Default 'Hz
             .apll.vco = {3232.0 * Globals.MHz_to_Default, 4040.0 * Globals.MHz_to_Default} 'Hz
-            .dist.fin = (.apll.vco(1) / 2) * Globals.MHz_to_Default
+            .dist.fin = .apll.vco(1) / 2
             .dist.fout = 500.0 * Globals.MHz_to_Default
             ' This copies dist.fout, so it must stay after that assignment; placed earlier it
             ' would keep its previous value.
@@ -1081,7 +1081,12 @@ Public Class MainWindow
         Dim ret As New ConfigFileLoadResults
         ' Both real tab characters and the two-character text \t are replaced by a space before
         ' parsing. The second replacement also alters escaped tabs inside JSON strings.
-        Dim json As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(My.Computer.FileSystem.ReadAllText(FilePath).Replace(vbTab, " ").Replace("\t", " "))
+        ' A file that cannot be read or parsed is taken as one without the product key.
+        Dim json As New Newtonsoft.Json.Linq.JObject
+        Try
+            json = Newtonsoft.Json.Linq.JObject.Parse(My.Computer.FileSystem.ReadAllText(FilePath).Replace(vbTab, " ").Replace("\t", " "))
+        Catch ex As Exception
+        End Try
         Dim jsonSetup As Newtonsoft.Json.Linq.JObject = json.SelectToken(Globals.PRODUCT_NAME.ToLower)
 
         If jsonSetup Is Nothing Then

@@ -125,7 +125,7 @@ Private _methodName As String
 
         'When saving the iClock reference clock multiple decimal point gets written. Only show non floating part. 
         If _value.Replace(" ", "") <> _buffered.Replace(" ", "") AndAlso Method = "DutyCycleDeviation" Then
-            Dim tempVal As UInteger = Int(_buffered)
+            Dim tempVal As Long = Int(_buffered)
             If _value <> tempVal.ToString Then
                 ' Saving overwrites Value itself, not just the written output.
                 _value = tempVal.ToString

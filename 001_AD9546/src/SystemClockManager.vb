@@ -54,7 +54,7 @@ Public Class SystemClockManager
             ' InputDivide and _inputDivStr are not changed here. They follow the register only
             ' once InputDivideBitfield runs, so the getter returns the last value the register
             ' reported.
-            Dim _value As Double = ExtractDivideValue(value)
+            Dim _value As Double = ExtractDivideValue(value, InputDivide)
             ' wrap the UpdateExpDivideValue function
             If _value <> InputDivide Then
                 UpdateExpDivideValue(_value, apiRef.input_div_ratio)
@@ -72,8 +72,8 @@ Public Class SystemClockManager
     Private _kStr As String = "/0"
     Property KDivide As String
         Set(value As String)
-            ' Unparsable input yields 0, which UpdateDivideValue clamps up to DisplayMinimum.
-            Dim _value As Double = ExtractDivideValue(value)
+            ' Unparsable input yields the current divide, so nothing is written.
+            Dim _value As Double = ExtractDivideValue(value, FeedbackDivide)
             ' wrap the UpdateDivideValue function
             If _value <> FeedbackDivide Then
                 Me.UpdateDivideValue(_value, apiRef.fb_div_ratio)
@@ -242,8 +242,8 @@ Public Class SystemClockManager
         ref.SetBitFieldValue(Hex(exp_divide))
     End Sub
 
-    Protected Function ExtractDivideValue(ByVal user_in As String) As Double
-        Dim ret_value As Double = 0
+    Protected Function ExtractDivideValue(ByVal user_in As String, ByVal current As Double) As Double
+        Dim ret_value As Double = current
         Try
             ' Extract hex value from user friendly string
             ret_value = Convert.ToDouble(Math.Abs(Convert.ToDecimal(user_in.Trim("/"c))))

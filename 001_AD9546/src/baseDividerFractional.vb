@@ -14,8 +14,8 @@ Public Class baseDividerFractional
 
 
     ''' <summary>
-    ''' Starts collapsed, but Update_Visibility is not called during rendering, so the panel's
-    ''' visibility is only set once the block is expanded or collapsed.
+    ''' Starts collapsed: RenderView ends with Update_Visibility, which hides the panel until the
+    ''' block is expanded.
     ''' </summary>
     Protected _expanded As Boolean = False
 
@@ -138,6 +138,7 @@ Public Class baseDividerFractional
         MainGrid.Children.Add(lbl_title)
 
         Update_tooltip()
+        Update_Visibility()
     End Sub
 
     Protected Overrides Sub Update_tooltip()

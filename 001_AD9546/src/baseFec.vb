@@ -169,9 +169,11 @@ Public Class baseFec
             Return _ctrlw
         End Get
         Set(ByVal val As Double)
-            ' A new width re-applies the rotation so its centre follows the new width.
+            ' A new width resizes the bar and re-applies the rotation so its centre follows the
+            ' new width.
             If val <> _ctrlw Then
                 _ctrlw = val
+                _div.X2 = _ctrlw
                 rotate()
             End If
         End Set

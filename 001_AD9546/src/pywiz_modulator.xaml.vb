@@ -83,6 +83,7 @@ Partial Public Class pywiz_modulator
         param = New pyWizInputParam(wizObj, "DutyCycleDeviation", "0")
         _input_params.Add(param.Method, param)
         input_dcddev = param
+        MyBase.InitInputParams()
     End Sub
 
     ''' <summary>

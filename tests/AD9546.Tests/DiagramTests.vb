@@ -12,7 +12,8 @@ Public Class DiagramTests
         {"pd_reg", 1}, {"calibrate_reg", 1}, {"all_calibrate_reg", 1}, {"fbdiv_ratio", 8}, {"apll_ld", 1},
         {"ftw", 48}, {"inactive_profile_index", 3}, {"dpll0_active_profile", 6}, {"dpll_pld", 1}, {"dpll_fld", 1},
         {"dpll_freerun", 1}, {"dpll_holdover", 1}, {"dpll_switching", 1}, {"dpll_active", 1}, {"dpll_htw_status", 1},
-        {"dpll_htw", 8}, {"fbdiv_sync_edge", 1}, {"divide", 8}, {"half_divide", 1}, {"dist_ctrl_drv_a_pd", 1}}
+        {"dpll_htw", 8}, {"fbdiv_sync_edge", 1}, {"divide", 8}, {"half_divide", 1}, {"dist_ctrl_drv_a_pd", 1},
+        {"mod_step", 8}, {"mod_en_a", 1}, {"mod_counter_a", 8}}
 
     ''' <summary>Each field in 8-bit registers of its own, from address 0x100 on.</summary>
     Private Shared Function MapXml() As XElement
@@ -62,7 +63,7 @@ Public Class DiagramTests
         ch.apll = Node(Of AD9546.channel_apllContainer)("fbdiv_ratio")
         ch.status = Node(Of AD9546.channel_statusContainer)("apll_ld", "dpll_pld", "dpll_fld", "dpll_freerun", "dpll_holdover",
                                                           "dpll_switching", "dpll_active", "dpll_htw_status", "dpll_htw")
-        ch.distribution = Node(Of AD9546.channel_distributionContainer)("fbdiv_sync_edge")
+        ch.distribution = Node(Of AD9546.channel_distributionContainer)("fbdiv_sync_edge", "mod_step", "mod_en_a", "mod_counter_a")
         ch._profile = {}
         Dim noDriver = Blank(Of AD9546.channel_distribution_dividerContainer)()
         noDriver.dist_ctrl_drv_a_pd = Blank(Of AD9546.BitFieldContainer)()
@@ -76,12 +77,21 @@ Public Class DiagramTests
         GetType(AD9546.BaseManager).GetConstructor(Type.EmptyTypes).Invoke(out, Nothing)
         SetField(out, GetType(AD9546.DistributionChannelManager), "channelRef", ch)
         SetField(out, GetType(AD9546.DistributionChannelManager), "divRef", divider)
+        For Each f In New (String, Object)() {("_HasModulator", True), ("genRef", ch.distribution), ("modEn", ch.distribution.mod_en_a), ("modCount", ch.distribution.mod_counter_a)}
+            SetField(out, GetType(AD9546.DistributionChannelManager), f.Item1, f.Item2)
+        Next
         For Each setup In {"ConfigureEventDictionary", "InitializeEvents"}
             GetType(AD9546.DistributionChannelManager).GetMethod(setup, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(out, Nothing)
         Next
         mgr.DistChannels.Add(out)
 
-        ' DPLL divide 2^48 / FTW = 16, APLL feedback divide 20, output divide 12.5.
+        ' Two DPLL profiles; the one-hot active-profile register marks the second.
+        Dim profiles = {Blank(Of AD9546.DpllProfileManager)(), Blank(Of AD9546.DpllProfileManager)()}
+        mgr.Dpll.Profiles.AddRange(profiles)
+        Data("dpll0_active_profile", 2)
+        ' DPLL divide 2^48 / FTW = 16, APLL feedback divide 20, output divide 12.5, modulator
+        ' deviation 20 (not below the divide, so an error).
+        Data("mod_step", 20)
         Data("ftw", 1UL << 44)
         Data("fbdiv_ratio", 20)
         Data("divide", 12)
@@ -93,5 +103,16 @@ Public Class DiagramTests
         Assert.Equal(150.0, mgr.Apll.PfdFrequency)
         Assert.Equal(3000.0, mgr.Apll.VcoFrequency)
         Assert.Equal(120.0, out.OutputFrequency)   ' 3000 / 2 / 12.5
+        Assert.True(out.ModulatorDeviationError)
+
+        ' A later read of the unchanged active profile (no forced refresh) keeps the mark.
+        GetType(AD9546.DpllManager).GetMethod("ActiveProfileBitfield", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(mgr.Dpll, {Nothing})
+        Assert.Equal({False, True}, profiles.Select(Function(p) p.isActive).ToArray())
+
+        ' Divide text that does not parse leaves the divides as they are.
+        mgr.Apll.MDivide = "x"
+        out.Divide = "x"
+        Assert.Equal(20, CInt(vm.GetBitField("fbdiv_ratio").Data))
+        Assert.Equal(12, CInt(vm.GetBitField("divide").Data))
     End Sub
 End Class

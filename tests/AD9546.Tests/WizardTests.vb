@@ -121,4 +121,19 @@ Public Class WizardTests
         planner._dpllstr(0) = "1"
         Assert.Equal({New Numerics.BigInteger(201), New Numerics.BigInteger(100)}, CType(planner.integerize(0, 0), Numerics.BigInteger()))
     End Sub
+
+    ''' <summary>Save wizard inputs: a duty cycle deviation that differs from the accepted one is
+    ''' saved as the whole part of the accepted value, which may be negative.</summary>
+    <Fact>
+    Public Sub ASavedDutyCycleDeviationIsTheWholePartOfTheAcceptedValue()
+        Dim param As New AD9546.pyWizInputParam("mod0", "DutyCycleDeviation", "0")
+        param.BufferedValue = "-2"
+        param.Value = "-2.5"
+        Dim sw As New StringWriter()
+        Dim writer As Newtonsoft.Json.JsonWriter = New Newtonsoft.Json.JsonTextWriter(sw)
+        writer.WriteStartObject()
+        param.JsonStr(writer)
+        writer.WriteEndObject()
+        Assert.Equal("{""DutyCycleDeviation"":""-2""}", sw.ToString())
+    End Sub
 End Class

@@ -324,8 +324,8 @@ Public Class DORMELIARegisterVMToGrid
     End Function
 
     ''' <summary>
-    ''' Reports True when either end of some s falls inside slice's bit range. For example, slice
-    ''' 7..4 against s 5..2 is used because s.High 5 lies within 7..4.
+    ''' Reports True when some s shares a bit with slice's bit range. For example, slice 7..4
+    ''' against s 5..2 is used because bits 5..4 lie in both, and so is slice 5..4 against s 7..2.
     ''' </summary>
     Private Function _SliceLocationUsed(ByVal slice As BitSlice,
                                         ByVal slices As IEnumerable(Of BitSlice)) As Boolean
@@ -333,10 +333,8 @@ Public Class DORMELIARegisterVMToGrid
         ' of bits in another slice in the enumerable. 
         Dim bUsed As Boolean = False
         For Each s As BitSlice In slices
-            If (s.TargetBinding.Section.High <= slice.TargetBinding.Section.High And
-                s.TargetBinding.Section.High >= slice.TargetBinding.Section.Low) Or
-               (s.TargetBinding.Section.Low <= slice.TargetBinding.Section.High And
-                s.TargetBinding.Section.Low >= slice.TargetBinding.Section.Low) Then
+            If s.TargetBinding.Section.Low <= slice.TargetBinding.Section.High And
+               s.TargetBinding.Section.High >= slice.TargetBinding.Section.Low Then
                 bUsed = True
                 Exit For
             End If
